@@ -1,0 +1,335 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Drawing.Printing;
+using System.IO;
+using MuPDF;
+using FireFormCode;
+using RalriTo.Forms2021;
+using FireFormInterfaces;
+using FireFormInterfaces.Forms2021;
+using System.Reflection;
+
+namespace LanviLor.Forms2021
+{
+    /// <summary>
+    /// One printer for the 1099-G backer front-viewing template, with one form slot per page.
+    /// </summary>
+    [FormType("1099-G"), FormYear((short)2021), Print("5157_LGB-1099G-2021-Backer-FrVwing.pdf")]
+    public class Print_5157_LGB_1099G_2021_Backer_FrVwing : IPrint
+    {
+        public const string RESOURCE_NAME = "53c42b70-8b3d-4bb3-81b5-a38da1bcba81";
+        /// <summary>
+        /// With 1 per page, each form gets its own page in both modes, and every "#" field is
+        /// suffixed with 1.
+        /// </summary>
+        public const int FORMS_PER_PAGE = 1;
+
+        /// <summary>
+        /// Keeps only the objects that implement I_1099_G, in input order. Other objects are
+        /// dropped silently, and a null entry throws on GetType.
+        /// </summary>
+        public List<I_1099_G> ExtractOperableItems(List<object> objects)
+        {
+            var formsType = typeof(I_1099_G);
+            var relevantForms = objects.Where(q => formsType.IsAssignableFrom(q.GetType())).Select(q => (I_1099_G)q).ToList();
+
+            return relevantForms;
+        }
+
+        public Stream PrintToPDF(List<object> forms, PrintParameters parameters)
+        {
+            var operableForms = ExtractOperableItems(forms);
+
+            // An empty selection is treated as an error rather than producing an empty document.
+            if (operableForms.Count == 0)
+            {
+                throw new Exception("No printable forms found");
+            }
+
+            var formsData1099 = new List<List<FieldData>>();
+            foreach (var form in operableForms)
+            {
+                _1099_G irsForm = form as _1099_G;
+                formsData1099.Add(irsForm.ToFieldData());
+            }
+
+            // For a recipient copy, each form fills its own page. Otherwise forms are packed
+            // FORMS_PER_PAGE to a page.
+            var fmFormsData1099 = FillFormsData(formsData1099, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.RecipientCopy);
+
+            Assembly asm = Assembly.GetExecutingAssembly();
+            var rsrcStrm = asm.GetManifestResourceStream(RESOURCE_NAME);
+            var fmPath = new Generate(rsrcStrm, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Unnecessary);
+            foreach (var pgFormData1099 in fmFormsData1099)
+            {
+                fmPath.ApplyDataToPage(pgFormData1099);
+            }
+            // The document is saved to a temp file and read back fully into memory, so the temp
+            // file can be deleted before the stream is returned.
+            var tempFile = Path.GetTempFileName();
+            fmPath.Save(tempFile);
+
+            MemoryStream ms = new MemoryStream(File.ReadAllBytes(tempFile));
+            ms.Position = 0; // reset stream position
+            File.Delete(tempFile);
+            return ms;
+        }
+
+        public void Print(List<object> forms, PrintParameters parameters)
+        {
+            var operableForms = ExtractOperableItems(forms);
+
+            if (operableForms.Count == 0)
+            {
+                throw new Exception("No printable forms found");
+            }
+
+            var formsData1099 = new List<List<FieldData>>();
+            foreach (var form in operableForms)
+            {
+                _1099_G irsForm = form as _1099_G;
+                formsData1099.Add(irsForm.ToFieldData());
+            }
+
+            var fmFormsData1099 = FillFormsData(formsData1099, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.RecipientCopy);
+
+            Assembly asm = Assembly.GetExecutingAssembly();
+            var rsrcStrm = asm.GetManifestResourceStream(RESOURCE_NAME);
+            var fmPath = new Generate(rsrcStrm, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Unnecessary);
+            foreach (var pgFormData1099 in fmFormsData1099)
+            {
+                fmPath.ApplyDataToPage(pgFormData1099);
+            }
+            // The printer path renders from saved files, applying the pre-printed position and
+            // size offsets.
+            var res = fmPath.SaveToFiles();
+            var prt = new Render(res, parameters.PrePrintedOffset, parameters.PrePrintedSizeOffset);
+            prt.PrintPdf();
+        }
+
+        /// <summary>
+        /// Builds per-page field lists. Names containing "#" get the slot number appended, starting
+        /// at 1. Example with 1 per page and 2 forms: two pages, each with "Amt#" renamed to
+        /// "Amt#1". Fields are cloned, so the input is unchanged.
+        /// </summary>
+        private List<List<FieldData>> FillFormsData(List<List<FieldData>> data, int numberOfFormsPerPage, bool sameRecipientPerPage)
+        {
+            List<List<FieldData>> fmFormsData1099 = new List<List<FieldData>>();
+
+            if (sameRecipientPerPage)
+            {
+                foreach (var innerData in data)
+                {
+                    List<FieldData> filteredData = new List<FieldData>();
+                    for (int i = 1; i <= numberOfFormsPerPage; i++)
+                    {
+                        foreach (var fieldData in innerData)
+                        {
+                            FieldData newFieldData = fieldData.Clone();
+                            if (fieldData.Name.Contains("#"))
+                            {
+                                newFieldData.Name = fieldData.Name + i;
+                            }
+                            filteredData.Add(newFieldData);
+                        }
+                    }
+                    fmFormsData1099.Add(filteredData);
+                }
+            }
+            else //Different recipients per page
+            {
+                int forms = 1;
+                List<FieldData> filteredData = new List<FieldData>();
+                foreach (var innerData in data)
+                {
+                    foreach (var fieldData in innerData)
+                    {
+                        FieldData newFieldData = fieldData.Clone();
+                        if (fieldData.Name.Contains("#"))
+                        {
+                            newFieldData.Name = fieldData.Name + forms;
+                        }
+                        filteredData.Add(newFieldData);
+                    }
+
+                    // The counter is reset to 0 so that the increment below starts the next page
+                    // at slot 1.
+                    if (forms >= numberOfFormsPerPage)
+                    {
+                        fmFormsData1099.Add(filteredData);
+                        forms = 0;
+                        filteredData = new List<FieldData>();
+                    }
+                    forms += 1;
+                }
+                // Flushes a trailing page only if it holds fields, so no blank page is appended.
+                if (filteredData.Count > 0)
+                {
+                    fmFormsData1099.Add(filteredData);
+                }
+            }
+
+            return fmFormsData1099;
+        }
+    }
+
+    /// <summary>
+    /// One printer for the 1099-G front-viewing template, with one form slot per page. Apart from
+    /// the embedded resource, the flow is the same as the backer front-viewing printer.
+    /// </summary>
+    [FormType("1099-G"), FormYear((short)2021), Print("5157_LGB-1099G-2021-FrVwng.pdf")]
+    public class Print_5157_LGB_1099G_2021_FrVwng : IPrint
+    {
+        public const string RESOURCE_NAME = "b2893fb1-9ad1-4da7-981f-fa5aea4e3439";
+        public const int FORMS_PER_PAGE = 1;
+
+        /// <summary>
+        /// Keeps only the objects that implement I_1099_G, in input order. A null entry throws on
+        /// GetType.
+        /// </summary>
+        public List<I_1099_G> ExtractOperableItems(List<object> objects)
+        {
+            var formsType = typeof(I_1099_G);
+            var relevantForms = objects.Where(q => formsType.IsAssignableFrom(q.GetType())).Select(q => (I_1099_G)q).ToList();
+
+            return relevantForms;
+        }
+
+        public Stream PrintToPDF(List<object> forms, PrintParameters parameters)
+        {
+            var operableForms = ExtractOperableItems(forms);
+
+            // An empty selection is treated as an error rather than producing an empty document.
+            if (operableForms.Count == 0)
+            {
+                throw new Exception("No printable forms found");
+            }
+
+            var formsData1099 = new List<List<FieldData>>();
+            foreach (var form in operableForms)
+            {
+                _1099_G irsForm = form as _1099_G;
+                formsData1099.Add(irsForm.ToFieldData());
+            }
+
+            // For a recipient copy, each form fills its own page. Otherwise forms are grouped
+            // FORMS_PER_PAGE to a page, which here also means one per page.
+            var fmFormsData1099 = FillFormsData(formsData1099, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.RecipientCopy);
+
+            Assembly asm = Assembly.GetExecutingAssembly();
+            var rsrcStrm = asm.GetManifestResourceStream(RESOURCE_NAME);
+            var fmPath = new Generate(rsrcStrm, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Unnecessary);
+            foreach (var pgFormData1099 in fmFormsData1099)
+            {
+                fmPath.ApplyDataToPage(pgFormData1099);
+            }
+            // The document is saved to a temp file and read back fully into memory, so the temp
+            // file can be deleted before the stream is returned.
+            var tempFile = Path.GetTempFileName();
+            fmPath.Save(tempFile);
+
+            MemoryStream ms = new MemoryStream(File.ReadAllBytes(tempFile));
+            ms.Position = 0; // reset stream position
+            File.Delete(tempFile);
+            return ms;
+        }
+
+        public void Print(List<object> forms, PrintParameters parameters)
+        {
+            var operableForms = ExtractOperableItems(forms);
+
+            if (operableForms.Count == 0)
+            {
+                throw new Exception("No printable forms found");
+            }
+
+            var formsData1099 = new List<List<FieldData>>();
+            foreach (var form in operableForms)
+            {
+                _1099_G irsForm = form as _1099_G;
+                formsData1099.Add(irsForm.ToFieldData());
+            }
+
+            var fmFormsData1099 = FillFormsData(formsData1099, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.RecipientCopy);
+
+            Assembly asm = Assembly.GetExecutingAssembly();
+            var rsrcStrm = asm.GetManifestResourceStream(RESOURCE_NAME);
+            var fmPath = new Generate(rsrcStrm, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Unnecessary);
+            foreach (var pgFormData1099 in fmFormsData1099)
+            {
+                fmPath.ApplyDataToPage(pgFormData1099);
+            }
+            // The printer path renders from saved files, applying the pre-printed position and
+            // size offsets.
+            var res = fmPath.SaveToFiles();
+            var prt = new Render(res, parameters.PrePrintedOffset, parameters.PrePrintedSizeOffset);
+            prt.PrintPdf();
+        }
+
+        /// <summary>
+        /// Builds per-page field lists. Names containing "#" get the slot number appended, starting
+        /// at 1, and clones are renamed rather than the inputs.
+        /// </summary>
+        private List<List<FieldData>> FillFormsData(List<List<FieldData>> data, int numberOfFormsPerPage, bool sameRecipientPerPage)
+        {
+            List<List<FieldData>> fmFormsData1099 = new List<List<FieldData>>();
+
+            if (sameRecipientPerPage)
+            {
+                foreach (var innerData in data)
+                {
+                    List<FieldData> filteredData = new List<FieldData>();
+                    for (int i = 1; i <= numberOfFormsPerPage; i++)
+                    {
+                        foreach (var fieldData in innerData)
+                        {
+                            FieldData newFieldData = fieldData.Clone();
+                            if (fieldData.Name.Contains("#"))
+                            {
+                                newFieldData.Name = fieldData.Name + i;
+                            }
+                            filteredData.Add(newFieldData);
+                        }
+                    }
+                    fmFormsData1099.Add(filteredData);
+                }
+            }
+            else //Different recipients per page
+            {
+                int forms = 1;
+                List<FieldData> filteredData = new List<FieldData>();
+                foreach (var innerData in data)
+                {
+                    foreach (var fieldData in innerData)
+                    {
+                        FieldData newFieldData = fieldData.Clone();
+                        if (fieldData.Name.Contains("#"))
+                        {
+                            newFieldData.Name = fieldData.Name + forms;
+                        }
+                        filteredData.Add(newFieldData);
+                    }
+
+                    // The counter is reset to 0 so that the increment below starts the next page
+                    // at slot 1.
+                    if (forms >= numberOfFormsPerPage)
+                    {
+                        fmFormsData1099.Add(filteredData);
+                        forms = 0;
+                        filteredData = new List<FieldData>();
+                    }
+                    forms += 1;
+                }
+                // Flushes a trailing page only if it holds fields.
+                if (filteredData.Count > 0)
+                {
+                    fmFormsData1099.Add(filteredData);
+                }
+            }
+
+            return fmFormsData1099;
+        }
+    }
+
+}

@@ -1,0 +1,191 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.IO.IsolatedStorage;
+using System.Linq;
+using System.Reflection;
+using FireFormCode;
+using FireFormCode.Base;
+using FireFormInterfaces;
+using FireFormInterfaces.FormTypes;
+
+namespace LanviLor.Forms2021
+{
+    [FormType("1099-CAP")]
+    [FormYear(2021)]
+    [Print("5199_LCAPC-1099CAP-2021-FrVwing.pdf")]
+    public class Print_5199_LCAPC_1099CAP_2021_FrVwing : IPrint
+    {
+        /// <summary>
+        /// Manifest resource name of this template. It must match the embedded resource exactly, or
+        /// the template cannot be loaded.
+        /// </summary>
+        public const string RESOURCE_NAME = "11e3403a-4674-47f8-9753-bbcf00e63fb7";
+        /// <summary>
+        /// One form per page, so each record gets its own page and "#" fields always end in 1.
+        /// </summary>
+        public const int FORMS_PER_PAGE = 1;
+
+        /// <summary>
+        /// Filters to objects that implement the 1099-CAP interface, in their original order.
+        /// Anything else is dropped silently.
+        /// </summary>
+        public List<FireFormInterfaces.Forms2021.I_1099_CAP> ExtractOperableItems(List<object> objects)
+        {
+            Type t = typeof(FireFormInterfaces.Forms2021.I_1099_CAP);
+            var operableItems = objects.Where(q => (t.IsAssignableFrom(q.GetType())))
+                .Select(q => (FireFormInterfaces.Forms2021.I_1099_CAP) q).ToList();
+            return operableItems;
+        }
+
+        public System.IO.Stream PrintToPDF(List<object> forms, PrintParameters parameters)
+        {
+            var operable = ExtractOperableItems(forms);
+            // This check runs before the template is loaded, so an input with nothing printable
+            // does no PDF work.
+            if (operable.Count == 0)
+                throw new Exception("No printable forms found");
+
+            var printable = new List<List<FieldData>>();
+
+
+            foreach (var f in operable)
+            {
+                // Every item must be the concrete data class. Any other implementation gives null
+                // here, and ToFieldData then fails.
+                var frm = (f as RalriTo.Forms2021._1099_CAP);
+                printable.Add(frm.ToFieldData());
+            }
+
+
+            // In recipient mode each record is repeated once per page. With one slot, both modes
+            // give one page per record.
+            var data = FillFormsData(printable, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Recipient);
+
+            var assembly = System.Reflection.Assembly.GetExecutingAssembly();
+            var mystream = assembly.GetManifestResourceStream(RESOURCE_NAME);
+
+            Generate altered = new Generate(mystream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.AllInOne);
+
+            foreach (var pageData in data)
+            {
+                altered.ApplyDataToPage(pageData);
+            }
+            // Generate saves to a path. The bytes are read into memory so the temp file can be
+            // deleted before the stream is returned.
+            var tmpfile = System.IO.Path.GetTempFileName();
+            altered.Save(tmpfile);
+            var resultStream = new System.IO.MemoryStream(File.ReadAllBytes(tmpfile));
+            // Rewinds the stream so the caller reads from the start.
+            resultStream.Position = 0;
+            File.Delete(tmpfile);
+            return resultStream;
+        }
+
+        public void Print(List<object> forms, PrintParameters parameters)
+        {
+            var operable = ExtractOperableItems(forms);
+            if (operable.Count == 0)
+                throw new Exception("No printable forms found");
+
+            var printable = new List<List<FieldData>>();
+
+
+            foreach (var f in operable)
+            {
+                var frm = (f as RalriTo.Forms2021._1099_CAP);
+                printable.Add(frm.ToFieldData());
+            }
+
+            var data = FillFormsData(printable, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Recipient);
+
+            var assembly = System.Reflection.Assembly.GetExecutingAssembly();
+            var mystream = assembly.GetManifestResourceStream(RESOURCE_NAME);
+
+            Generate altered = new Generate(mystream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.AllInOne);
+
+            foreach (var pageData in data)
+            {
+                altered.ApplyDataToPage(pageData);
+            }
+
+            var allFormsFilePaths = altered.SaveToFiles();
+
+            Render render = new(allFormsFilePaths, parameters.PrePrintedOffset, parameters.PrePrintedSizeOffset);
+
+            render.PrintPdf();
+        }
+
+        /// <summary>
+        /// Groups field lists into pages. Names containing "#" get the 1-based slot number
+        /// appended, for example "Box#" becomes "Box#1".
+        /// </summary>
+        private List<List<FieldData>> FillFormsData(List<List<FieldData>> data, int numberOfFormsPerPage, bool sameRecipientPerPage)
+        {
+            var output = new List<List<FieldData>>();
+
+            if (sameRecipientPerPage)
+            {
+                foreach (var d in data)
+                {
+                    var clones = new List<FieldData>();
+
+                    for (var i = 1; i <= numberOfFormsPerPage; i++)
+                    {
+                        foreach (var fieldData in d)
+                        {
+                            // Cloning stops the renaming from changing the caller's field lists.
+                            var clone = fieldData.Clone();
+
+                            if (clone.Name.Contains("#"))
+                                clone.Name = $"{clone.Name}{i}";
+
+                            clones.Add(clone);
+                        }
+                    }
+
+                    output.Add(clones);
+                }
+            }
+            else
+            {
+                var i = 1;
+
+                var clones = new List<FieldData>();
+
+                foreach (var d in data)
+                {
+
+                    foreach (var fieldData in d)
+                    {
+                        var clone = fieldData.Clone();
+
+                        if (clone.Name.Contains("#"))
+                            clone.Name = $"{clone.Name}{i}";
+
+                        clones.Add(clone);
+                    }
+
+                    if (i >= numberOfFormsPerPage)
+                    {
+                        output.Add(clones);
+                        // The counter is set to 0 and then incremented to 1 below, so the next
+                        // page starts again at slot 1.
+                        i = 0;
+                        clones = new List<FieldData>();
+                    }
+
+                    i++;
+                }
+
+                // Adds any remaining fields as a last page. A last page whose records have no
+                // fields at all is skipped.
+                if (clones.Count > 0)
+                    output.Add(clones);
+            }
+
+
+            return output;
+        }
+    }
+}

@@ -3,7 +3,7 @@ using System.Linq;
 
 namespace LanraNix.Utilities
 {
-    public class QueryBuilder
+    public partial class QueryBuilder
     {
         /// <summary>
         /// Holds no state. Every query is produced by a static member.

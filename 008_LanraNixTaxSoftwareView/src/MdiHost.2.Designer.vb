@@ -65,4 +65,87 @@ Partial Class MdiHost
     Friend WithEvents popup1099A As Windows.Forms.ToolStripMenuItem
     Friend WithEvents popup1099B As Windows.Forms.ToolStripMenuItem
     Friend WithEvents popup1099C As Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MainCommonDialogSave As System.Windows.Forms.SaveFileDialog
+    Friend WithEvents MainCommonDialogOpen As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents MainCommonDialogPreview As System.Windows.Forms.PrintPreviewDialog
+    Friend WithEvents MainCommonDialogPrint As System.Drawing.Printing.PrintDocument
+    Friend WithEvents mnuExit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuManageFilersAndRecipients As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuPayeeErr As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSepTax6 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuNonEmpForm As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSepTax7 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuACA As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuTaxPrint As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBenefit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuPayerInfo As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuBakRes As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDivider1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuImportLastYear As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuImportCurrentYear As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDivider2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuTaxPrinter As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDivider3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuUpdate As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDivider4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuRegister As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuTutorial As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuVideo As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuInstructions As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDeadlines As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuRequest As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuPopup1 As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents ToolStripMenuItemEmp As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popupW2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popupW3 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator6 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents popupW2c As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popupW3c As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItemNonEmp As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup1099Cap As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup1099Div As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup1099G As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup1099Int As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup1099Ltc As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup1099Misc As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup1099Nec As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup1099Oid As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup1099Patr As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup1099Q As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup1099R As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup1099S As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup1099Sa As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents popupW2g As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents popup3921 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup3922 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents popup5498 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup5498Esa As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup5498Sa As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents popup1096 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItemACA As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup1095B As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup1094B As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator7 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents popup1095C As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popup1094C As System.Windows.Forms.ToolStripMenuItem
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()>
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
 End Class

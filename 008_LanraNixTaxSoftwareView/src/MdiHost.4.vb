@@ -23,6 +23,7 @@ Partial Friend Class MdiHost
         None
         Downloading
         Downloaded
+        UpToDate
     End Enum
 
 
@@ -30,7 +31,7 @@ Partial Friend Class MdiHost
         ' The path is the application folder joined with QuickHelp. Process.Start opens it
         ' with the program associated with its file type.
         Dim file As String = My.Application.Info.DirectoryPath & "\" & CurrMdiHostVm.QuickHelp
-        Diagnostics.Process.Start(file)
+        Process.Start(file)
         ' The hover handler set the hand cursor. It is reset here as well as on MouseLeave.
         Cursor = Cursors.Default
     End Sub

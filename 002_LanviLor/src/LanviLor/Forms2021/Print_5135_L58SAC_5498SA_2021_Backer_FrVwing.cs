@@ -1,5 +1,5 @@
-using WelmeTixInterfaces;
-using WelmeTixInterfaces.Forms2021;
+using FireFormInterfaces;
+using FireFormInterfaces.Forms2021;
 using System;
 using System.Collections.Generic;
 using System.Linq;

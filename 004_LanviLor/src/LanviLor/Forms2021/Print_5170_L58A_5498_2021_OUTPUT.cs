@@ -3,8 +3,8 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Reflection;
-using WelmeTixInterfaces;
-using WelmeTixInterfaces.Forms2021;
+using FireFormInterfaces;
+using FireFormInterfaces.Forms2021;
 
 namespace LanviLor.Forms2021
 {

@@ -7,6 +7,8 @@ using System.Reflection;
 
 using FireFormCode;
 using FireFormInterfaces;
+using FireFormInterfaces.Forms2021;
+using RalriTo.Forms2021;
 
 namespace LanviLor.Forms2021
 {

@@ -1,7 +1,7 @@
-using WelmeTix;
+using FireFormCode;
 using RalriTo.Forms2021;
-using WelmeTixInterfaces;
-using WelmeTixInterfaces.Forms2021;
+using FireFormInterfaces;
+using FireFormInterfaces.Forms2021;
 using LanviLor;
 using System;
 using System.Collections.Generic;

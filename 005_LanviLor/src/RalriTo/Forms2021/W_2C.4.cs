@@ -32,50 +32,50 @@ namespace RalriTo.Forms2021
 		private void PayerValidation(IFireFormPayer payer) {
 			ValidateTrue(payer.TinNumber.IsEmpty(),
 				"This field is required.",
-				PayerToField(nameof(TinNumber)));
+				PayerToField(nameof(payer.TinNumber)));
 			//Payer's Name
 			ValidateTrue(payer.Name.IsEmpty(),
 				"This field is required.",
-				PayerToField(nameof(Name)));
+				PayerToField(nameof(payer.Name)));
 			// The non-empty guard means an empty name reports only "required", not a second format
 			// error. The other format checks use the same guard.
 			ValidateTrue(!payer.Name.IsEmpty() && !payer.Name.IsMatch(AllNameChars),
 				"Payer name may only contain A-Z, 0-9, hyphens, apostrophes, period, comma, and ampersand.",
-				PayerToField(nameof(Name)));
+				PayerToField(nameof(payer.Name)));
 			//Payer Address
 			ValidateTrue(payer.StreetAddress.IsEmpty(),
 				"This field is required.",
-				PayerToField(nameof(StreetAddress)));
+				PayerToField(nameof(payer.StreetAddress)));
 			ValidateTrue(payer.Country.IsEmpty(),
 				"This field is required.",
-				PayerToField(nameof(Country)));
+				PayerToField(nameof(payer.Country)));
 			// Payer country must be US, so the payer's state and ZIP formats are always checked as
 			// US.
 			ValidateTrue(!payer.Country.IsEmpty() && !payer.Country.IsMatch(USCountryCode),
 				"Only US is accepted for Payer country.",
-				PayerToField(nameof(Country)));
+				PayerToField(nameof(payer.Country)));
 			ValidateTrue(payer.State.IsEmpty(),
 				"This field is required.",
-				PayerToField(nameof(State)));
+				PayerToField(nameof(payer.State)));
 			ValidateTrue(!payer.State.IsEmpty() && !payer.State.IsMatch(USStateTwoLetterCode),
 				"Please enter a valid state code.",
-				PayerToField(nameof(State)));
+				PayerToField(nameof(payer.State)));
 			ValidateTrue(payer.City.IsEmpty(),
 				"This field is required.",
-				PayerToField(nameof(City)));
+				PayerToField(nameof(payer.City)));
 			ValidateTrue(payer.PostalCode.IsEmpty(),
 				"This field is required.",
-				PayerToField(nameof(PostalCode)));
+				PayerToField(nameof(payer.PostalCode)));
 			ValidateTrue(!payer.PostalCode.IsEmpty() && !payer.PostalCode.IsMatch(USZipCode),
 				"Please enter a valid ZIP code.",
-				PayerToField(nameof(PostalCode)));
+				PayerToField(nameof(payer.PostalCode)));
 			//Payer Contact
 			ValidateTrue(!payer.PhoneNumber.IsEmpty() && !payer.PhoneNumber.IsMatch(USPhoneNumber),
 				"Please enter a valid phone number.",
-				PayerToField(nameof(PhoneNumber)));
+				PayerToField(nameof(payer.PhoneNumber)));
 			ValidateTrue(!payer.Email.IsEmpty() && !payer.Email.IsMatch(EmailAddress),
 				"Please enter a valid email.",
-				PayerToField(nameof(Email)));
+				PayerToField(nameof(payer.Email)));
 		}
 
 		private void RecipientValidation(IFireFormRecipient recipient) {
@@ -85,7 +85,7 @@ namespace RalriTo.Forms2021
 			{
 				ValidateTrue(recipient.TinNumber.IsEmpty(),
 					"This field is required.",
-					RecipientToField(nameof(TinNumber)));
+					RecipientToField(nameof(recipient.TinNumber)));
 			}
 			// First name is optional and only its characters are checked. Last name is the
 			// required part.
@@ -94,52 +94,52 @@ namespace RalriTo.Forms2021
 				RecipientToField(nameof(recipient.FirstName)));
 			ValidateTrue(recipient.LastName.IsEmpty(),
 				"This field is required.",
-				RecipientToField(nameof(LastName)));
+				RecipientToField(nameof(recipient.LastName)));
 			ValidateTrue(!recipient.LastName.IsEmpty() && !recipient.LastName.IsMatch(AllNameChars),
 				"Recipient last name may only contain A-Z, 0-9, hyphens, apostrophes, period, comma, and ampersand.",
-				RecipientToField(nameof(LastName)));
+				RecipientToField(nameof(recipient.LastName)));
 			ValidateTrue(!recipient.MiddleName.IsEmpty() && !recipient.MiddleName.IsMatch(AlphaChars),
 				"Recipient's Middle Initial may only contain 1 alpha character.",
-				RecipientToField(nameof(MiddleName)));
+				RecipientToField(nameof(recipient.MiddleName)));
 			ValidateTrue(!recipient.Suffix.IsEmpty() && !recipient.Suffix.IsMatch(AllNameChars),
 				"Recipient suffix may only contain A-Z, 0-9, hyphens, apostrophes, period, comma, and ampersand.",
-				RecipientToField(nameof(Suffix)));
+				RecipientToField(nameof(recipient.Suffix)));
 			ValidateTrue(recipient.StreetAddress1.IsEmpty(),
 				"This field is required.",
-				RecipientToField(nameof(StreetAddress1)));
+				RecipientToField(nameof(recipient.StreetAddress1)));
 			ValidateTrue(recipient.Country.IsEmpty(),
 				"This field is required.",
-				RecipientToField(nameof(Country)));
+				RecipientToField(nameof(recipient.Country)));
 			ValidateTrue(!recipient.Country.IsEmpty() && !recipient.Country.IsMatch(CountryCode),
 				"Please enter a valid country code.",
-				RecipientToField(nameof(Country)));
+				RecipientToField(nameof(recipient.Country)));
 			ValidateTrue(recipient.State.IsEmpty(),
 				"This field is required.",
-				RecipientToField(nameof(State)));
+				RecipientToField(nameof(recipient.State)));
 			// The strict state-code check applies only when the recipient country is US. For other
 			// countries the state only has to be non-empty.
 			ValidateTrue(!recipient.Country.IsEmpty() && recipient.Country.IsEqual("US")
 				 && !recipient.State.IsEmpty() && !recipient.State.IsMatch(USStateTwoLetterCode),
 				"Please enter a valid state code.",
-				RecipientToField(nameof(State)));
+				RecipientToField(nameof(recipient.State)));
 			ValidateTrue(recipient.City.IsEmpty(),
 				"This field is required.",
-				RecipientToField(nameof(City)));
+				RecipientToField(nameof(recipient.City)));
 			ValidateTrue(recipient.PostalCode.IsEmpty(),
 				"This field is required.",
-				RecipientToField(nameof(PostalCode)));
+				RecipientToField(nameof(recipient.PostalCode)));
 			// ZIP format is enforced only for US recipients. A foreign postal code passes if it is
 			// non-empty.
 			ValidateTrue(!recipient.Country.IsEmpty() && recipient.Country.IsEqual("US")
 				&& !recipient.PostalCode.IsEmpty() && !recipient.PostalCode.IsMatch(USZipCode),
 				"Please enter a valid ZIP code.",
-				RecipientToField(nameof(PostalCode)));
+				RecipientToField(nameof(recipient.PostalCode)));
 			ValidateTrue(!recipient.PhoneNumber.IsEmpty() && !recipient.PhoneNumber.IsMatch(USPhoneNumber),
 				"Please enter a valid phone number.",
-				RecipientToField(nameof(PhoneNumber)));
+				RecipientToField(nameof(recipient.PhoneNumber)));
 			ValidateTrue(!recipient.Email.IsEmpty() && !recipient.Email.IsMatch(EmailAddress),
 				"Please enter a valid email.",
-				RecipientToField(nameof(Email)));
+				RecipientToField(nameof(recipient.Email)));
 		}
 
 		/// <summary>

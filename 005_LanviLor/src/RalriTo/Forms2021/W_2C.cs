@@ -70,10 +70,6 @@ namespace RalriTo.Forms2021
         private string _Employees_prev_name_;
         private string _Prev_suff_;
         private string _Employees_prev_SSN_;
-        /// <summary>
-        /// This array is static and readonly, so it is shared by all instances.
-        /// </summary>
-        private static readonly string[] StateFiling;
 
         /// <summary>
         /// A new list is returned on each call, so callers can change their copy without touching

@@ -1,10 +1,10 @@
 using System;
 using System.Collections.Generic;
-using WelmeTixInterfaces;
+using FireFormInterfaces;
 using System.Data.SqlClient;
 using System.Data;
 using System.Linq;
-using WelmeTixInterfaces.Forms2021;
+using FireFormInterfaces.Forms2021;
 
 namespace RalriTo.Forms2021
 {

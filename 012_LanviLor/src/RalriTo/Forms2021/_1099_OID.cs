@@ -2,10 +2,10 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.Linq;
-using WelmeTixInterfaces;
-using WelmeTixInterfaces.Forms2021;
+using FireFormInterfaces;
+using FireFormInterfaces.Forms2021;
 using LanviLor;
-using WelmeTixValidations;
+using FireFormValidations;
 
 namespace RalriTo.Forms2021
 {
@@ -317,16 +317,16 @@ namespace RalriTo.Forms2021
             // Without clearing, a second call would report the errors from the first call again
             // next to the new ones.
             _formErrors.Clear();
-            // Payer checks run only when this instance also implements IWelmeTixPayer; otherwise
+            // Payer checks run only when this instance also implements IFireFormPayer; otherwise
             // the payer section adds no errors.
-            IWelmeTixPayer? payer = this as IWelmeTixPayer;
+            IFireFormPayer? payer = this as IFireFormPayer;
             if (payer != null)
             {
                 PayerValidation(payer);
             }
 
-            // Recipient checks are likewise skipped unless IWelmeTixRecipient is implemented.
-            IWelmeTixRecipient? recipient = this as IWelmeTixRecipient;
+            // Recipient checks are likewise skipped unless IFireFormRecipient is implemented.
+            IFireFormRecipient? recipient = this as IFireFormRecipient;
             if (recipient != null)
             {
                 RecipientValidation(recipient);
@@ -420,7 +420,7 @@ namespace RalriTo.Forms2021
         /// Each format check is guarded by !IsEmpty. An empty field therefore reports only "This
         /// field is required." and never a format error as well.
         /// </summary>
-        private void PayerValidation(IWelmeTixPayer payer)
+        private void PayerValidation(IFireFormPayer payer)
         {
             ValidateTrue(payer.TinNumber.IsEmpty(), "This field is required.", new string[]{PayerToField("TinNumber") });
             ValidateTrue(payer.Name.IsEmpty(), "This field is required.", new string[]{PayerToField("Name") });
@@ -449,7 +449,7 @@ namespace RalriTo.Forms2021
         /// <summary>
         /// Validate the recipient portion of the form.
         /// </summary>
-        private void RecipientValidation(IWelmeTixRecipient recipient)
+        private void RecipientValidation(IFireFormRecipient recipient)
         {
             // WelmeTix1095B's recipient's SSN number is not required
             if (!(this is I_1095_B))

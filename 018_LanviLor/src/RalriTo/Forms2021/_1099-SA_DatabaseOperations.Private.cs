@@ -1,7 +1,7 @@
 using System;
 using System.Data.SqlClient;
-using WelmeTixInterfaces;
-using WelmeTixInterfaces.Forms2021;
+using FireFormInterfaces;
+using FireFormInterfaces.Forms2021;
 
 namespace RalriTo.Forms2021
 {

@@ -1,8 +1,8 @@
 using System.Collections.Generic;
 using System.Data.SqlClient;
 using System.Data;
-using WelmeTixInterfaces;
-using WelmeTixInterfaces.Forms2021;
+using FireFormInterfaces;
+using FireFormInterfaces.Forms2021;
 
 namespace RalriTo.Forms2021
 {

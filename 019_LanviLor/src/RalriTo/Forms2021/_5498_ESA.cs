@@ -1,7 +1,7 @@
-using WelmeTixInterfaces;
-using WelmeTixInterfaces.Forms2021;
+using FireFormInterfaces;
+using FireFormInterfaces.Forms2021;
 using LanviLor;
-using WelmeTixValidations;
+using FireFormValidations;
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -9,11 +9,11 @@ using System.Linq;
 
 namespace RalriTo.Forms2021
 {
-    [WelmeTixInterfaces.FormYearAttribute(2021)]
-	[WelmeTixInterfaces.FormTypeAttribute("5498-ESA")]
-	[WelmeTixInterfaces.DataObject()]
-	[WelmeTixInterfaces.DataOperationClass(typeof(_5498_ESA_DatabaseOperations))]
-	public class _5498_ESA : WelmeTixInterfaces.Forms2021.I_5498_ESA, IId, IFormValidation
+    [FireFormInterfaces.FormYearAttribute(2021)]
+	[FireFormInterfaces.FormTypeAttribute("5498-ESA")]
+	[FireFormInterfaces.DataObject()]
+	[FireFormInterfaces.DataOperationClass(typeof(_5498_ESA_DatabaseOperations))]
+	public class _5498_ESA : FireFormInterfaces.Forms2021.I_5498_ESA, IId, IFormValidation
 	{
 		private string _Account_number_;
 		private string _TRUSTEES_TIN_;
@@ -261,14 +261,14 @@ namespace RalriTo.Forms2021
 			// The payer and recipient checks run only when this type also implements the matching
 			// interface; otherwise those rules are skipped and only FormValidation runs, which
 			// adds nothing.
-			if (this is IWelmeTixPayer)
+			if (this is IFireFormPayer)
 			{
-				PayerValidation(this as IWelmeTixPayer);
+				PayerValidation(this as IFireFormPayer);
 			}
 
-			if (this is IWelmeTixRecipient)
+			if (this is IFireFormRecipient)
 			{
-				RecipientValidation(this as IWelmeTixRecipient);
+				RecipientValidation(this as IFireFormRecipient);
 			}
 
 			FormValidation();
@@ -350,7 +350,7 @@ namespace RalriTo.Forms2021
 		/// values, so an empty field gets only the "required" message and not a format message as
 		/// well.
 		/// </summary>
-		void PayerValidation(IWelmeTixPayer payer)
+		void PayerValidation(IFireFormPayer payer)
 		{
 			ValidateTrue(payer.TinNumber.IsEmpty(), "This field is required.", PayerToField("TinNumber"));
 			ValidateTrue(payer.Name.IsEmpty(), "This field is required.", PayerToField("Name"));
@@ -373,7 +373,7 @@ namespace RalriTo.Forms2021
 			ValidateTrue(!payer.Email.IsEmpty() && !payer.Email.IsMatch(@"^.+@[a-zA-Z0-9-]+\.[a-zA-Z0-9-.]+$"), "Please enter a valid email.", PayerToField("Email"));
 		}
 
-		void RecipientValidation(IWelmeTixRecipient recipient)
+		void RecipientValidation(IFireFormRecipient recipient)
 		{
 			// The TIN is required for every recipient except when this object is also an I_1095_B.
 			if (!(this is I_1095_B))

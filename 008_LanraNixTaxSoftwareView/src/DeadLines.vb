@@ -1,0 +1,4 @@
+' Owned by helper h7 (issue 12); being written.
+Public Class DeadLines
+    Inherits System.Windows.Forms.Form
+End Class

@@ -1,0 +1,9 @@
+namespace FireFormInterfaces.Forms2021
+{
+    /// <summary>
+    /// A Form 1099-PATR record. Its members come with the form's data class.
+    /// </summary>
+    public interface I_1099_PATR
+    {
+    }
+}

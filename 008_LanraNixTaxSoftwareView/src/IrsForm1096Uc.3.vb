@@ -141,7 +141,7 @@ Partial Public Class IrsForm1096Uc
         txtTotalAmout.ReadOnly = True
         txtFederal.ReadOnly = True
     End Sub
-    Private Sub lblInstruction_Click(sender As Object, e As EventArgs)
+    Private Sub lblInstruction_Click(sender As Object, e As EventArgs) Handles lblInstruction.Click
         ' The path is built from the application folder and opened with the program associated
         ' with the file.
         Process.Start(My.Application.Info.DirectoryPath & "\" & Vm.StrFolder & "\" & Vm.F1096Instruction)
@@ -233,7 +233,7 @@ Partial Public Class IrsForm1096Uc
             sender.CheckState = False
         End If
     End Sub
-    Private Sub IrsFormData_CheckedChanged(sender As Object, e As EventArgs) Handles IrsFormData5498Esa.CheckedChanged, IrsFormData5498QA.CheckedChanged, IrsFormData1099Q.CheckedChanged, IrsFormData1099Sa.CheckedChanged, IrsFormData1099R.CheckedChanged, IrsFormData1099S.CheckedChanged, IrsFormData1099QA.CheckedChanged, IrsFormData1099SB.CheckedChanged, IrsFormData3921.CheckedChanged, IrsFormData1099Patr.CheckedChanged, IrsFormData1099Oid.CheckedChanged, IrsFormData1099Nec.CheckedChanged
+    Private Sub IrsFormData_CheckedChanged(sender As Object, e As EventArgs) Handles IrsFormData5498Esa.CheckedChanged, IrsFormData5498QA.CheckedChanged, IrsFormData1099Q.CheckedChanged, IrsFormData1099Sa.CheckedChanged, IrsFormData1099R.CheckedChanged, IrsFormData1099S.CheckedChanged, IrsFormData1099QA.CheckedChanged, IrsFormData1099SB.CheckedChanged, IrsFormData3921.CheckedChanged, IrsFormData1099Patr.CheckedChanged, IrsFormData1099Oid.CheckedChanged, IrsFormData1099Nec.CheckedChanged, IrsFormDataW2g.CheckedChanged, IrsFormData1097BTC.CheckedChanged, IrsFormData1098.CheckedChanged, IrsFormData1098C.CheckedChanged, IrsFormData1098E.CheckedChanged, IrsFormData1098F.CheckedChanged, IrsFormData1098Q.CheckedChanged, IrsFormData1098t.CheckedChanged, IrsFormData1099A.CheckedChanged, IrsFormData1099b.CheckedChanged, IrsFormData1099c.CheckedChanged, IrsFormData1099Cap.CheckedChanged, IrsFormData1099Div.CheckedChanged, IrsFormData1099G.CheckedChanged, IrsFormData1099Int.CheckedChanged, IrsFormData1099K.CheckedChanged, IrsFormData1099LS.CheckedChanged, IrsFormData1099Ltc.CheckedChanged, IrsFormData1099Misc.CheckedChanged, IrsFormData3922.CheckedChanged, IrsFormData5498.CheckedChanged, IrsFormData5498Sa.CheckedChanged
         ' 1 is Checked. An Indeterminate value of 2 matches neither branch and changes nothing.
         If sender.CheckState = 1 Then
             GetFormType = sender.Name()
@@ -252,37 +252,37 @@ Partial Public Class IrsForm1096Uc
                 TryCast(ParentForm, DataList).cbGetEfile.Text = "All"
             End If
             ' This runs after a possible rejection, so a cleared GetFormType leads to an empty
-            ' GetFormName. The keys are control names as written.
+            ' GetFormName. The keys are the control names exactly as declared.
             Select Case GetFormType
                 Case "IrsFormData1098"
                     GetFormName = "1098"
                 Case "IrsFormData1098E"
                     GetFormName = "1098-E"
-                Case "IrsFormData1098T"
+                Case "IrsFormData1098t"
                     GetFormName = "1098-T"
                 Case "IrsFormData1099A"
                     GetFormName = "1099-A"
-                Case "IrsFormData1099B"
+                Case "IrsFormData1099b"
                     GetFormName = "1099-B"
-                Case "IrsFormData1099C"
+                Case "IrsFormData1099c"
                     GetFormName = "1099-C"
-                Case "IrsFormData1099CAP"
+                Case "IrsFormData1099Cap"
                     GetFormName = "1099-CAP"
-                Case "IrsFormData1099DIV"
+                Case "IrsFormData1099Div"
                     GetFormName = "1099-DIV"
                 Case "IrsFormData1099G"
                     GetFormName = "1099-G"
-                Case "IrsFormData1099INT"
+                Case "IrsFormData1099Int"
                     GetFormName = "1099-INT"
-                Case "IrsFormData1099LTC"
+                Case "IrsFormData1099Ltc"
                     GetFormName = "1099-LTC"
                 Case "IrsFormData1099Misc"
                     GetFormName = "1099-MISC"
                 Case "IrsFormData1099Nec"
                     GetFormName = "1099-NEC"
-                Case "IrsFormData1099OID"
+                Case "IrsFormData1099Oid"
                     GetFormName = "1099-OID"
-                Case "IrsFormData1099PATR"
+                Case "IrsFormData1099Patr"
                     GetFormName = "1099-PATR"
                 Case "IrsFormData1099Q"
                     GetFormName = "1099-Q"
@@ -290,7 +290,7 @@ Partial Public Class IrsForm1096Uc
                     GetFormName = "1099-R"
                 Case "IrsFormData1099S"
                     GetFormName = "1099-S"
-                Case "IrsFormData1099SA"
+                Case "IrsFormData1099Sa"
                     GetFormName = "1099-SA"
                 Case "IrsFormData3921"
                     GetFormName = "3921"
@@ -298,11 +298,11 @@ Partial Public Class IrsForm1096Uc
                     GetFormName = "3922"
                 Case "IrsFormData5498"
                     GetFormName = "5498"
-                Case "IrsFormData5498ESA"
+                Case "IrsFormData5498Esa"
                     GetFormName = "5498-ESA"
-                Case "IrsFormData5498SA"
+                Case "IrsFormData5498Sa"
                     GetFormName = "5498-SA"
-                Case "IrsFormDataW2G"
+                Case "IrsFormDataW2g"
                     GetFormName = "W-2G"
 
                 Case Else

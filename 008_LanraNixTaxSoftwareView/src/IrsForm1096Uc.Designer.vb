@@ -1,4 +1,3 @@
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class IrsForm1096Uc
 
     'UserControl overrides dispose to clean up the component list.

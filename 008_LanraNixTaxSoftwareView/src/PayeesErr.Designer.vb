@@ -30,7 +30,7 @@ Partial Class PayeesErr
         Me.dgvErrors.AllowUserToDeleteRows = False
         Me.dgvErrors.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.dgvErrors.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.DisplayedCells
+        Me.dgvErrors.AutoSizeColumnsMode = System.Windows.Forms.DataGridViewAutoSizeColumnsMode.AllCells
         Me.dgvErrors.Location = New System.Drawing.Point(12, 12)
         Me.dgvErrors.Name = "dgvErrors"
         Me.dgvErrors.ReadOnly = True

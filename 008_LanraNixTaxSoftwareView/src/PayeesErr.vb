@@ -16,6 +16,7 @@ Public Class PayeesErr
     Private Sub LoadErrors()
         Dim errors = ImportErrorVm.LoadAll()
         dgvErrors.DataSource = errors
+        dgvErrors.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
         lblCount.Text = If(errors.Rows.Count = 0, "The last import rejected no rows.", errors.Rows.Count & " row(s) rejected by the last import.")
         btnClear.Enabled = errors.Rows.Count > 0
     End Sub

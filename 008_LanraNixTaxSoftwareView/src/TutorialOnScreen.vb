@@ -20,7 +20,7 @@ Public Class TutorialOnScreen
             "1. Enter your payers and their recipients." & vbCrLf & "2. Or import them from last year or from Excel." & vbCrLf &
             "3. Fill the tax forms." & vbCrLf & "4. Print them, or e-file them." & vbCrLf & vbCrLf &
             "Each window opens these instructions at its own step."},
-        {"Payers & Recipients", "Payers & Recipients > Manage Payers & Recipients: add each payer (name, TIN, address," & vbCrLf &
+        {"Payers && Recipients", "Payers & Recipients > Manage Payers & Recipients: add each payer (name, TIN, address," & vbCrLf &
             "contact) and, for each payer, the recipients of its forms. A payer is needed before any form."},
         {"Import", "Utilities > Import Prior Year Payer & Recipient Data copies last year's payers and recipients." & vbCrLf &
             "Utilities > Import Current Year Tax Forms reads them from an Excel file;" & vbCrLf &
@@ -33,8 +33,8 @@ Public Class TutorialOnScreen
             "Check Status of E-filed Forms shows what the IRS has accepted."}}
 
     Public Sub New()
-        tabTutorial = NewTabs("Payers & Recipients", "Import", "Tax Forms")
-        TabACAguide = NewTabs("Companies & Employees", "Import", "ACA Forms")
+        tabTutorial = NewTabs("Payers && Recipients", "Tax Forms", False)
+        TabACAguide = NewTabs("Companies && Employees", "ACA Forms", True)
         Dim isAca As Boolean = BaseVm.SoftwareTitle.Contains("ACA")
         tabTutorial.Visible = Not isAca
         TabACAguide.Visible = isAca
@@ -51,15 +51,20 @@ Public Class TutorialOnScreen
         chkShow.Checked = _vm.CheckTutorial()
     End Sub
 
-    Private Shared Function NewTabs(payersTab As String, importTab As String, formsTab As String) As TabControl
+    ''' <summary>The ACA guide says companies and employees where the other says payers and recipients.</summary>
+    Private Shared Function NewTabs(payersTab As String, formsTab As String, isAca As Boolean) As TabControl
         Dim tabs As New TabControl With {.Location = New Point(8, 8), .Size = New Size(528, 200)}
         For i As Integer = 0 To TaxFormSteps.GetLength(0) - 1
             Dim title As String = TaxFormSteps(i, 0)
             If i = 1 Then title = payersTab
-            If i = 2 Then title = importTab
             If i = 3 Then title = formsTab
             Dim page As New TabPage(title)
-            page.Controls.Add(New Label With {.Text = TaxFormSteps(i, 1), .Dock = DockStyle.Fill, .Padding = New Padding(8)})
+            Dim text As String = TaxFormSteps(i, 1)
+            If isAca Then
+                text = text.Replace("Payers & Recipients", "Companies & Employees").Replace("payers", "companies").
+                    Replace("payer", "company").Replace("recipients", "employees").Replace("recipient", "employee")
+            End If
+            page.Controls.Add(New Label With {.Text = text, .Dock = DockStyle.Fill, .Padding = New Padding(8)})
             tabs.TabPages.Add(page)
         Next
         Return tabs

@@ -35,59 +35,59 @@ namespace FireFormCode
 
         public void PrintPdf()
         {
-            var pages = new List<Bitmap>();
-            try
+            var pages = new List<KeyValuePair<string, int>>();
+            foreach (string file in files)
             {
-                foreach (string file in files)
-                    pages.AddRange(RenderPages(file));
-                if (pages.Count == 0)
-                    return;
-                int next = 0;
-                using (var document = new PrintDocument())
+                using (IDocReader reader = Open(file))
                 {
-                    document.DocumentName = Path.GetFileName(files[0]);
-                    document.PrintPage += (sender, e) =>
+                    for (int i = 0; i < reader.GetPageCount(); i++)
+                        pages.Add(new KeyValuePair<string, int>(file, i));
+                }
+            }
+            if (pages.Count == 0)
+                return;
+            int next = 0;
+            using (var document = new PrintDocument())
+            {
+                document.DocumentName = Path.GetFileName(files[0]);
+                document.PrintPage += (sender, e) =>
+                {
+                    using (Bitmap page = RenderPage(pages[next].Key, pages[next].Value))
                     {
-                        Bitmap page = pages[next++];
                         // Page size in hundredths of an inch, the unit of the printer's graphics.
                         float width = page.Width * 100f / Dpi + sizeOffset.Width;
                         float height = page.Height * 100f / Dpi + sizeOffset.Height;
                         e.Graphics.DrawImage(page, offset.X, offset.Y, width, height);
-                        e.HasMorePages = next < pages.Count;
-                    };
-                    document.Print();
-                }
-            }
-            finally
-            {
-                foreach (Bitmap page in pages)
-                    page.Dispose();
+                    }
+                    next++;
+                    e.HasMorePages = next < pages.Count;
+                };
+                document.Print();
             }
         }
 
-        /// <summary>The pages of one PDF file as images at Dpi, on white.</summary>
-        public static List<Bitmap> RenderPages(string file)
+        /// <summary>One page (from 0) of a PDF file as an image at Dpi, on white.</summary>
+        public static Bitmap RenderPage(string file, int index)
         {
-            var result = new List<Bitmap>();
-            double scale = Dpi / 72.0;
-            using (IDocReader reader = DocLib.Instance.GetDocReader(File.ReadAllBytes(file), new PageDimensions(scale)))
+            using (IDocReader reader = Open(file))
+            using (IPageReader pageReader = reader.GetPageReader(index))
             {
-                for (int i = 0; i < reader.GetPageCount(); i++)
+                int w = pageReader.GetPageWidth(), h = pageReader.GetPageHeight();
+                byte[] bgra = pageReader.GetImage(RenderFlags.RenderAnnotations);
+                using (var bitmap = new Bitmap(w, h, PixelFormat.Format32bppArgb))
                 {
-                    using (IPageReader pageReader = reader.GetPageReader(i))
-                    {
-                        int w = pageReader.GetPageWidth(), h = pageReader.GetPageHeight();
-                        byte[] bgra = pageReader.GetImage(RenderFlags.RenderAnnotations);
-                        var bitmap = new Bitmap(w, h, PixelFormat.Format32bppArgb);
-                        BitmapData data = bitmap.LockBits(new Rectangle(0, 0, w, h), ImageLockMode.WriteOnly, PixelFormat.Format32bppArgb);
-                        for (int y = 0; y < h; y++)
-                            Marshal.Copy(bgra, y * w * 4, data.Scan0 + y * data.Stride, w * 4);
-                        bitmap.UnlockBits(data);
-                        result.Add(OnWhite(bitmap));
-                    }
+                    BitmapData data = bitmap.LockBits(new Rectangle(0, 0, w, h), ImageLockMode.WriteOnly, PixelFormat.Format32bppArgb);
+                    for (int y = 0; y < h; y++)
+                        Marshal.Copy(bgra, y * w * 4, data.Scan0 + y * data.Stride, w * 4);
+                    bitmap.UnlockBits(data);
+                    return OnWhite(bitmap);
                 }
             }
-            return result;
+        }
+
+        private static IDocReader Open(string file)
+        {
+            return DocLib.Instance.GetDocReader(File.ReadAllBytes(file), new PageDimensions(Dpi / 72.0));
         }
 
         // PDFium leaves the paper transparent; printers want it white.
@@ -99,7 +99,6 @@ namespace FireFormCode
                 g.Clear(Color.White);
                 g.DrawImage(transparent, 0, 0, transparent.Width, transparent.Height);
             }
-            transparent.Dispose();
             return page;
         }
     }

@@ -15,7 +15,7 @@ namespace SqlServerStandIn
     internal sealed class TableValue
     {
         public string Schema, TypeName;
-        public int ColumnCount;
+        public int ColumnCount;   // -1 when the client sent the parameter as null (no rows)
         public List<object[]> Rows = new List<object[]>();
     }
 
@@ -257,7 +257,7 @@ namespace SqlServerStandIn
             var typeKey = value.Schema + "." + value.TypeName;
             if (!_objects.TryGetValue(value.Schema + ".TT_" + value.TypeName, out var columns))
                 throw new SqlError(2715, 16, $"Column, parameter, or variable {parameterName}: Cannot find data type {typeKey}.");
-            if (value.ColumnCount != columns.Count)
+            if (value.ColumnCount >= 0 && value.ColumnCount != columns.Count)
                 throw new SqlError(8047, 16, $"The incoming tabular data stream (TDS) remote procedure call (RPC) protocol stream is incorrect. Table-valued parameter {parameterName} has {value.ColumnCount} columns, its type {typeKey} has {columns.Count}.");
             var table = Quote("tvp_" + parameterName.TrimStart('@'));
             Run(c, "DROP TABLE IF EXISTS temp." + table);

@@ -151,9 +151,9 @@ namespace SqlServerStandIn
                     values.Add((name, ReadParameterValue(r)));
                 }
             }
-            catch (NotSupportedException e)
+            catch (Exception e)
             {
-                SendError(response, new SqlError(8016, 16, e.Message), true);
+                SendError(response, new SqlError(8016, 16, "The stand-in could not read the request: " + e.Message), true);
                 return;
             }
             if (!procedure.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) || values.Count < 1)
@@ -192,7 +192,7 @@ namespace SqlServerStandIn
                 r.Bytes(n * (token == 0x10 ? 3 : 2));
             }
             r.Byte();
-            value.ColumnCount = columns.Count;
+            value.ColumnCount = count == 0xFFFF ? -1 : columns.Count;   // -1: sent as null, an empty table
             while (r.Byte() == 0x01)
             {
                 var row = new object[columns.Count];

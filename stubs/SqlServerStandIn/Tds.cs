@@ -62,7 +62,6 @@ namespace SqlServerStandIn
 
         public void Write(byte type, byte[] payload)
         {
-            if (Environment.GetEnvironmentVariable("H3TRACE") != null) Console.Error.WriteLine("OUT " + BitConverter.ToString(payload));
             int offset = 0;
             byte packetId = 1;
             do
@@ -337,8 +336,10 @@ namespace SqlServerStandIn
             UShort(columns.Count);
             foreach (var c in columns)
             {
+                // Every column is flagged nullable: SqlClient under Mono reads a not-nullable INTN
+                // column as if it had no length byte.
                 Int(0);
-                UShort(c.Nullable ? 0x0009 : 0x0008);
+                UShort(0x0009);
                 switch (c.TypeName)
                 {
                     case "bigint": Byte(0x26); Byte(8); break;

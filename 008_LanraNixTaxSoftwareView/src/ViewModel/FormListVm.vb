@@ -1,5 +1,4 @@
 Imports System.Configuration
-Imports System.Data.SqlClient
 Imports System.Data.SQLite
 Imports System.Reflection
 Imports System.Text.RegularExpressions
@@ -13,7 +12,7 @@ Namespace Global.LanraNix.TaxSoftware.ViewModel
     ''' by [DataOperationClass], and in the program's SQLite database which record Id belongs to which
     ''' payer and recipient (table FormRecord).
     ''' </summary>
-    Public Class FormListVm
+    Partial Public Class FormListVm
         Inherits BaseIrsFormVm
 
         ''' <summary>The assembly of the form data classes, loaded as the program's host loads it.</summary>
@@ -163,11 +162,13 @@ Namespace Global.LanraNix.TaxSoftware.ViewModel
 #End Region
 
 #Region "SQL Server"
-        Private Function Operations(connection As SqlConnection) As IDatabaseOperations
+        ''' <summary>The form type's database operations class, on the connection (which it opens).</summary>
+        Private Function Operations(connection As FireFormCode.SqlDatabaseConnection) As IDatabaseOperations
             Dim opsType = CType(AttributeValue(DataClass, "DataOperationClassAttribute"), Type)
             Dim ops = CType(Activator.CreateInstance(opsType), IDatabaseOperations)
             ops.SetEncryptionMethods(AddressOf DataEncryption.Encrypt, AddressOf DataEncryption.Decrypt)
-            ops.SetConnection(New FireFormCode.DatabaseConnection(connection))
+            connection.Connection.Open()
+            ops.SetConnection(connection)
             Return ops
         End Function
 
@@ -186,8 +187,7 @@ Namespace Global.LanraNix.TaxSoftware.ViewModel
                 forms.Add(form)
             Next
             If forms.Count = 0 Then Return forms
-            Using connection As New SqlConnection(SqlServerConnectionString)
-                connection.Open()
+            Using connection As New FireFormCode.SqlDatabaseConnection(SqlServerConnectionString)
                 ThrowOnFailure(Operations(connection).Select(forms))
             End Using
             Return forms
@@ -224,8 +224,7 @@ Namespace Global.LanraNix.TaxSoftware.ViewModel
                                           New SQLiteParameter("@recipientId", recipientId)).Rows(0)(0))
             End If
             Try
-                Using connection As New SqlConnection(SqlServerConnectionString)
-                    connection.Open()
+                Using connection As New FireFormCode.SqlDatabaseConnection(SqlServerConnectionString)
                     Dim items As New List(Of Object) From {form}
                     Dim ops = Operations(connection)
                     ThrowOnFailure(If(isNew, ops.Insert(items), ops.Update(items)))
@@ -248,17 +247,21 @@ Namespace Global.LanraNix.TaxSoftware.ViewModel
 
         ''' <summary>
         ''' The messages of a Validate() result ({ "field":"message|message", ..., "form":"..." }),
-        ''' one line a field; "form" (the summary of them all) and the section flags only when no
-        ''' field is named.
+        ''' one line a message with the boxes it names; "form" (the summary of them all) only when
+        ''' no box is named.
         ''' </summary>
         Public Shared Function ErrorMessages(errors As String) As List(Of String)
-            Dim lines As New List(Of String)
+            ' Each message once, with the boxes it concerns.
+            Dim byMessage As New Dictionary(Of String, List(Of String))
             For Each m As Match In Regex.Matches(If(errors, ""), """([^""]*)"":""([^""]*)""")
                 Dim field = m.Groups(1).Value
                 If field = "form" OrElse field = "isPayerValid" OrElse field = "isRecipientValid" Then Continue For
-                Dim text = m.Groups(2).Value.Replace("|", " ")
-                lines.Add(If(field = "", text, field & ": " & text))
+                For Each message In m.Groups(2).Value.Split("|"c)
+                    If Not byMessage.ContainsKey(message) Then byMessage.Add(message, New List(Of String))
+                    If field <> "" Then byMessage(message).Add(field)
+                Next
             Next
+            Dim lines = byMessage.Select(Function(kv) If(kv.Value.Count = 0, kv.Key, kv.Key & " (" & String.Join(", ", kv.Value) & ")")).ToList()
             If lines.Count = 0 Then
                 Dim summary = Regex.Match(If(errors, ""), """form"":""([^""]*)""")
                 If summary.Success Then lines.AddRange(summary.Groups(1).Value.Split("|"c))

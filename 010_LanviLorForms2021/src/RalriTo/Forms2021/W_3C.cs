@@ -240,9 +240,9 @@ namespace RalriTo.Forms2021
         private void FormValidation()
         {
             ValidateTrue(Kind_of_Payer_.IsEmpty(), "This field is required.", nameof(Kind_of_Payer_));
-            ValidateTrue(!Kind_of_Payer_.IsEmpty() && !Kind_of_Payer_.IsSupportedPayerKind(), "Please enter a valid Kind of Payer. Enter only the single character code: A = 943 (Agricultural); H = Household Payer's; M = Military; Q = Medicare Government Emp.; X = Railroad (CT-1); F = 944 (Annual); or R = 941 (Regular).", nameof(Kind_of_Payer_));
+            ValidateTrue(!Kind_of_Payer_.IsSupportedPayerKind(), "Please enter a valid Kind of Payer. Enter only the single character code: A = 943 (Agricultural); H = Household Payer's; M = Military; Q = Medicare Government Emp.; X = Railroad (CT-1); F = 944 (Annual); or R = 941 (Regular).", nameof(Kind_of_Payer_));
             ValidateTrue(Kind_of_Employer_.IsEmpty(), "This field is required.", nameof(Kind_of_Employer_));
-            ValidateTrue(!Kind_of_Employer_.IsEmpty() && !Kind_of_Employer_.IsSupportedEmployerKind(), "Please enter a valid Kind of Employer. Enter only the single character code: F = Federal govt.; S = State/local non-501c; T = 501c non-govt; Y = State/local 501c; or N = None Apply.", nameof(Kind_of_Employer_));
+            ValidateTrue(!Kind_of_Employer_.IsSupportedEmployerKind(), "Please enter a valid Kind of Employer. Enter only the single character code: F = Federal govt.; S = State/local non-501c; T = 501c non-govt; Y = State/local 501c; or N = None Apply.", nameof(Kind_of_Employer_));
         }
 
         private void ValidateTrue(bool trueExpression, string message, params string[] fields)

@@ -21,8 +21,9 @@ Public Class BackupRestore
         Dim host As MdiHost = Application.OpenForms.OfType(Of MdiHost)().FirstOrDefault()
         _onExit = host IsNot Nothing AndAlso host.CurrMdiHostVm.BExit
         lblInfo = New Label With {
-            .Text = "Back up your data to a file of your choice, or restore it from a backup." & vbCrLf &
-                    "Restoring replaces all data now in the program with the backup's." & vbCrLf & vbCrLf &
+            .Text = If(_onExit, "Back up your data to a file of your choice.",
+                       "Back up your data to a file of your choice, or restore it from a backup." & vbCrLf &
+                       "Restoring replaces all data now in the program with the backup's.") & vbCrLf & vbCrLf &
                     "Your data: " & BaseVm.DatabaseFile,
             .Location = New Point(16, 12), .Size = New Size(420, 90)}
         cmdBackup = New Button With {.Text = "Back Up...", .Location = New Point(16, 112), .Size = New Size(100, 28)}

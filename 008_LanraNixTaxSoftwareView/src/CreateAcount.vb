@@ -21,12 +21,13 @@ Public Class CreateAcount
 
     Public Sub New(vm As MdiHostVm)
         _vm = vm
-        Dim table As New TableLayoutPanel With {.Location = New Point(12, 40), .Size = New Size(400, 380), .ColumnCount = 2}
+        Dim table As New TableLayoutPanel With {.Location = New Point(12, 40), .Size = New Size(400, 338), .ColumnCount = 2}
         table.ColumnStyles.Add(New ColumnStyle(SizeType.Absolute, 130))
         table.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100))
         For Each caption In {"First name", "Last name", "Company", "Address", "Address 2", "City", "State", "ZIP code", "Phone", "E-mail",
                              "User ID", "Password", "Confirm password"}
             Dim box As New TextBox With {.Dock = DockStyle.Fill}
+            table.RowStyles.Add(New RowStyle(SizeType.Absolute, 26))
             If caption.StartsWith("Password") OrElse caption.StartsWith("Confirm") Then box.UseSystemPasswordChar = True
             table.Controls.Add(New Label With {.Text = caption, .AutoSize = True, .Anchor = AnchorStyles.Left})
             table.Controls.Add(box)
@@ -44,12 +45,12 @@ Public Class CreateAcount
         txtUserId.Text = details.UserId
 
         chkExisting = New CheckBox With {.Text = "I have an e-file account: sign in with it", .Location = New Point(12, 10), .Size = New Size(400, 24)}
-        btnCreate = New Button With {.Text = "Create Account", .Location = New Point(200, 430), .Size = New Size(110, 28)}
-        btnCancel = New Button With {.Text = "Cancel", .Location = New Point(320, 430), .Size = New Size(90, 28), .DialogResult = DialogResult.Cancel}
+        btnCreate = New Button With {.Text = "Create Account", .Location = New Point(200, 390), .Size = New Size(110, 28)}
+        btnCancel = New Button With {.Text = "Cancel", .Location = New Point(320, 390), .Size = New Size(90, 28), .DialogResult = DialogResult.Cancel}
         Controls.AddRange(New Control() {chkExisting, table, btnCreate, btnCancel})
         AcceptButton = btnCreate
         CancelButton = btnCancel
-        ClientSize = New Size(424, 470)
+        ClientSize = New Size(424, 430)
         FormBorderStyle = FormBorderStyle.FixedDialog
         MaximizeBox = False
         MinimizeBox = False

@@ -22,11 +22,11 @@ Public Class DeadLines
         lblNote = New Label With {
             .Text = "Deadlines for tax year " & BaseVm.SoftwareTaxYear & " returns. A date that falls on a weekend or legal holiday moves to the next business day." & vbCrLf &
                     "Dates marked * or ** have exceptions: see the form's instructions.",
-            .Location = New Point(12, 380), .Size = New Size(560, 36)}
-        cmdClose = New Button With {.Text = "Close", .Location = New Point(472, 424), .Size = New Size(100, 28), .DialogResult = DialogResult.Cancel}
+            .Location = New Point(12, 380), .Size = New Size(560, 50)}
+        cmdClose = New Button With {.Text = "Close", .Location = New Point(472, 436), .Size = New Size(100, 28), .DialogResult = DialogResult.Cancel}
         Controls.AddRange(New Control() {dgvDeadlines, lblNote, cmdClose})
         CancelButton = cmdClose
-        ClientSize = New Size(584, 464)
+        ClientSize = New Size(584, 476)
         FormBorderStyle = FormBorderStyle.FixedDialog
         MaximizeBox = False
         MinimizeBox = False

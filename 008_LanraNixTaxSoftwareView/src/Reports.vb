@@ -138,13 +138,13 @@ Public Class Reports
             Return
         End Try
         Cursor = Cursors.Default
+        Dim sortedBy = If(_vm.IsPayerList(report), "by " & cboSort.Text, Nothing)
+        Dim title = String.Join(" - ", {report, payer?.EntityName1, recipient?.EntityName1, formType, sortedBy}.Where(Function(s) Not String.IsNullOrEmpty(s)))
         If rows.Rows.Count = 0 Then
-            MsgBox(_vm.NoDataMessage(report), MsgBoxStyle.Information, Text)
+            MsgBox(_vm.NoDataMessage(title), MsgBoxStyle.Information, Text)
             Return
         End If
-        Dim title = String.Join(" - ", {report, payer?.EntityName1, recipient?.EntityName1, formType}.Where(Function(s) Not String.IsNullOrEmpty(s)))
-        Using viewer As New Form With {.Text = title, .Size = New Size(960, 520), .StartPosition = FormStartPosition.CenterScreen, .ShowInTaskbar = False, .KeyPreview = True}
-            AddHandler viewer.KeyDown, Sub(s, k) If k.KeyCode = Keys.Escape Then viewer.Close()
+        Using viewer As New Form With {.Text = title, .Size = New Size(960, 520), .StartPosition = FormStartPosition.CenterScreen, .ShowInTaskbar = False}
             Dim rv As New ReportViewer With {.Dock = DockStyle.Fill}
             rv.LocalReport.DisplayName = title
             rv.LocalReport.DataSources.Add(New ReportDataSource(rows.TableName, rows))

@@ -110,7 +110,7 @@ Partial Class TaxPrint
         Me.gbxForms.Name = "gbxForms"
         Me.gbxForms.Size = New System.Drawing.Size(380, 330)
         Me.gbxForms.TabIndex = 3
-        Me.gbxForms.Text = "Recipients' stored forms"
+        Me.gbxForms.Text = "Recipients' stored forms (those ready to file are ticked)"
         '
         'clbForms
         '

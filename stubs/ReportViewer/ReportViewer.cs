@@ -3,6 +3,7 @@
 // the rows of the report's data source, which the program computes, as a table under the report's
 // name, and prints them (PrintDocument) page by page.
 using System;
+using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Data;
 using System.Drawing;
@@ -43,7 +44,7 @@ namespace Microsoft.Reporting.WinForms
         private readonly DataGridView _grid = new DataGridView
         {
             Dock = DockStyle.Fill, ReadOnly = true, AllowUserToAddRows = false, AllowUserToDeleteRows = false,
-            RowHeadersVisible = false, AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells, BackgroundColor = Color.White
+            RowHeadersVisible = false, BackgroundColor = Color.White
         };
         private readonly PrintDocument _document = new PrintDocument();
         private int _printRow;
@@ -91,6 +92,8 @@ namespace Microsoft.Reporting.WinForms
                 column.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight;
                 column.HeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleRight;
             }
+            _grid.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells);
+            _grid.ClearSelection();
         }
 
         /// <summary>Asks for a printer and prints the rows.</summary>
@@ -110,12 +113,28 @@ namespace Microsoft.Reporting.WinForms
             return column.DataType == typeof(decimal) ? ((decimal)value).ToString("N2") : value.ToString();
         }
 
-        // One page: the report's name, the column headers, and as many rows as fit; the columns
-        // share the page's width in proportion to their widest text.
+        // One page, drawn on a 200 dpi image that is printed within the margins (Mono's printer
+        // Graphics places text apart from the lines and drops text laid out in a rectangle).
         private void PrintPage(object sender, PrintPageEventArgs e)
         {
-            var g = e.Graphics;
-            var bounds = e.MarginBounds;
+            var margins = e.MarginBounds;
+            using (var page = new Bitmap(margins.Width * 2, margins.Height * 2))
+            {
+                page.SetResolution(200f, 200f);
+                using (var g = Graphics.FromImage(page))
+                {
+                    g.ScaleTransform(2f, 2f);
+                    g.Clear(Color.White);
+                    e.HasMorePages = DrawPage(g, new Rectangle(0, 0, margins.Width, margins.Height));
+                }
+                e.Graphics.DrawImage(page, margins);
+            }
+        }
+
+        // The report's name, the column headers, and as many rows as fit; the columns share the
+        // page's width in proportion to their widest text. True while rows are left.
+        private bool DrawPage(Graphics g, Rectangle bounds)
+        {
             using (var font = new Font(FontFamily.GenericSansSerif, 8f))
             using (var bold = new Font(font, FontStyle.Bold))
             using (var titleFont = new Font(FontFamily.GenericSansSerif, 12f, FontStyle.Bold))
@@ -139,12 +158,12 @@ namespace Microsoft.Reporting.WinForms
                     DrawLine(g, font, columns.Select(c => CellText(c, row[c])).ToList(), columns, widths, scale, bounds.Left, y);
                     y += lineHeight;
                 }
-                e.HasMorePages = _printRow < Rows.Rows.Count;
+                return _printRow < Rows.Rows.Count;
             }
         }
 
-        private static void DrawLine(Graphics g, Font font, System.Collections.Generic.List<string> texts, System.Collections.Generic.List<DataColumn> columns,
-            System.Collections.Generic.List<float> widths, float scale, float x, float y)
+        private static void DrawLine(Graphics g, Font font, List<string> texts, List<DataColumn> columns,
+            List<float> widths, float scale, float x, float y)
         {
             for (var i = 0; i < texts.Count; i++)
             {

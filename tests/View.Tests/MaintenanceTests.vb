@@ -46,7 +46,14 @@ Public Class MaintenanceTests
 
     <Fact>
     Public Sub UpdateCheckOffersOnlyANewerVersion()
-        Dim address As String = LanraNix.TaxSoftware.View.My.MySettings.Default.UpdateServiceAddress.TrimEnd("/"c) & "/"
+        ' The update service of this test answers on a free port, named by the program's setting.
+        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim address As String = "http://127.0.0.1:" & CType(probe.LocalEndpoint, IPEndPoint).Port & "/"
+        probe.Stop()
+        Dim settings = LanraNix.TaxSoftware.View.My.MySettings.Default
+        Dim priorAddress As Object = settings("UpdateServiceAddress")
+        settings("UpdateServiceAddress") = address
         Dim served As String = Nothing
         Using listener As New HttpListener()
             listener.Prefixes.Add(address)
@@ -76,5 +83,6 @@ Public Class MaintenanceTests
             Assert.Equal(String.Empty, checker.NewVersionFile)
             listener.Stop()
         End Using
+        settings("UpdateServiceAddress") = priorAddress
     End Sub
 End Class

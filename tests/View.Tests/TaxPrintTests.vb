@@ -9,10 +9,25 @@ Imports Xunit
 ' Print Tax Forms through its view model: the copies of a form type from the forms library, and
 ' the chosen copy filled with the recipients' forms.
 Public Class TaxPrintTests
+    Implements IClassFixture(Of FormRecordsServer)
 
-    Private Shared Function Records() As List(Of Object)
-        Return Enumerable.Range(1, 3).Select(Function(i) CObj(New _1099_OID With {
-            .RECIPIENTS_name1_ = "Holder " & i, .Issue_discount_ = 100.25D * i})).ToList()
+    Public Sub New(server As FormRecordsServer)
+    End Sub
+
+    ' A payer whose three recipients have stored 1099-OID forms, read back as the window lists them.
+    Private Shared Function StoredRecords(vm As TaxPrintVm) As List(Of Object)
+        Dim address = Function() New AddressInfo With {.AddressLine1 = "1 Main St", .City = "Austin", .StateOrProvince = "TX", .PostalCode = "78701", .CountryCode = "US"}
+        Dim payer As New FilerVm With {.EntityName1 = "Print Payer", .TaxId = "12-3456789", .EntityAddress = address()}
+        payer.Save()
+        Dim list As New FormListVm("1099-OID")
+        For i = 1 To 3
+            Dim recipient As New RecipientVm With {.ParentFilerVm = payer, .EntityName1 = "Holder " & i, .TaxId = "123-45-678" & i, .EntityAddress = address()}
+            recipient.Save()
+            Dim form = CType(list.NewForm(payer, recipient), _1099_OID)
+            form.Issue_discount_ = 100.25D * i
+            list.SaveForm(payer.Id, recipient.Id, form)
+        Next
+        Return vm.StoredForms(payer, "1099-OID").Select(Function(r) r.Form).ToList()
     End Function
 
     ' Field name to value of every field, a dictionary a page.
@@ -26,13 +41,14 @@ Public Class TaxPrintTests
     End Function
 
     <Fact>
-    Public Sub TheChosenCopyFillsThePdfWithTheRecordsValues()
+    Public Sub TheChosenCopyFillsThePdfWithTheStoredRecordsValues()
         Dim vm As New TaxPrintVm With {.Flatten = False}
+        Dim records = StoredRecords(vm)
         Assert.Contains("1099-OID", vm.FormTypes())
         Dim copy = vm.Copies("1099-OID").Single(Function(c) c.FileName = "5164_LOB-1099OID-2021-OUTPUT.pdf")
         Assert.Equal(2, copy.FormsPerPage)
 
-        Dim together = PageFields(vm.PrintToPdf(copy, Records()))
+        Dim together = PageFields(vm.PrintToPdf(copy, records))
 
         Assert.Equal(2, together.Count)
         Assert.Equal("(Holder 1)", together(0)("RECIPIENTS_name1_#1"))
@@ -41,7 +57,7 @@ Public Class TaxPrintTests
         Assert.Equal("(Holder 3)", together(1)("RECIPIENTS_name1_#1"))
 
         vm.RecipientPerPage = True
-        Dim perRecipient = PageFields(vm.PrintToPdf(copy, Records()))
+        Dim perRecipient = PageFields(vm.PrintToPdf(copy, records))
 
         Assert.Equal(3, perRecipient.Count)
         Assert.Equal("(Holder 3)", perRecipient(2)("RECIPIENTS_name1_#2"))

@@ -51,8 +51,9 @@ Namespace Global.LanraNix.TaxSoftware.ViewModel
             Return FormListVm.DataClasses().Keys.OrderBy(Function(f) f).ToList()
         End Function
 
-        Public Function NoDataMessage(report As String) As String
-            Return "There is no data for the " & report & "."
+        ''' <summary>What the window says when a report (its title, with the choices made) has no rows.</summary>
+        Public Function NoDataMessage(title As String) As String
+            Return "There is no data for the " & title & "."
         End Function
 
         ''' <summary>The rows of a report; payer, recipient and form type Nothing for all of them.</summary>

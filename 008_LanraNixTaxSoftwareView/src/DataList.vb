@@ -32,6 +32,14 @@ Public Class DataList
             gbxRecipients.Visible = False
             lblShow.Visible = False
             cbGetEfile.Visible = False
+            ' The panel takes the room of the recipient lists' column.
+            Dim shift = 70
+            cbCompany.Width -= shift
+            btnSave.Width -= shift \ 2
+            btnClose.Width -= shift \ 2
+            btnClose.Left -= shift \ 2
+            pnlForm.Left -= shift
+            pnlForm.Width += shift
         End If
         cbGetEfile.SelectedIndex = 0
     End Sub
@@ -171,6 +179,7 @@ Public Class DataList
             _changed = False
             _current.Check()
             FillLists()
+            pgForm.Refresh()
             ShowErrors()
             Return True
         Catch ex As Exception

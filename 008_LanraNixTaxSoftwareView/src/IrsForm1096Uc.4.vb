@@ -19,6 +19,17 @@ Partial Public Class IrsForm1096Uc
         Return result
     End Function
 
+    ' Process.Start(document) opens the instructions through ShellOpen, which reaches the system's
+    ' opener where Mono's own Process.Start doesn't (as in MdiHost).
+    Private Class Process
+        Inherits System.Diagnostics.Process
+
+        Public Overloads Shared Function Start(fileName As String) As System.Diagnostics.Process
+            ShellOpen.OpenDocument(fileName)
+            Return Nothing
+        End Function
+    End Class
+
     ' A click in a contact box selects its text, so that typing replaces it.
     Private Sub txtContact_Click(sender As Object, e As EventArgs) Handles txtEmailAddress.Click, txtFaxNum.Click, txtPersonName.Click, txtPhone.Click
         DirectCast(sender, TextBox).SelectAll()

@@ -245,15 +245,15 @@ Partial Public Class IrsForm1096Uc
         Me.Panel1.Controls.Add(Me.Label4)
         Me.Panel1.Controls.Add(Me.lblInstruction)
         Me.Panel1.Location = New System.Drawing.Point(0, 0)
-        Me.Panel1.Size = New System.Drawing.Size(820, 44)
+        Me.Panel1.Size = New System.Drawing.Size(800, 44)
         Me.Panel1.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel1.Name = "Panel1"
         '
         'Label1
         '
         Me.Label1.AutoSize = False
-        Me.Label1.Location = New System.Drawing.Point(6, 8)
-        Me.Label1.Size = New System.Drawing.Size(110, 26)
+        Me.Label1.Location = New System.Drawing.Point(4, 8)
+        Me.Label1.Size = New System.Drawing.Size(124, 26)
         Me.Label1.Text = "Form 1096"
         Me.Label1.Font = New System.Drawing.Font("Microsoft Sans Serif", 14.25!, System.Drawing.FontStyle.Bold)
         Me.Label1.Name = "Label1"
@@ -261,8 +261,8 @@ Partial Public Class IrsForm1096Uc
         'lblFormYear
         '
         Me.lblFormYear.AutoSize = False
-        Me.lblFormYear.Location = New System.Drawing.Point(116, 8)
-        Me.lblFormYear.Size = New System.Drawing.Size(70, 26)
+        Me.lblFormYear.Location = New System.Drawing.Point(128, 8)
+        Me.lblFormYear.Size = New System.Drawing.Size(64, 26)
         Me.lblFormYear.Text = "2021"
         Me.lblFormYear.Font = New System.Drawing.Font("Microsoft Sans Serif", 14.25!, System.Drawing.FontStyle.Bold)
         Me.lblFormYear.Name = "lblFormYear"
@@ -287,7 +287,7 @@ Partial Public Class IrsForm1096Uc
         'Label4
         '
         Me.Label4.AutoSize = False
-        Me.Label4.Location = New System.Drawing.Point(650, 5)
+        Me.Label4.Location = New System.Drawing.Point(630, 5)
         Me.Label4.Size = New System.Drawing.Size(160, 14)
         Me.Label4.Text = "OMB No. 1545-0108"
         Me.Label4.Name = "Label4"
@@ -295,7 +295,7 @@ Partial Public Class IrsForm1096Uc
         'lblInstruction
         '
         Me.lblInstruction.AutoSize = False
-        Me.lblInstruction.Location = New System.Drawing.Point(650, 23)
+        Me.lblInstruction.Location = New System.Drawing.Point(630, 23)
         Me.lblInstruction.Size = New System.Drawing.Size(160, 14)
         Me.lblInstruction.Text = "Form 1096 instructions"
         Me.lblInstruction.ForeColor = System.Drawing.Color.Blue
@@ -314,7 +314,7 @@ Partial Public Class IrsForm1096Uc
         Me.Panel2.Controls.Add(Me.lbCityStateZip)
         Me.Panel2.Controls.Add(Me.txtFilerAddressCityStateZip)
         Me.Panel2.Location = New System.Drawing.Point(0, 48)
-        Me.Panel2.Size = New System.Drawing.Size(500, 150)
+        Me.Panel2.Size = New System.Drawing.Size(490, 156)
         Me.Panel2.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel2.Name = "Panel2"
         '
@@ -329,7 +329,7 @@ Partial Public Class IrsForm1096Uc
         'txtFilerEntityName1
         '
         Me.txtFilerEntityName1.Location = New System.Drawing.Point(4, 17)
-        Me.txtFilerEntityName1.Size = New System.Drawing.Size(490, 20)
+        Me.txtFilerEntityName1.Size = New System.Drawing.Size(480, 20)
         Me.txtFilerEntityName1.ReadOnly = True
         Me.txtFilerEntityName1.Name = "txtFilerEntityName1"
         Me.txtFilerEntityName1.TabIndex = 0
@@ -337,7 +337,7 @@ Partial Public Class IrsForm1096Uc
         'txtFilerEntityName2
         '
         Me.txtFilerEntityName2.Location = New System.Drawing.Point(4, 39)
-        Me.txtFilerEntityName2.Size = New System.Drawing.Size(490, 20)
+        Me.txtFilerEntityName2.Size = New System.Drawing.Size(480, 20)
         Me.txtFilerEntityName2.ReadOnly = True
         Me.txtFilerEntityName2.Name = "txtFilerEntityName2"
         Me.txtFilerEntityName2.TabIndex = 1
@@ -346,14 +346,14 @@ Partial Public Class IrsForm1096Uc
         '
         Me.lbAddress.AutoSize = False
         Me.lbAddress.Location = New System.Drawing.Point(4, 61)
-        Me.lbAddress.Size = New System.Drawing.Size(490, 14)
+        Me.lbAddress.Size = New System.Drawing.Size(480, 14)
         Me.lbAddress.Text = "Street address (including room or suite number)"
         Me.lbAddress.Name = "lbAddress"
         '
         'txtFilerAddressLine1
         '
         Me.txtFilerAddressLine1.Location = New System.Drawing.Point(4, 76)
-        Me.txtFilerAddressLine1.Size = New System.Drawing.Size(490, 20)
+        Me.txtFilerAddressLine1.Size = New System.Drawing.Size(480, 20)
         Me.txtFilerAddressLine1.ReadOnly = True
         Me.txtFilerAddressLine1.Name = "txtFilerAddressLine1"
         Me.txtFilerAddressLine1.TabIndex = 2
@@ -361,7 +361,7 @@ Partial Public Class IrsForm1096Uc
         'txtFilerAddressLine2
         '
         Me.txtFilerAddressLine2.Location = New System.Drawing.Point(4, 98)
-        Me.txtFilerAddressLine2.Size = New System.Drawing.Size(490, 20)
+        Me.txtFilerAddressLine2.Size = New System.Drawing.Size(480, 20)
         Me.txtFilerAddressLine2.ReadOnly = True
         Me.txtFilerAddressLine2.Name = "txtFilerAddressLine2"
         Me.txtFilerAddressLine2.TabIndex = 3
@@ -369,16 +369,16 @@ Partial Public Class IrsForm1096Uc
         'lbCityStateZip
         '
         Me.lbCityStateZip.AutoSize = False
-        Me.lbCityStateZip.Location = New System.Drawing.Point(4, 120)
-        Me.lbCityStateZip.Size = New System.Drawing.Size(490, 12)
+        Me.lbCityStateZip.Location = New System.Drawing.Point(4, 119)
+        Me.lbCityStateZip.Size = New System.Drawing.Size(480, 12)
         Me.lbCityStateZip.Text = "City or town, state or province, country, and ZIP or foreign postal code"
         Me.lbCityStateZip.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.lbCityStateZip.Name = "lbCityStateZip"
         '
         'txtFilerAddressCityStateZip
         '
-        Me.txtFilerAddressCityStateZip.Location = New System.Drawing.Point(4, 126)
-        Me.txtFilerAddressCityStateZip.Size = New System.Drawing.Size(490, 20)
+        Me.txtFilerAddressCityStateZip.Location = New System.Drawing.Point(4, 132)
+        Me.txtFilerAddressCityStateZip.Size = New System.Drawing.Size(480, 20)
         Me.txtFilerAddressCityStateZip.ReadOnly = True
         Me.txtFilerAddressCityStateZip.Name = "txtFilerAddressCityStateZip"
         Me.txtFilerAddressCityStateZip.TabIndex = 4
@@ -393,8 +393,8 @@ Partial Public Class IrsForm1096Uc
         Me.Panel3.Controls.Add(Me.txtEmailAddress)
         Me.Panel3.Controls.Add(Me.lbFax)
         Me.Panel3.Controls.Add(Me.txtFaxNum)
-        Me.Panel3.Location = New System.Drawing.Point(0, 200)
-        Me.Panel3.Size = New System.Drawing.Size(500, 96)
+        Me.Panel3.Location = New System.Drawing.Point(0, 206)
+        Me.Panel3.Size = New System.Drawing.Size(490, 92)
         Me.Panel3.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel3.Name = "Panel3"
         '
@@ -409,7 +409,7 @@ Partial Public Class IrsForm1096Uc
         'txtPersonName
         '
         Me.txtPersonName.Location = New System.Drawing.Point(4, 17)
-        Me.txtPersonName.Size = New System.Drawing.Size(240, 20)
+        Me.txtPersonName.Size = New System.Drawing.Size(235, 20)
         Me.txtPersonName.MaxLength = 40
         Me.txtPersonName.Name = "txtPersonName"
         Me.txtPersonName.TabIndex = 5
@@ -417,15 +417,15 @@ Partial Public Class IrsForm1096Uc
         'lbPhone
         '
         Me.lbPhone.AutoSize = False
-        Me.lbPhone.Location = New System.Drawing.Point(252, 2)
-        Me.lbPhone.Size = New System.Drawing.Size(240, 14)
+        Me.lbPhone.Location = New System.Drawing.Point(245, 2)
+        Me.lbPhone.Size = New System.Drawing.Size(235, 14)
         Me.lbPhone.Text = "Telephone number"
         Me.lbPhone.Name = "lbPhone"
         '
         'txtPhone
         '
-        Me.txtPhone.Location = New System.Drawing.Point(252, 17)
-        Me.txtPhone.Size = New System.Drawing.Size(240, 20)
+        Me.txtPhone.Location = New System.Drawing.Point(245, 17)
+        Me.txtPhone.Size = New System.Drawing.Size(235, 20)
         Me.txtPhone.MaxLength = 20
         Me.txtPhone.Name = "txtPhone"
         Me.txtPhone.TabIndex = 6
@@ -441,7 +441,7 @@ Partial Public Class IrsForm1096Uc
         'txtEmailAddress
         '
         Me.txtEmailAddress.Location = New System.Drawing.Point(4, 61)
-        Me.txtEmailAddress.Size = New System.Drawing.Size(240, 20)
+        Me.txtEmailAddress.Size = New System.Drawing.Size(235, 20)
         Me.txtEmailAddress.MaxLength = 100
         Me.txtEmailAddress.Name = "txtEmailAddress"
         Me.txtEmailAddress.TabIndex = 7
@@ -449,15 +449,15 @@ Partial Public Class IrsForm1096Uc
         'lbFax
         '
         Me.lbFax.AutoSize = False
-        Me.lbFax.Location = New System.Drawing.Point(252, 46)
-        Me.lbFax.Size = New System.Drawing.Size(240, 14)
+        Me.lbFax.Location = New System.Drawing.Point(245, 46)
+        Me.lbFax.Size = New System.Drawing.Size(235, 14)
         Me.lbFax.Text = "Fax number"
         Me.lbFax.Name = "lbFax"
         '
         'txtFaxNum
         '
-        Me.txtFaxNum.Location = New System.Drawing.Point(252, 61)
-        Me.txtFaxNum.Size = New System.Drawing.Size(240, 20)
+        Me.txtFaxNum.Location = New System.Drawing.Point(245, 61)
+        Me.txtFaxNum.Size = New System.Drawing.Size(235, 20)
         Me.txtFaxNum.MaxLength = 20
         Me.txtFaxNum.Name = "txtFaxNum"
         Me.txtFaxNum.TabIndex = 8
@@ -476,8 +476,8 @@ Partial Public Class IrsForm1096Uc
         Me.Panel4.Controls.Add(Me.Label8)
         Me.Panel4.Controls.Add(Me.Label6)
         Me.Panel4.Controls.Add(Me.Label5)
-        Me.Panel4.Location = New System.Drawing.Point(504, 48)
-        Me.Panel4.Size = New System.Drawing.Size(316, 248)
+        Me.Panel4.Location = New System.Drawing.Point(494, 48)
+        Me.Panel4.Size = New System.Drawing.Size(306, 250)
         Me.Panel4.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel4.Name = "Panel4"
         '
@@ -485,7 +485,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label9.AutoSize = False
         Me.Label9.Location = New System.Drawing.Point(4, 4)
-        Me.Label9.Size = New System.Drawing.Size(306, 16)
+        Me.Label9.Size = New System.Drawing.Size(296, 16)
         Me.Label9.Text = "For Official Use Only"
         Me.Label9.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold)
         Me.Label9.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -493,57 +493,57 @@ Partial Public Class IrsForm1096Uc
         '
         'Panel14
         '
-        Me.Panel14.Location = New System.Drawing.Point(14, 26)
-        Me.Panel14.Size = New System.Drawing.Size(70, 30)
+        Me.Panel14.Location = New System.Drawing.Point(10, 26)
+        Me.Panel14.Size = New System.Drawing.Size(68, 30)
         Me.Panel14.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel14.Name = "Panel14"
         '
         'Panel15
         '
-        Me.Panel15.Location = New System.Drawing.Point(88, 26)
-        Me.Panel15.Size = New System.Drawing.Size(70, 30)
+        Me.Panel15.Location = New System.Drawing.Point(82, 26)
+        Me.Panel15.Size = New System.Drawing.Size(68, 30)
         Me.Panel15.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel15.Name = "Panel15"
         '
         'Panel16
         '
-        Me.Panel16.Location = New System.Drawing.Point(162, 26)
-        Me.Panel16.Size = New System.Drawing.Size(70, 30)
+        Me.Panel16.Location = New System.Drawing.Point(154, 26)
+        Me.Panel16.Size = New System.Drawing.Size(68, 30)
         Me.Panel16.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel16.Name = "Panel16"
         '
         'Panel17
         '
-        Me.Panel17.Location = New System.Drawing.Point(236, 26)
-        Me.Panel17.Size = New System.Drawing.Size(70, 30)
+        Me.Panel17.Location = New System.Drawing.Point(226, 26)
+        Me.Panel17.Size = New System.Drawing.Size(68, 30)
         Me.Panel17.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel17.Name = "Panel17"
         '
         'Panel18
         '
-        Me.Panel18.Location = New System.Drawing.Point(14, 60)
-        Me.Panel18.Size = New System.Drawing.Size(70, 30)
+        Me.Panel18.Location = New System.Drawing.Point(10, 60)
+        Me.Panel18.Size = New System.Drawing.Size(68, 30)
         Me.Panel18.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel18.Name = "Panel18"
         '
         'Panel19
         '
-        Me.Panel19.Location = New System.Drawing.Point(88, 60)
-        Me.Panel19.Size = New System.Drawing.Size(70, 30)
+        Me.Panel19.Location = New System.Drawing.Point(82, 60)
+        Me.Panel19.Size = New System.Drawing.Size(68, 30)
         Me.Panel19.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel19.Name = "Panel19"
         '
         'Panel21
         '
-        Me.Panel21.Location = New System.Drawing.Point(162, 60)
-        Me.Panel21.Size = New System.Drawing.Size(70, 30)
+        Me.Panel21.Location = New System.Drawing.Point(154, 60)
+        Me.Panel21.Size = New System.Drawing.Size(68, 30)
         Me.Panel21.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel21.Name = "Panel21"
         '
         'Panel22
         '
-        Me.Panel22.Location = New System.Drawing.Point(236, 60)
-        Me.Panel22.Size = New System.Drawing.Size(70, 30)
+        Me.Panel22.Location = New System.Drawing.Point(226, 60)
+        Me.Panel22.Size = New System.Drawing.Size(68, 30)
         Me.Panel22.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel22.Name = "Panel22"
         '
@@ -551,7 +551,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label8.AutoSize = False
         Me.Label8.Location = New System.Drawing.Point(4, 100)
-        Me.Label8.Size = New System.Drawing.Size(306, 16)
+        Me.Label8.Size = New System.Drawing.Size(296, 16)
         Me.Label8.Text = "Do Not Staple"
         Me.Label8.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold)
         Me.Label8.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -561,16 +561,16 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label6.AutoSize = False
         Me.Label6.Location = New System.Drawing.Point(4, 122)
-        Me.Label6.Size = New System.Drawing.Size(306, 60)
-        Me.Label6.Text = "Send this form with Copy A of the forms it transmits to the Internal Revenue Service Center of the filers state. A separate Form 1096 goes with each type of form."
+        Me.Label6.Size = New System.Drawing.Size(296, 60)
+        Me.Label6.Text = "Send this form with Copy A of the forms it transmits to the Internal Revenue Service Center of the filer's state. A separate Form 1096 goes with each type of form."
         Me.Label6.Name = "Label6"
         '
         'Label5
         '
         Me.Label5.AutoSize = False
         Me.Label5.Location = New System.Drawing.Point(4, 186)
-        Me.Label5.Size = New System.Drawing.Size(306, 56)
-        Me.Label5.Text = "Enter the filers name, address, TIN and contact as they appear on the forms. Boxes 3, 4 and 5 total the forms of the type checked below."
+        Me.Label5.Size = New System.Drawing.Size(296, 56)
+        Me.Label5.Text = "Enter the filer's name, address, TIN and contact as they appear on the forms. Boxes 3, 4 and 5 total the forms of the type checked below."
         Me.Label5.Name = "Label5"
         '
         'Panel6
@@ -581,7 +581,7 @@ Partial Public Class IrsForm1096Uc
         Me.Panel6.Controls.Add(Me.Panel11)
         Me.Panel6.Controls.Add(Me.Panel12)
         Me.Panel6.Location = New System.Drawing.Point(0, 300)
-        Me.Panel6.Size = New System.Drawing.Size(820, 50)
+        Me.Panel6.Size = New System.Drawing.Size(800, 50)
         Me.Panel6.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel6.Name = "Panel6"
         '
@@ -590,7 +590,7 @@ Partial Public Class IrsForm1096Uc
         Me.Panel8.Controls.Add(Me.lbEIN)
         Me.Panel8.Controls.Add(Me.txtTaxpayerNo)
         Me.Panel8.Location = New System.Drawing.Point(1, 1)
-        Me.Panel8.Size = New System.Drawing.Size(162, 46)
+        Me.Panel8.Size = New System.Drawing.Size(158, 46)
         Me.Panel8.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel8.Name = "Panel8"
         '
@@ -598,7 +598,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.lbEIN.AutoSize = False
         Me.lbEIN.Location = New System.Drawing.Point(2, 1)
-        Me.lbEIN.Size = New System.Drawing.Size(156, 14)
+        Me.lbEIN.Size = New System.Drawing.Size(152, 14)
         Me.lbEIN.Text = "1 Employer identification number"
         Me.lbEIN.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.lbEIN.Name = "lbEIN"
@@ -606,7 +606,7 @@ Partial Public Class IrsForm1096Uc
         'txtTaxpayerNo
         '
         Me.txtTaxpayerNo.Location = New System.Drawing.Point(2, 20)
-        Me.txtTaxpayerNo.Size = New System.Drawing.Size(154, 20)
+        Me.txtTaxpayerNo.Size = New System.Drawing.Size(150, 20)
         Me.txtTaxpayerNo.ReadOnly = True
         Me.txtTaxpayerNo.Name = "txtTaxpayerNo"
         Me.txtTaxpayerNo.TabIndex = 9
@@ -615,8 +615,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel9.Controls.Add(Me.lbSSN)
         Me.Panel9.Controls.Add(Me.txtSSN)
-        Me.Panel9.Location = New System.Drawing.Point(164, 1)
-        Me.Panel9.Size = New System.Drawing.Size(162, 46)
+        Me.Panel9.Location = New System.Drawing.Point(160, 1)
+        Me.Panel9.Size = New System.Drawing.Size(158, 46)
         Me.Panel9.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel9.Name = "Panel9"
         '
@@ -624,7 +624,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.lbSSN.AutoSize = False
         Me.lbSSN.Location = New System.Drawing.Point(2, 1)
-        Me.lbSSN.Size = New System.Drawing.Size(156, 14)
+        Me.lbSSN.Size = New System.Drawing.Size(152, 14)
         Me.lbSSN.Text = "2 Social security number"
         Me.lbSSN.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.lbSSN.Name = "lbSSN"
@@ -632,7 +632,7 @@ Partial Public Class IrsForm1096Uc
         'txtSSN
         '
         Me.txtSSN.Location = New System.Drawing.Point(2, 20)
-        Me.txtSSN.Size = New System.Drawing.Size(154, 20)
+        Me.txtSSN.Size = New System.Drawing.Size(150, 20)
         Me.txtSSN.ReadOnly = True
         Me.txtSSN.Name = "txtSSN"
         Me.txtSSN.TabIndex = 10
@@ -641,8 +641,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel10.Controls.Add(Me.lbTotalForms)
         Me.Panel10.Controls.Add(Me.txtTotalForm)
-        Me.Panel10.Location = New System.Drawing.Point(327, 1)
-        Me.Panel10.Size = New System.Drawing.Size(162, 46)
+        Me.Panel10.Location = New System.Drawing.Point(319, 1)
+        Me.Panel10.Size = New System.Drawing.Size(158, 46)
         Me.Panel10.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel10.Name = "Panel10"
         '
@@ -650,7 +650,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.lbTotalForms.AutoSize = False
         Me.lbTotalForms.Location = New System.Drawing.Point(2, 1)
-        Me.lbTotalForms.Size = New System.Drawing.Size(156, 14)
+        Me.lbTotalForms.Size = New System.Drawing.Size(152, 14)
         Me.lbTotalForms.Text = "3 Total number of forms"
         Me.lbTotalForms.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.lbTotalForms.Name = "lbTotalForms"
@@ -658,7 +658,7 @@ Partial Public Class IrsForm1096Uc
         'txtTotalForm
         '
         Me.txtTotalForm.Location = New System.Drawing.Point(2, 20)
-        Me.txtTotalForm.Size = New System.Drawing.Size(154, 20)
+        Me.txtTotalForm.Size = New System.Drawing.Size(150, 20)
         Me.txtTotalForm.ReadOnly = True
         Me.txtTotalForm.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         Me.txtTotalForm.Name = "txtTotalForm"
@@ -668,8 +668,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel11.Controls.Add(Me.lbFedTax)
         Me.Panel11.Controls.Add(Me.txtFederal)
-        Me.Panel11.Location = New System.Drawing.Point(490, 1)
-        Me.Panel11.Size = New System.Drawing.Size(162, 46)
+        Me.Panel11.Location = New System.Drawing.Point(478, 1)
+        Me.Panel11.Size = New System.Drawing.Size(158, 46)
         Me.Panel11.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel11.Name = "Panel11"
         '
@@ -677,7 +677,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.lbFedTax.AutoSize = False
         Me.lbFedTax.Location = New System.Drawing.Point(2, 1)
-        Me.lbFedTax.Size = New System.Drawing.Size(156, 14)
+        Me.lbFedTax.Size = New System.Drawing.Size(152, 14)
         Me.lbFedTax.Text = "4 Federal income tax withheld"
         Me.lbFedTax.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.lbFedTax.Name = "lbFedTax"
@@ -685,7 +685,7 @@ Partial Public Class IrsForm1096Uc
         'txtFederal
         '
         Me.txtFederal.Location = New System.Drawing.Point(2, 20)
-        Me.txtFederal.Size = New System.Drawing.Size(154, 20)
+        Me.txtFederal.Size = New System.Drawing.Size(150, 20)
         Me.txtFederal.ReadOnly = True
         Me.txtFederal.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         Me.txtFederal.Name = "txtFederal"
@@ -695,8 +695,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel12.Controls.Add(Me.lbTotalAmount)
         Me.Panel12.Controls.Add(Me.txtTotalAmout)
-        Me.Panel12.Location = New System.Drawing.Point(653, 1)
-        Me.Panel12.Size = New System.Drawing.Size(162, 46)
+        Me.Panel12.Location = New System.Drawing.Point(637, 1)
+        Me.Panel12.Size = New System.Drawing.Size(158, 46)
         Me.Panel12.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel12.Name = "Panel12"
         '
@@ -704,7 +704,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.lbTotalAmount.AutoSize = False
         Me.lbTotalAmount.Location = New System.Drawing.Point(2, 1)
-        Me.lbTotalAmount.Size = New System.Drawing.Size(156, 14)
+        Me.lbTotalAmount.Size = New System.Drawing.Size(152, 14)
         Me.lbTotalAmount.Text = "5 Total amount reported with this Form 1096"
         Me.lbTotalAmount.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.lbTotalAmount.Name = "lbTotalAmount"
@@ -712,7 +712,7 @@ Partial Public Class IrsForm1096Uc
         'txtTotalAmout
         '
         Me.txtTotalAmout.Location = New System.Drawing.Point(2, 20)
-        Me.txtTotalAmout.Size = New System.Drawing.Size(154, 20)
+        Me.txtTotalAmout.Size = New System.Drawing.Size(150, 20)
         Me.txtTotalAmout.ReadOnly = True
         Me.txtTotalAmout.TextAlign = System.Windows.Forms.HorizontalAlignment.Right
         Me.txtTotalAmout.Name = "txtTotalAmout"
@@ -722,7 +722,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label19.AutoSize = False
         Me.Label19.Location = New System.Drawing.Point(0, 354)
-        Me.Label19.Size = New System.Drawing.Size(820, 16)
+        Me.Label19.Size = New System.Drawing.Size(800, 16)
         Me.Label19.Text = "6  Enter an ""X"" in only one box below to indicate the type of form being filed."
         Me.Label19.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold)
         Me.Label19.Name = "Label19"
@@ -731,8 +731,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel31.Controls.Add(Me.Label22)
         Me.Panel31.Controls.Add(Me.IrsFormDataW2g)
-        Me.Panel31.Location = New System.Drawing.Point(0, 372)
-        Me.Panel31.Size = New System.Drawing.Size(67, 39)
+        Me.Panel31.Location = New System.Drawing.Point(1, 372)
+        Me.Panel31.Size = New System.Drawing.Size(65, 39)
         Me.Panel31.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel31.Name = "Panel31"
         '
@@ -740,7 +740,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label22.AutoSize = False
         Me.Label22.Location = New System.Drawing.Point(0, 1)
-        Me.Label22.Size = New System.Drawing.Size(65, 16)
+        Me.Label22.Size = New System.Drawing.Size(63, 16)
         Me.Label22.Text = "W-2G 32"
         Me.Label22.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label22.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -748,7 +748,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormDataW2g
         '
-        Me.IrsFormDataW2g.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormDataW2g.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormDataW2g.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormDataW2g.UseVisualStyleBackColor = True
         Me.IrsFormDataW2g.Name = "IrsFormDataW2g"
@@ -758,8 +758,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel32.Controls.Add(Me.Label23)
         Me.Panel32.Controls.Add(Me.IrsFormData1097BTC)
-        Me.Panel32.Location = New System.Drawing.Point(68, 372)
-        Me.Panel32.Size = New System.Drawing.Size(67, 39)
+        Me.Panel32.Location = New System.Drawing.Point(67, 372)
+        Me.Panel32.Size = New System.Drawing.Size(65, 39)
         Me.Panel32.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel32.Name = "Panel32"
         '
@@ -767,7 +767,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label23.AutoSize = False
         Me.Label23.Location = New System.Drawing.Point(0, 1)
-        Me.Label23.Size = New System.Drawing.Size(65, 16)
+        Me.Label23.Size = New System.Drawing.Size(63, 16)
         Me.Label23.Text = "1097-BTC 50"
         Me.Label23.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label23.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -775,7 +775,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1097BTC
         '
-        Me.IrsFormData1097BTC.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1097BTC.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1097BTC.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1097BTC.UseVisualStyleBackColor = True
         Me.IrsFormData1097BTC.Name = "IrsFormData1097BTC"
@@ -785,8 +785,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel33.Controls.Add(Me.Label24)
         Me.Panel33.Controls.Add(Me.IrsFormData1098)
-        Me.Panel33.Location = New System.Drawing.Point(136, 372)
-        Me.Panel33.Size = New System.Drawing.Size(67, 39)
+        Me.Panel33.Location = New System.Drawing.Point(133, 372)
+        Me.Panel33.Size = New System.Drawing.Size(65, 39)
         Me.Panel33.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel33.Name = "Panel33"
         '
@@ -794,7 +794,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label24.AutoSize = False
         Me.Label24.Location = New System.Drawing.Point(0, 1)
-        Me.Label24.Size = New System.Drawing.Size(65, 16)
+        Me.Label24.Size = New System.Drawing.Size(63, 16)
         Me.Label24.Text = "1098 81"
         Me.Label24.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label24.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -802,7 +802,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1098
         '
-        Me.IrsFormData1098.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1098.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1098.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1098.UseVisualStyleBackColor = True
         Me.IrsFormData1098.Name = "IrsFormData1098"
@@ -812,8 +812,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel34.Controls.Add(Me.Label25)
         Me.Panel34.Controls.Add(Me.IrsFormData1098C)
-        Me.Panel34.Location = New System.Drawing.Point(204, 372)
-        Me.Panel34.Size = New System.Drawing.Size(67, 39)
+        Me.Panel34.Location = New System.Drawing.Point(199, 372)
+        Me.Panel34.Size = New System.Drawing.Size(65, 39)
         Me.Panel34.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel34.Name = "Panel34"
         '
@@ -821,7 +821,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label25.AutoSize = False
         Me.Label25.Location = New System.Drawing.Point(0, 1)
-        Me.Label25.Size = New System.Drawing.Size(65, 16)
+        Me.Label25.Size = New System.Drawing.Size(63, 16)
         Me.Label25.Text = "1098-C 78"
         Me.Label25.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label25.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -829,7 +829,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1098C
         '
-        Me.IrsFormData1098C.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1098C.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1098C.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1098C.UseVisualStyleBackColor = True
         Me.IrsFormData1098C.Name = "IrsFormData1098C"
@@ -839,8 +839,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel45.Controls.Add(Me.Label37)
         Me.Panel45.Controls.Add(Me.IrsFormData1098E)
-        Me.Panel45.Location = New System.Drawing.Point(272, 372)
-        Me.Panel45.Size = New System.Drawing.Size(67, 39)
+        Me.Panel45.Location = New System.Drawing.Point(265, 372)
+        Me.Panel45.Size = New System.Drawing.Size(65, 39)
         Me.Panel45.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel45.Name = "Panel45"
         '
@@ -848,7 +848,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label37.AutoSize = False
         Me.Label37.Location = New System.Drawing.Point(0, 1)
-        Me.Label37.Size = New System.Drawing.Size(65, 16)
+        Me.Label37.Size = New System.Drawing.Size(63, 16)
         Me.Label37.Text = "1098-E 84"
         Me.Label37.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label37.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -856,7 +856,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1098E
         '
-        Me.IrsFormData1098E.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1098E.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1098E.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1098E.UseVisualStyleBackColor = True
         Me.IrsFormData1098E.Name = "IrsFormData1098E"
@@ -866,8 +866,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel64.Controls.Add(Me.Label56)
         Me.Panel64.Controls.Add(Me.IrsFormData1098F)
-        Me.Panel64.Location = New System.Drawing.Point(340, 372)
-        Me.Panel64.Size = New System.Drawing.Size(67, 39)
+        Me.Panel64.Location = New System.Drawing.Point(331, 372)
+        Me.Panel64.Size = New System.Drawing.Size(65, 39)
         Me.Panel64.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel64.Name = "Panel64"
         '
@@ -875,7 +875,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label56.AutoSize = False
         Me.Label56.Location = New System.Drawing.Point(0, 1)
-        Me.Label56.Size = New System.Drawing.Size(65, 16)
+        Me.Label56.Size = New System.Drawing.Size(63, 16)
         Me.Label56.Text = "1098-F 03"
         Me.Label56.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label56.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -883,7 +883,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1098F
         '
-        Me.IrsFormData1098F.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1098F.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1098F.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1098F.UseVisualStyleBackColor = True
         Me.IrsFormData1098F.Name = "IrsFormData1098F"
@@ -893,8 +893,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel44.Controls.Add(Me.Label36)
         Me.Panel44.Controls.Add(Me.IrsFormData1098Q)
-        Me.Panel44.Location = New System.Drawing.Point(408, 372)
-        Me.Panel44.Size = New System.Drawing.Size(67, 39)
+        Me.Panel44.Location = New System.Drawing.Point(397, 372)
+        Me.Panel44.Size = New System.Drawing.Size(65, 39)
         Me.Panel44.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel44.Name = "Panel44"
         '
@@ -902,7 +902,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label36.AutoSize = False
         Me.Label36.Location = New System.Drawing.Point(0, 1)
-        Me.Label36.Size = New System.Drawing.Size(65, 16)
+        Me.Label36.Size = New System.Drawing.Size(63, 16)
         Me.Label36.Text = "1098-Q 74"
         Me.Label36.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label36.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -910,7 +910,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1098Q
         '
-        Me.IrsFormData1098Q.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1098Q.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1098Q.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1098Q.UseVisualStyleBackColor = True
         Me.IrsFormData1098Q.Name = "IrsFormData1098Q"
@@ -920,8 +920,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel51.Controls.Add(Me.Label43)
         Me.Panel51.Controls.Add(Me.IrsFormData1098t)
-        Me.Panel51.Location = New System.Drawing.Point(476, 372)
-        Me.Panel51.Size = New System.Drawing.Size(67, 39)
+        Me.Panel51.Location = New System.Drawing.Point(463, 372)
+        Me.Panel51.Size = New System.Drawing.Size(65, 39)
         Me.Panel51.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel51.Name = "Panel51"
         '
@@ -929,7 +929,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label43.AutoSize = False
         Me.Label43.Location = New System.Drawing.Point(0, 1)
-        Me.Label43.Size = New System.Drawing.Size(65, 16)
+        Me.Label43.Size = New System.Drawing.Size(63, 16)
         Me.Label43.Text = "1098-T 83"
         Me.Label43.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label43.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -937,7 +937,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1098t
         '
-        Me.IrsFormData1098t.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1098t.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1098t.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1098t.UseVisualStyleBackColor = True
         Me.IrsFormData1098t.Name = "IrsFormData1098t"
@@ -947,8 +947,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel35.Controls.Add(Me.Label27)
         Me.Panel35.Controls.Add(Me.IrsFormData1099A)
-        Me.Panel35.Location = New System.Drawing.Point(544, 372)
-        Me.Panel35.Size = New System.Drawing.Size(67, 39)
+        Me.Panel35.Location = New System.Drawing.Point(529, 372)
+        Me.Panel35.Size = New System.Drawing.Size(65, 39)
         Me.Panel35.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel35.Name = "Panel35"
         '
@@ -956,7 +956,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label27.AutoSize = False
         Me.Label27.Location = New System.Drawing.Point(0, 1)
-        Me.Label27.Size = New System.Drawing.Size(65, 16)
+        Me.Label27.Size = New System.Drawing.Size(63, 16)
         Me.Label27.Text = "1099-A 80"
         Me.Label27.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label27.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -964,7 +964,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099A
         '
-        Me.IrsFormData1099A.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099A.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099A.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099A.UseVisualStyleBackColor = True
         Me.IrsFormData1099A.Name = "IrsFormData1099A"
@@ -974,8 +974,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel48.Controls.Add(Me.Label40)
         Me.Panel48.Controls.Add(Me.IrsFormData1099b)
-        Me.Panel48.Location = New System.Drawing.Point(612, 372)
-        Me.Panel48.Size = New System.Drawing.Size(67, 39)
+        Me.Panel48.Location = New System.Drawing.Point(595, 372)
+        Me.Panel48.Size = New System.Drawing.Size(65, 39)
         Me.Panel48.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel48.Name = "Panel48"
         '
@@ -983,7 +983,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label40.AutoSize = False
         Me.Label40.Location = New System.Drawing.Point(0, 1)
-        Me.Label40.Size = New System.Drawing.Size(65, 16)
+        Me.Label40.Size = New System.Drawing.Size(63, 16)
         Me.Label40.Text = "1099-B 79"
         Me.Label40.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label40.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -991,7 +991,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099b
         '
-        Me.IrsFormData1099b.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099b.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099b.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099b.UseVisualStyleBackColor = True
         Me.IrsFormData1099b.Name = "IrsFormData1099b"
@@ -1001,8 +1001,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel49.Controls.Add(Me.Label41)
         Me.Panel49.Controls.Add(Me.IrsFormData1099c)
-        Me.Panel49.Location = New System.Drawing.Point(680, 372)
-        Me.Panel49.Size = New System.Drawing.Size(67, 39)
+        Me.Panel49.Location = New System.Drawing.Point(661, 372)
+        Me.Panel49.Size = New System.Drawing.Size(65, 39)
         Me.Panel49.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel49.Name = "Panel49"
         '
@@ -1010,7 +1010,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label41.AutoSize = False
         Me.Label41.Location = New System.Drawing.Point(0, 1)
-        Me.Label41.Size = New System.Drawing.Size(65, 16)
+        Me.Label41.Size = New System.Drawing.Size(63, 16)
         Me.Label41.Text = "1099-C 85"
         Me.Label41.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label41.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1018,7 +1018,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099c
         '
-        Me.IrsFormData1099c.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099c.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099c.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099c.UseVisualStyleBackColor = True
         Me.IrsFormData1099c.Name = "IrsFormData1099c"
@@ -1028,8 +1028,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel50.Controls.Add(Me.Label42)
         Me.Panel50.Controls.Add(Me.IrsFormData1099Cap)
-        Me.Panel50.Location = New System.Drawing.Point(748, 372)
-        Me.Panel50.Size = New System.Drawing.Size(67, 39)
+        Me.Panel50.Location = New System.Drawing.Point(727, 372)
+        Me.Panel50.Size = New System.Drawing.Size(65, 39)
         Me.Panel50.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel50.Name = "Panel50"
         '
@@ -1037,7 +1037,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label42.AutoSize = False
         Me.Label42.Location = New System.Drawing.Point(0, 1)
-        Me.Label42.Size = New System.Drawing.Size(65, 16)
+        Me.Label42.Size = New System.Drawing.Size(63, 16)
         Me.Label42.Text = "1099-CAP 73"
         Me.Label42.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label42.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1045,7 +1045,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099Cap
         '
-        Me.IrsFormData1099Cap.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099Cap.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099Cap.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099Cap.UseVisualStyleBackColor = True
         Me.IrsFormData1099Cap.Name = "IrsFormData1099Cap"
@@ -1055,8 +1055,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel40.Controls.Add(Me.Label32)
         Me.Panel40.Controls.Add(Me.IrsFormData1099Div)
-        Me.Panel40.Location = New System.Drawing.Point(0, 412)
-        Me.Panel40.Size = New System.Drawing.Size(67, 39)
+        Me.Panel40.Location = New System.Drawing.Point(1, 412)
+        Me.Panel40.Size = New System.Drawing.Size(65, 39)
         Me.Panel40.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel40.Name = "Panel40"
         '
@@ -1064,7 +1064,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label32.AutoSize = False
         Me.Label32.Location = New System.Drawing.Point(0, 1)
-        Me.Label32.Size = New System.Drawing.Size(65, 16)
+        Me.Label32.Size = New System.Drawing.Size(63, 16)
         Me.Label32.Text = "1099-DIV 91"
         Me.Label32.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label32.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1072,7 +1072,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099Div
         '
-        Me.IrsFormData1099Div.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099Div.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099Div.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099Div.UseVisualStyleBackColor = True
         Me.IrsFormData1099Div.Name = "IrsFormData1099Div"
@@ -1082,8 +1082,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel41.Controls.Add(Me.Label33)
         Me.Panel41.Controls.Add(Me.IrsFormData1099G)
-        Me.Panel41.Location = New System.Drawing.Point(68, 412)
-        Me.Panel41.Size = New System.Drawing.Size(67, 39)
+        Me.Panel41.Location = New System.Drawing.Point(67, 412)
+        Me.Panel41.Size = New System.Drawing.Size(65, 39)
         Me.Panel41.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel41.Name = "Panel41"
         '
@@ -1091,7 +1091,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label33.AutoSize = False
         Me.Label33.Location = New System.Drawing.Point(0, 1)
-        Me.Label33.Size = New System.Drawing.Size(65, 16)
+        Me.Label33.Size = New System.Drawing.Size(63, 16)
         Me.Label33.Text = "1099-G 86"
         Me.Label33.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label33.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1099,7 +1099,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099G
         '
-        Me.IrsFormData1099G.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099G.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099G.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099G.UseVisualStyleBackColor = True
         Me.IrsFormData1099G.Name = "IrsFormData1099G"
@@ -1109,8 +1109,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel42.Controls.Add(Me.Label34)
         Me.Panel42.Controls.Add(Me.IrsFormData1099Int)
-        Me.Panel42.Location = New System.Drawing.Point(136, 412)
-        Me.Panel42.Size = New System.Drawing.Size(67, 39)
+        Me.Panel42.Location = New System.Drawing.Point(133, 412)
+        Me.Panel42.Size = New System.Drawing.Size(65, 39)
         Me.Panel42.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel42.Name = "Panel42"
         '
@@ -1118,7 +1118,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label34.AutoSize = False
         Me.Label34.Location = New System.Drawing.Point(0, 1)
-        Me.Label34.Size = New System.Drawing.Size(65, 16)
+        Me.Label34.Size = New System.Drawing.Size(63, 16)
         Me.Label34.Text = "1099-INT 92"
         Me.Label34.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label34.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1126,7 +1126,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099Int
         '
-        Me.IrsFormData1099Int.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099Int.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099Int.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099Int.UseVisualStyleBackColor = True
         Me.IrsFormData1099Int.Name = "IrsFormData1099Int"
@@ -1136,8 +1136,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel43.Controls.Add(Me.Label35)
         Me.Panel43.Controls.Add(Me.IrsFormData1099K)
-        Me.Panel43.Location = New System.Drawing.Point(204, 412)
-        Me.Panel43.Size = New System.Drawing.Size(67, 39)
+        Me.Panel43.Location = New System.Drawing.Point(199, 412)
+        Me.Panel43.Size = New System.Drawing.Size(65, 39)
         Me.Panel43.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel43.Name = "Panel43"
         '
@@ -1145,7 +1145,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label35.AutoSize = False
         Me.Label35.Location = New System.Drawing.Point(0, 1)
-        Me.Label35.Size = New System.Drawing.Size(65, 16)
+        Me.Label35.Size = New System.Drawing.Size(63, 16)
         Me.Label35.Text = "1099-K 10"
         Me.Label35.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label35.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1153,7 +1153,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099K
         '
-        Me.IrsFormData1099K.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099K.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099K.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099K.UseVisualStyleBackColor = True
         Me.IrsFormData1099K.Name = "IrsFormData1099K"
@@ -1163,8 +1163,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel62.Controls.Add(Me.Label54)
         Me.Panel62.Controls.Add(Me.IrsFormData1099LS)
-        Me.Panel62.Location = New System.Drawing.Point(272, 412)
-        Me.Panel62.Size = New System.Drawing.Size(67, 39)
+        Me.Panel62.Location = New System.Drawing.Point(265, 412)
+        Me.Panel62.Size = New System.Drawing.Size(65, 39)
         Me.Panel62.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel62.Name = "Panel62"
         '
@@ -1172,7 +1172,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label54.AutoSize = False
         Me.Label54.Location = New System.Drawing.Point(0, 1)
-        Me.Label54.Size = New System.Drawing.Size(65, 16)
+        Me.Label54.Size = New System.Drawing.Size(63, 16)
         Me.Label54.Text = "1099-LS 16"
         Me.Label54.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label54.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1180,7 +1180,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099LS
         '
-        Me.IrsFormData1099LS.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099LS.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099LS.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099LS.UseVisualStyleBackColor = True
         Me.IrsFormData1099LS.Name = "IrsFormData1099LS"
@@ -1190,8 +1190,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel60.Controls.Add(Me.Label52)
         Me.Panel60.Controls.Add(Me.IrsFormData1099Ltc)
-        Me.Panel60.Location = New System.Drawing.Point(340, 412)
-        Me.Panel60.Size = New System.Drawing.Size(67, 39)
+        Me.Panel60.Location = New System.Drawing.Point(331, 412)
+        Me.Panel60.Size = New System.Drawing.Size(65, 39)
         Me.Panel60.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel60.Name = "Panel60"
         '
@@ -1199,7 +1199,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label52.AutoSize = False
         Me.Label52.Location = New System.Drawing.Point(0, 1)
-        Me.Label52.Size = New System.Drawing.Size(65, 16)
+        Me.Label52.Size = New System.Drawing.Size(63, 16)
         Me.Label52.Text = "1099-LTC 93"
         Me.Label52.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label52.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1207,7 +1207,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099Ltc
         '
-        Me.IrsFormData1099Ltc.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099Ltc.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099Ltc.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099Ltc.UseVisualStyleBackColor = True
         Me.IrsFormData1099Ltc.Name = "IrsFormData1099Ltc"
@@ -1217,8 +1217,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel59.Controls.Add(Me.Label51)
         Me.Panel59.Controls.Add(Me.IrsFormData1099Misc)
-        Me.Panel59.Location = New System.Drawing.Point(408, 412)
-        Me.Panel59.Size = New System.Drawing.Size(67, 39)
+        Me.Panel59.Location = New System.Drawing.Point(397, 412)
+        Me.Panel59.Size = New System.Drawing.Size(65, 39)
         Me.Panel59.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel59.Name = "Panel59"
         '
@@ -1226,7 +1226,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label51.AutoSize = False
         Me.Label51.Location = New System.Drawing.Point(0, 1)
-        Me.Label51.Size = New System.Drawing.Size(65, 16)
+        Me.Label51.Size = New System.Drawing.Size(63, 16)
         Me.Label51.Text = "1099-MISC 95"
         Me.Label51.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label51.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1234,7 +1234,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099Misc
         '
-        Me.IrsFormData1099Misc.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099Misc.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099Misc.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099Misc.UseVisualStyleBackColor = True
         Me.IrsFormData1099Misc.Name = "IrsFormData1099Misc"
@@ -1244,8 +1244,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel58.Controls.Add(Me.Label55)
         Me.Panel58.Controls.Add(Me.IrsFormData1099Nec)
-        Me.Panel58.Location = New System.Drawing.Point(476, 412)
-        Me.Panel58.Size = New System.Drawing.Size(67, 39)
+        Me.Panel58.Location = New System.Drawing.Point(463, 412)
+        Me.Panel58.Size = New System.Drawing.Size(65, 39)
         Me.Panel58.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel58.Name = "Panel58"
         '
@@ -1253,7 +1253,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label55.AutoSize = False
         Me.Label55.Location = New System.Drawing.Point(0, 1)
-        Me.Label55.Size = New System.Drawing.Size(65, 16)
+        Me.Label55.Size = New System.Drawing.Size(63, 16)
         Me.Label55.Text = "1099-NEC 71"
         Me.Label55.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label55.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1261,7 +1261,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099Nec
         '
-        Me.IrsFormData1099Nec.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099Nec.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099Nec.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099Nec.UseVisualStyleBackColor = True
         Me.IrsFormData1099Nec.Name = "IrsFormData1099Nec"
@@ -1271,8 +1271,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel57.Controls.Add(Me.Label50)
         Me.Panel57.Controls.Add(Me.IrsFormData1099Oid)
-        Me.Panel57.Location = New System.Drawing.Point(544, 412)
-        Me.Panel57.Size = New System.Drawing.Size(67, 39)
+        Me.Panel57.Location = New System.Drawing.Point(529, 412)
+        Me.Panel57.Size = New System.Drawing.Size(65, 39)
         Me.Panel57.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel57.Name = "Panel57"
         '
@@ -1280,7 +1280,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label50.AutoSize = False
         Me.Label50.Location = New System.Drawing.Point(0, 1)
-        Me.Label50.Size = New System.Drawing.Size(65, 16)
+        Me.Label50.Size = New System.Drawing.Size(63, 16)
         Me.Label50.Text = "1099-OID 96"
         Me.Label50.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label50.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1288,7 +1288,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099Oid
         '
-        Me.IrsFormData1099Oid.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099Oid.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099Oid.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099Oid.UseVisualStyleBackColor = True
         Me.IrsFormData1099Oid.Name = "IrsFormData1099Oid"
@@ -1298,8 +1298,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel56.Controls.Add(Me.Label49)
         Me.Panel56.Controls.Add(Me.IrsFormData1099Patr)
-        Me.Panel56.Location = New System.Drawing.Point(612, 412)
-        Me.Panel56.Size = New System.Drawing.Size(67, 39)
+        Me.Panel56.Location = New System.Drawing.Point(595, 412)
+        Me.Panel56.Size = New System.Drawing.Size(65, 39)
         Me.Panel56.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel56.Name = "Panel56"
         '
@@ -1307,7 +1307,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label49.AutoSize = False
         Me.Label49.Location = New System.Drawing.Point(0, 1)
-        Me.Label49.Size = New System.Drawing.Size(65, 16)
+        Me.Label49.Size = New System.Drawing.Size(63, 16)
         Me.Label49.Text = "1099-PATR 97"
         Me.Label49.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label49.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1315,7 +1315,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099Patr
         '
-        Me.IrsFormData1099Patr.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099Patr.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099Patr.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099Patr.UseVisualStyleBackColor = True
         Me.IrsFormData1099Patr.Name = "IrsFormData1099Patr"
@@ -1325,8 +1325,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel55.Controls.Add(Me.Label29)
         Me.Panel55.Controls.Add(Me.IrsFormData1099Q)
-        Me.Panel55.Location = New System.Drawing.Point(680, 412)
-        Me.Panel55.Size = New System.Drawing.Size(67, 39)
+        Me.Panel55.Location = New System.Drawing.Point(661, 412)
+        Me.Panel55.Size = New System.Drawing.Size(65, 39)
         Me.Panel55.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel55.Name = "Panel55"
         '
@@ -1334,7 +1334,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label29.AutoSize = False
         Me.Label29.Location = New System.Drawing.Point(0, 1)
-        Me.Label29.Size = New System.Drawing.Size(65, 16)
+        Me.Label29.Size = New System.Drawing.Size(63, 16)
         Me.Label29.Text = "1099-Q 31"
         Me.Label29.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label29.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1342,7 +1342,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099Q
         '
-        Me.IrsFormData1099Q.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099Q.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099Q.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099Q.UseVisualStyleBackColor = True
         Me.IrsFormData1099Q.Name = "IrsFormData1099Q"
@@ -1352,8 +1352,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel54.Controls.Add(Me.Label38)
         Me.Panel54.Controls.Add(Me.IrsFormData1099QA)
-        Me.Panel54.Location = New System.Drawing.Point(748, 412)
-        Me.Panel54.Size = New System.Drawing.Size(67, 39)
+        Me.Panel54.Location = New System.Drawing.Point(727, 412)
+        Me.Panel54.Size = New System.Drawing.Size(65, 39)
         Me.Panel54.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel54.Name = "Panel54"
         '
@@ -1361,7 +1361,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label38.AutoSize = False
         Me.Label38.Location = New System.Drawing.Point(0, 1)
-        Me.Label38.Size = New System.Drawing.Size(65, 16)
+        Me.Label38.Size = New System.Drawing.Size(63, 16)
         Me.Label38.Text = "1099-QA 1A"
         Me.Label38.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label38.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1369,7 +1369,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099QA
         '
-        Me.IrsFormData1099QA.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099QA.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099QA.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099QA.UseVisualStyleBackColor = True
         Me.IrsFormData1099QA.Name = "IrsFormData1099QA"
@@ -1379,8 +1379,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel53.Controls.Add(Me.Label31)
         Me.Panel53.Controls.Add(Me.IrsFormData1099R)
-        Me.Panel53.Location = New System.Drawing.Point(0, 452)
-        Me.Panel53.Size = New System.Drawing.Size(67, 39)
+        Me.Panel53.Location = New System.Drawing.Point(1, 452)
+        Me.Panel53.Size = New System.Drawing.Size(65, 39)
         Me.Panel53.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel53.Name = "Panel53"
         '
@@ -1388,7 +1388,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label31.AutoSize = False
         Me.Label31.Location = New System.Drawing.Point(0, 1)
-        Me.Label31.Size = New System.Drawing.Size(65, 16)
+        Me.Label31.Size = New System.Drawing.Size(63, 16)
         Me.Label31.Text = "1099-R 98"
         Me.Label31.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label31.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1396,7 +1396,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099R
         '
-        Me.IrsFormData1099R.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099R.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099R.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099R.UseVisualStyleBackColor = True
         Me.IrsFormData1099R.Name = "IrsFormData1099R"
@@ -1406,8 +1406,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel52.Controls.Add(Me.Label28)
         Me.Panel52.Controls.Add(Me.IrsFormData1099S)
-        Me.Panel52.Location = New System.Drawing.Point(68, 452)
-        Me.Panel52.Size = New System.Drawing.Size(67, 39)
+        Me.Panel52.Location = New System.Drawing.Point(67, 452)
+        Me.Panel52.Size = New System.Drawing.Size(65, 39)
         Me.Panel52.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel52.Name = "Panel52"
         '
@@ -1415,7 +1415,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label28.AutoSize = False
         Me.Label28.Location = New System.Drawing.Point(0, 1)
-        Me.Label28.Size = New System.Drawing.Size(65, 16)
+        Me.Label28.Size = New System.Drawing.Size(63, 16)
         Me.Label28.Text = "1099-S 75"
         Me.Label28.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label28.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1423,7 +1423,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099S
         '
-        Me.IrsFormData1099S.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099S.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099S.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099S.UseVisualStyleBackColor = True
         Me.IrsFormData1099S.Name = "IrsFormData1099S"
@@ -1433,8 +1433,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel47.Controls.Add(Me.Label47)
         Me.Panel47.Controls.Add(Me.IrsFormData1099Sa)
-        Me.Panel47.Location = New System.Drawing.Point(136, 452)
-        Me.Panel47.Size = New System.Drawing.Size(67, 39)
+        Me.Panel47.Location = New System.Drawing.Point(133, 452)
+        Me.Panel47.Size = New System.Drawing.Size(65, 39)
         Me.Panel47.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel47.Name = "Panel47"
         '
@@ -1442,7 +1442,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label47.AutoSize = False
         Me.Label47.Location = New System.Drawing.Point(0, 1)
-        Me.Label47.Size = New System.Drawing.Size(65, 16)
+        Me.Label47.Size = New System.Drawing.Size(63, 16)
         Me.Label47.Text = "1099-SA 94"
         Me.Label47.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label47.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1450,7 +1450,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099Sa
         '
-        Me.IrsFormData1099Sa.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099Sa.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099Sa.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099Sa.UseVisualStyleBackColor = True
         Me.IrsFormData1099Sa.Name = "IrsFormData1099Sa"
@@ -1460,8 +1460,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel46.Controls.Add(Me.Label7)
         Me.Panel46.Controls.Add(Me.IrsFormData1099SB)
-        Me.Panel46.Location = New System.Drawing.Point(204, 452)
-        Me.Panel46.Size = New System.Drawing.Size(67, 39)
+        Me.Panel46.Location = New System.Drawing.Point(199, 452)
+        Me.Panel46.Size = New System.Drawing.Size(65, 39)
         Me.Panel46.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel46.Name = "Panel46"
         '
@@ -1469,7 +1469,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label7.AutoSize = False
         Me.Label7.Location = New System.Drawing.Point(0, 1)
-        Me.Label7.Size = New System.Drawing.Size(65, 16)
+        Me.Label7.Size = New System.Drawing.Size(63, 16)
         Me.Label7.Text = "1099-SB 43"
         Me.Label7.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label7.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1477,7 +1477,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData1099SB
         '
-        Me.IrsFormData1099SB.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData1099SB.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData1099SB.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData1099SB.UseVisualStyleBackColor = True
         Me.IrsFormData1099SB.Name = "IrsFormData1099SB"
@@ -1487,8 +1487,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel39.Controls.Add(Me.Label44)
         Me.Panel39.Controls.Add(Me.IrsFormData3921)
-        Me.Panel39.Location = New System.Drawing.Point(272, 452)
-        Me.Panel39.Size = New System.Drawing.Size(67, 39)
+        Me.Panel39.Location = New System.Drawing.Point(265, 452)
+        Me.Panel39.Size = New System.Drawing.Size(65, 39)
         Me.Panel39.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel39.Name = "Panel39"
         '
@@ -1496,7 +1496,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label44.AutoSize = False
         Me.Label44.Location = New System.Drawing.Point(0, 1)
-        Me.Label44.Size = New System.Drawing.Size(65, 16)
+        Me.Label44.Size = New System.Drawing.Size(63, 16)
         Me.Label44.Text = "3921 25"
         Me.Label44.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label44.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1504,7 +1504,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData3921
         '
-        Me.IrsFormData3921.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData3921.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData3921.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData3921.UseVisualStyleBackColor = True
         Me.IrsFormData3921.Name = "IrsFormData3921"
@@ -1514,8 +1514,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel38.Controls.Add(Me.Label39)
         Me.Panel38.Controls.Add(Me.IrsFormData3922)
-        Me.Panel38.Location = New System.Drawing.Point(340, 452)
-        Me.Panel38.Size = New System.Drawing.Size(67, 39)
+        Me.Panel38.Location = New System.Drawing.Point(331, 452)
+        Me.Panel38.Size = New System.Drawing.Size(65, 39)
         Me.Panel38.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel38.Name = "Panel38"
         '
@@ -1523,7 +1523,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label39.AutoSize = False
         Me.Label39.Location = New System.Drawing.Point(0, 1)
-        Me.Label39.Size = New System.Drawing.Size(65, 16)
+        Me.Label39.Size = New System.Drawing.Size(63, 16)
         Me.Label39.Text = "3922 26"
         Me.Label39.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label39.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1531,7 +1531,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData3922
         '
-        Me.IrsFormData3922.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData3922.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData3922.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData3922.UseVisualStyleBackColor = True
         Me.IrsFormData3922.Name = "IrsFormData3922"
@@ -1541,8 +1541,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel37.Controls.Add(Me.Label30)
         Me.Panel37.Controls.Add(Me.IrsFormData5498)
-        Me.Panel37.Location = New System.Drawing.Point(408, 452)
-        Me.Panel37.Size = New System.Drawing.Size(67, 39)
+        Me.Panel37.Location = New System.Drawing.Point(397, 452)
+        Me.Panel37.Size = New System.Drawing.Size(65, 39)
         Me.Panel37.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel37.Name = "Panel37"
         '
@@ -1550,7 +1550,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label30.AutoSize = False
         Me.Label30.Location = New System.Drawing.Point(0, 1)
-        Me.Label30.Size = New System.Drawing.Size(65, 16)
+        Me.Label30.Size = New System.Drawing.Size(63, 16)
         Me.Label30.Text = "5498 28"
         Me.Label30.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label30.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1558,7 +1558,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData5498
         '
-        Me.IrsFormData5498.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData5498.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData5498.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData5498.UseVisualStyleBackColor = True
         Me.IrsFormData5498.Name = "IrsFormData5498"
@@ -1568,8 +1568,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel36.Controls.Add(Me.Label45)
         Me.Panel36.Controls.Add(Me.IrsFormData5498Esa)
-        Me.Panel36.Location = New System.Drawing.Point(476, 452)
-        Me.Panel36.Size = New System.Drawing.Size(67, 39)
+        Me.Panel36.Location = New System.Drawing.Point(463, 452)
+        Me.Panel36.Size = New System.Drawing.Size(65, 39)
         Me.Panel36.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel36.Name = "Panel36"
         '
@@ -1577,7 +1577,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label45.AutoSize = False
         Me.Label45.Location = New System.Drawing.Point(0, 1)
-        Me.Label45.Size = New System.Drawing.Size(65, 16)
+        Me.Label45.Size = New System.Drawing.Size(63, 16)
         Me.Label45.Text = "5498-ESA 72"
         Me.Label45.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label45.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1585,7 +1585,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData5498Esa
         '
-        Me.IrsFormData5498Esa.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData5498Esa.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData5498Esa.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData5498Esa.UseVisualStyleBackColor = True
         Me.IrsFormData5498Esa.Name = "IrsFormData5498Esa"
@@ -1595,8 +1595,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel63.Controls.Add(Me.Label48)
         Me.Panel63.Controls.Add(Me.IrsFormData5498QA)
-        Me.Panel63.Location = New System.Drawing.Point(544, 452)
-        Me.Panel63.Size = New System.Drawing.Size(67, 39)
+        Me.Panel63.Location = New System.Drawing.Point(529, 452)
+        Me.Panel63.Size = New System.Drawing.Size(65, 39)
         Me.Panel63.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel63.Name = "Panel63"
         '
@@ -1604,7 +1604,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label48.AutoSize = False
         Me.Label48.Location = New System.Drawing.Point(0, 1)
-        Me.Label48.Size = New System.Drawing.Size(65, 16)
+        Me.Label48.Size = New System.Drawing.Size(63, 16)
         Me.Label48.Text = "5498-QA 2A"
         Me.Label48.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label48.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1612,7 +1612,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData5498QA
         '
-        Me.IrsFormData5498QA.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData5498QA.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData5498QA.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData5498QA.UseVisualStyleBackColor = True
         Me.IrsFormData5498QA.Name = "IrsFormData5498QA"
@@ -1622,8 +1622,8 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Panel61.Controls.Add(Me.Label46)
         Me.Panel61.Controls.Add(Me.IrsFormData5498Sa)
-        Me.Panel61.Location = New System.Drawing.Point(612, 452)
-        Me.Panel61.Size = New System.Drawing.Size(67, 39)
+        Me.Panel61.Location = New System.Drawing.Point(595, 452)
+        Me.Panel61.Size = New System.Drawing.Size(65, 39)
         Me.Panel61.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel61.Name = "Panel61"
         '
@@ -1631,7 +1631,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label46.AutoSize = False
         Me.Label46.Location = New System.Drawing.Point(0, 1)
-        Me.Label46.Size = New System.Drawing.Size(65, 16)
+        Me.Label46.Size = New System.Drawing.Size(63, 16)
         Me.Label46.Text = "5498-SA 27"
         Me.Label46.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label46.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -1639,7 +1639,7 @@ Partial Public Class IrsForm1096Uc
         '
         'IrsFormData5498Sa
         '
-        Me.IrsFormData5498Sa.Location = New System.Drawing.Point(24, 18)
+        Me.IrsFormData5498Sa.Location = New System.Drawing.Point(23, 18)
         Me.IrsFormData5498Sa.Size = New System.Drawing.Size(18, 18)
         Me.IrsFormData5498Sa.UseVisualStyleBackColor = True
         Me.IrsFormData5498Sa.Name = "IrsFormData5498Sa"
@@ -1648,7 +1648,7 @@ Partial Public Class IrsForm1096Uc
         'Label57
         '
         Me.Label57.AutoSize = False
-        Me.Label57.Location = New System.Drawing.Point(680, 494)
+        Me.Label57.Location = New System.Drawing.Point(664, 494)
         Me.Label57.Size = New System.Drawing.Size(136, 16)
         Me.Label57.Text = "Form 1096 (2021)"
         Me.Label57.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold)
@@ -1665,7 +1665,7 @@ Partial Public Class IrsForm1096Uc
         Me.Panel13.Controls.Add(Me.Label12)
         Me.Panel13.Controls.Add(Me.Panel25)
         Me.Panel13.Location = New System.Drawing.Point(0, 514)
-        Me.Panel13.Size = New System.Drawing.Size(820, 62)
+        Me.Panel13.Size = New System.Drawing.Size(800, 62)
         Me.Panel13.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.Panel13.Name = "Panel13"
         '
@@ -1673,7 +1673,7 @@ Partial Public Class IrsForm1096Uc
         '
         Me.Label20.AutoSize = False
         Me.Label20.Location = New System.Drawing.Point(4, 2)
-        Me.Label20.Size = New System.Drawing.Size(810, 26)
+        Me.Label20.Size = New System.Drawing.Size(790, 26)
         Me.Label20.Text = "Under penalties of perjury, I declare that I have examined this return and accompanying documents and, to the best of my knowledge and belief, they are true, correct, and complete."
         Me.Label20.Font = New System.Drawing.Font("Microsoft Sans Serif", 6.75!)
         Me.Label20.Name = "Label20"
@@ -1689,21 +1689,21 @@ Partial Public Class IrsForm1096Uc
         'Panel23
         '
         Me.Panel23.Location = New System.Drawing.Point(96, 48)
-        Me.Panel23.Size = New System.Drawing.Size(300, 1)
+        Me.Panel23.Size = New System.Drawing.Size(290, 1)
         Me.Panel23.BackColor = System.Drawing.Color.Black
         Me.Panel23.Name = "Panel23"
         '
         'Label11
         '
         Me.Label11.AutoSize = False
-        Me.Label11.Location = New System.Drawing.Point(404, 36)
+        Me.Label11.Location = New System.Drawing.Point(394, 36)
         Me.Label11.Size = New System.Drawing.Size(40, 14)
         Me.Label11.Text = "Title"
         Me.Label11.Name = "Label11"
         '
         'Panel24
         '
-        Me.Panel24.Location = New System.Drawing.Point(446, 48)
+        Me.Panel24.Location = New System.Drawing.Point(436, 48)
         Me.Panel24.Size = New System.Drawing.Size(200, 1)
         Me.Panel24.BackColor = System.Drawing.Color.Black
         Me.Panel24.Name = "Panel24"
@@ -1711,15 +1711,15 @@ Partial Public Class IrsForm1096Uc
         'Label12
         '
         Me.Label12.AutoSize = False
-        Me.Label12.Location = New System.Drawing.Point(654, 36)
+        Me.Label12.Location = New System.Drawing.Point(644, 36)
         Me.Label12.Size = New System.Drawing.Size(40, 14)
         Me.Label12.Text = "Date"
         Me.Label12.Name = "Label12"
         '
         'Panel25
         '
-        Me.Panel25.Location = New System.Drawing.Point(696, 48)
-        Me.Panel25.Size = New System.Drawing.Size(116, 1)
+        Me.Panel25.Location = New System.Drawing.Point(686, 48)
+        Me.Panel25.Size = New System.Drawing.Size(106, 1)
         Me.Panel25.BackColor = System.Drawing.Color.Black
         Me.Panel25.Name = "Panel25"
         '
@@ -1745,49 +1745,48 @@ Partial Public Class IrsForm1096Uc
         'Panel26
         '
         Me.Panel26.Location = New System.Drawing.Point(0, 46)
-        Me.Panel26.Size = New System.Drawing.Size(820, 1)
+        Me.Panel26.Size = New System.Drawing.Size(800, 1)
         Me.Panel26.BackColor = System.Drawing.Color.Gray
         Me.Panel26.Name = "Panel26"
         '
         'Panel27
         '
         Me.Panel27.Location = New System.Drawing.Point(0, 298)
-        Me.Panel27.Size = New System.Drawing.Size(820, 1)
+        Me.Panel27.Size = New System.Drawing.Size(800, 1)
         Me.Panel27.BackColor = System.Drawing.Color.Gray
         Me.Panel27.Name = "Panel27"
         '
         'Panel28
         '
         Me.Panel28.Location = New System.Drawing.Point(0, 352)
-        Me.Panel28.Size = New System.Drawing.Size(820, 1)
+        Me.Panel28.Size = New System.Drawing.Size(800, 1)
         Me.Panel28.BackColor = System.Drawing.Color.Gray
         Me.Panel28.Name = "Panel28"
         '
         'Panel29
         '
         Me.Panel29.Location = New System.Drawing.Point(0, 370)
-        Me.Panel29.Size = New System.Drawing.Size(820, 1)
+        Me.Panel29.Size = New System.Drawing.Size(800, 1)
         Me.Panel29.BackColor = System.Drawing.Color.Gray
         Me.Panel29.Name = "Panel29"
         '
         'Panel30
         '
         Me.Panel30.Location = New System.Drawing.Point(0, 512)
-        Me.Panel30.Size = New System.Drawing.Size(820, 1)
+        Me.Panel30.Size = New System.Drawing.Size(800, 1)
         Me.Panel30.BackColor = System.Drawing.Color.Gray
         Me.Panel30.Name = "Panel30"
         '
         'Panel5
         '
-        Me.Panel5.Location = New System.Drawing.Point(502, 48)
-        Me.Panel5.Size = New System.Drawing.Size(1, 248)
+        Me.Panel5.Location = New System.Drawing.Point(492, 48)
+        Me.Panel5.Size = New System.Drawing.Size(1, 250)
         Me.Panel5.BackColor = System.Drawing.Color.Gray
         Me.Panel5.Name = "Panel5"
         '
         'IrsForm1096Uc
         '
-        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.Controls.Add(Me.Panel1)
         Me.Controls.Add(Me.Panel2)
         Me.Controls.Add(Me.Panel3)
@@ -1839,7 +1838,7 @@ Partial Public Class IrsForm1096Uc
         Me.Controls.Add(Me.Panel30)
         Me.Controls.Add(Me.Panel5)
         Me.Name = "IrsForm1096Uc"
-        Me.Size = New System.Drawing.Size(822, 598)
+        Me.Size = New System.Drawing.Size(802, 598)
         Me.Panel1.ResumeLayout(False)
         Me.Panel1.PerformLayout()
         Me.Panel2.ResumeLayout(False)

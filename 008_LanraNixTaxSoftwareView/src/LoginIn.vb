@@ -24,6 +24,7 @@ Public Class LoginIn
     Friend WithEvents cboPayer As ComboBox
     Friend lvForms As ListView
     Friend WithEvents btnEfile As Button
+    Friend WithEvents btnClose As Button
 
     Friend Sub New(vm As MdiHostVm, host As MdiHost, mode As String)
         _vm = vm
@@ -42,15 +43,17 @@ Public Class LoginIn
         cboPayer = New ComboBox With {.Location = New Point(12, 10), .Size = New Size(400, 24), .DropDownStyle = ComboBoxStyle.DropDownList,
                                       .Visible = mode = "ElectronicFiling"}
         lvForms = New ListView With {.Location = New Point(12, 42), .Size = New Size(660, 300), .View = System.Windows.Forms.View.Details, .FullRowSelect = True,
-                                     .CheckBoxes = mode = "ElectronicFiling", .Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right}
+                                     .CheckBoxes = mode = "ElectronicFiling"}
         btnEfile = New Button With {.Text = "E-file Checked Forms", .Location = New Point(12, 352), .Size = New Size(160, 28),
-                                    .Visible = mode = "ElectronicFiling", .Anchor = AnchorStyles.Bottom Or AnchorStyles.Left}
+                                    .Visible = mode = "ElectronicFiling"}
+        btnClose = New Button With {.Text = "Close", .Location = New Point(582, 352), .Size = New Size(90, 28)}
         pnlWork = New Panel With {.Dock = DockStyle.Fill, .Visible = False}
-        pnlWork.Controls.AddRange(New Control() {cboPayer, lvForms, btnEfile})
+        pnlWork.Controls.AddRange(New Control() {cboPayer, lvForms, btnEfile, btnClose})
 
         Controls.AddRange(New Control() {pnlWork, pnlLogin})
         AcceptButton = btnLogin
         CancelButton = btnCancel
+        If txtUserId.Text <> "" Then ActiveControl = txtPassword
         ClientSize = New Size(380, 156)
         MaximizeBox = False
         MinimizeBox = False
@@ -67,7 +70,7 @@ Public Class LoginIn
         End Select
     End Sub
 
-    Private Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click
+    Private Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click, btnClose.Click
         Close()
     End Sub
 
@@ -111,7 +114,7 @@ Public Class LoginIn
         pnlLogin.Visible = False
         pnlWork.Visible = True
         AcceptButton = Nothing
-        FormBorderStyle = FormBorderStyle.Sizable
+        CancelButton = btnClose
         ClientSize = New Size(684, 392)
         CenterToScreen()
         If _mode = "ElectronicFiling" Then
@@ -123,8 +126,8 @@ Public Class LoginIn
                 cboPayer.SelectedIndex = 0
             End If
         Else
-            lvForms.Columns.Add("#", 40) : lvForms.Columns.Add("Form", 80) : lvForms.Columns.Add("Payer", 160)
-            lvForms.Columns.Add("Recipient", 160) : lvForms.Columns.Add("Status", 200) : lvForms.Columns.Add("Submitted (UTC)", 150)
+            lvForms.Columns.Add("#", 40) : lvForms.Columns.Add("Form", 80) : lvForms.Columns.Add("Payer", 130)
+            lvForms.Columns.Add("Recipient", 130) : lvForms.Columns.Add("Status", 140) : lvForms.Columns.Add("Submitted (UTC)", 130)
             Dim list = If(_mode = "EfileProgress", _vm.GetEfileProgress(), _vm.GetEfileStatuses())
             For Each s In list
                 lvForms.Items.Add(New ListViewItem({s.SubmissionId, s.FormType, s.PayerName, s.RecipientName,

@@ -66,4 +66,22 @@ Public Class EfileTests
         Assert.Equal({"Received", "Rejected"}, vm.GetEfileStatuses().Select(Function(s) s.Status))
         Assert.Equal({"1"}, vm.GetEfileProgress().Select(Function(s) s.RecordId))
     End Sub
+
+    <Fact>
+    Public Sub ExportSendsEveryPayerWithItsRecipients()
+        Dim vm = NewAccount("cy")
+        Dim payer As New FilerVm With {.EntityName1 = "Acme", .TaxId = "12-3456789",
+            .EntityAddress = New AddressInfo With {.AddressLine1 = "1 Main St", .City = "Austin", .StateOrProvince = "TX", .PostalCode = "78701"}}
+        payer.Save()
+        For Each name In {"Bo Smith", "Cy Jones"}
+            Dim recipient As New RecipientVm With {.ParentFilerVm = payer, .EntityName1 = name, .TaxId = "123-45-6789",
+                .EntityAddress = New AddressInfo With {.AddressLine1 = "2 Oak Ave", .City = "Dallas", .StateOrProvince = "TX", .PostalCode = "75201"}}
+            recipient.Save()
+        Next
+
+        vm.CreateExportPayerTable()
+
+        Assert.Equal("123456789", vm.ExportPayerTable.Rows(1)("RecipientTin"))
+        Assert.StartsWith("1 payer(s) and 2 recipient(s)", vm.ExportPayerList())
+    End Sub
 End Class

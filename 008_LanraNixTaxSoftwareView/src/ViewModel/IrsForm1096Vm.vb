@@ -17,9 +17,12 @@ Namespace Global.LanraNix.TaxSoftware.ViewModel
         Public Property ContactFaxNum As String
         Public Property TotalAmout As String
         Public Property Federal As String
-        ''' <summary>The folder of the program that holds the IRS instructions, and the 1096's.</summary>
-        Public ReadOnly Property StrFolder As String = "Instructions"
-        Public ReadOnly Property F1096Instruction As String = "i1096.pdf"
+        ''' <summary>
+        ''' The folder of the program that holds the IRS instructions, and the 1096's (Form 1096 is
+        ''' explained in the General Instructions for Information Returns).
+        ''' </summary>
+        Public ReadOnly Property StrFolder As String = "Help\Instructions"
+        Public ReadOnly Property F1096Instruction As String = "General Instructions for Information Returns.html"
 
         Public Sub New(recipientVm As RecipientVm)
             CurrRecipientVm = recipientVm

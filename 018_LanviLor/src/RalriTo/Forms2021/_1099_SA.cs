@@ -293,20 +293,6 @@ namespace RalriTo.Forms2021
         }
 
         /// <summary>
-        /// Records one failed result per field name when the condition is true.
-        /// </summary>
-        private void ValidateTrue(bool trueExpression, string message, params string[] fields)
-        {
-            if (trueExpression)
-            {
-                foreach (var field in fields)
-                {
-                    _formErrors.Add(new ValidatorResult(false, message, field));
-                }
-            }
-        }
-
-        /// <summary>
         /// The "#" suffix on each name must match the field names in the printable form template.
         /// </summary>
         public List<FieldData> ToFieldData()

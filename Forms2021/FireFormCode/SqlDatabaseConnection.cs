@@ -5,7 +5,7 @@ using FireFormInterfaces;
 namespace FireFormCode
 {
     /// <summary>
-    /// The SQL Server connection, and the transaction when one is open, that the
+    /// The SQL Server connection, and the transaction when the caller set one, that the
     /// *_DatabaseOperations classes run on.
     /// </summary>
     public class SqlDatabaseConnection : IDatabaseConnection, IDisposable
@@ -16,32 +16,7 @@ namespace FireFormCode
         }
 
         public SqlConnection Connection { get; }
-        public SqlTransaction Transaction { get; private set; }
-
-        /// <summary>
-        /// Opens the connection if needed and starts a transaction; operations given this
-        /// connection afterwards join it.
-        /// </summary>
-        public void BeginTransaction()
-        {
-            if (Connection.State != System.Data.ConnectionState.Open)
-            {
-                Connection.Open();
-            }
-            Transaction = Connection.BeginTransaction();
-        }
-
-        public void Commit()
-        {
-            Transaction.Commit();
-            Transaction = null;
-        }
-
-        public void Rollback()
-        {
-            Transaction.Rollback();
-            Transaction = null;
-        }
+        public SqlTransaction Transaction { get; set; }
 
         public void Dispose()
         {

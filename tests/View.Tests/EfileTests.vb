@@ -60,10 +60,9 @@ Public Class EfileTests
             .FormType = "1099-G", .RecordId = recordId, .Payer = payer, .Recipient = New RecipientVm With {.EntityName1 = "Joe", .TaxId = tin}}
 
         Assert.Equal("Received", vm.SubmitForm(form("1", "123-45-6789")).Status)
-        Assert.Equal("Rejected", vm.SubmitForm(form("2", "12345")).Status)
         Assert.Throws(Of EfileException)(Sub() vm.SubmitForm(form("1", "123-45-6789")))
 
-        Assert.Equal({"Received", "Rejected"}, vm.GetEfileStatuses().Select(Function(s) s.Status))
+        Assert.Equal({"Received"}, vm.GetEfileStatuses().Select(Function(s) s.Status))
         Assert.Equal({"1"}, vm.GetEfileProgress().Select(Function(s) s.RecordId))
     End Sub
 

@@ -1,13 +1,22 @@
 Namespace Global.LanraNix.TaxSoftware.ViewModel
 
     ''' <summary>
-    ''' The form lists' shared tables. Started for the build of the program's start; the form
-    ''' lists issue (DataList, IrsForm1096Uc) completes it (DtFiler and the rest).
+    ''' The form lists' shared tables: the payer of the open form list (one row of Filer, with
+    ''' its Id also as filerId) and the tax totals.
     ''' </summary>
-    Partial Public Class BaseIrsFormVm
+    Public Class BaseIrsFormVm
         Inherits BaseVm
 
         ''' <summary>The tax totals of the open form list (number of forms, withholding, amount).</summary>
         Public Shared DtTax As New DataTable()
+        Public Shared DtFiler As New DataTable()
+
+        ''' <summary>Gives DtTax its columns (number of forms, federal tax withheld, total amount).</summary>
+        Protected Shared Sub EnsureTaxColumns()
+            If DtTax.Columns.Count > 0 Then Return
+            DtTax.Columns.Add("totalForms", GetType(Integer))
+            DtTax.Columns.Add("FederalIncomeTaxWithheld", GetType(Decimal))
+            DtTax.Columns.Add("TotalAmount", GetType(Decimal))
+        End Sub
     End Class
 End Namespace

@@ -110,9 +110,4 @@ Namespace Global.LanraNix.TaxSoftware.ViewModel
         End Function
     End Module
 
-    ' The country of an address (two-letter code; US when empty).
-    Partial Public Class AddressInfo
-        Public Property CountryCode As String
-    End Class
-
 End Namespace

@@ -99,24 +99,6 @@ namespace Forms2021.Tests.Database
             }
         }
 
-        [Fact]
-        public void An_insert_in_a_rolled_back_transaction_leaves_no_record()
-        {
-            var ops = Operations(typeof(_1099_CAP), out var connection);
-            using (connection)
-            {
-                connection.BeginTransaction();
-                ops.SetConnection(connection);
-                Ok(ops.Insert(new List<object> { Filled(typeof(_1099_CAP), 30, 1) }));
-                connection.Rollback();
-                ops.SetConnection(connection);
-
-                var fresh = New(typeof(_1099_CAP), 30);
-                Ok(ops.Select(new List<object> { fresh }));
-                AssertSameValues(New(typeof(_1099_CAP), 30), fresh);
-            }
-        }
-
         private static void Ok(DatabaseOperationResult result) => Assert.True(result.Success, result.Exception?.ToString());
 
         private IDatabaseOperations Operations(Type form, out SqlDatabaseConnection connection)

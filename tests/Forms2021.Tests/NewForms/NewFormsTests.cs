@@ -4,9 +4,7 @@ using System.IO;
 using System.Linq;
 using LanviLor;
 using LanviLor.Forms2021;
-using PdfSharp.Pdf;
-using PdfSharp.Pdf.Advanced;
-using PdfSharp.Pdf.IO;
+using Forms2021.Tests.Printing;
 using RalriTo.Forms2021;
 using Xunit;
 
@@ -17,24 +15,12 @@ namespace Forms2021.Tests.NewForms
     /// </summary>
     public class NewFormsTests
     {
-        /// <summary>Field name to value of every field on each page.</summary>
-        private static List<Dictionary<string, string>> PageFields(Stream pdf)
-        {
-            using (PdfDocument doc = PdfReader.Open(pdf, PdfDocumentOpenMode.Import))
-            {
-                return doc.Pages.Cast<PdfPage>().Select(page =>
-                    (page.Elements.GetArray("/Annots")?.Elements ?? Enumerable.Empty<PdfItem>())
-                        .Select(item => (PdfDictionary)((PdfReference)item).Value)
-                        .ToDictionary(widget => widget.Elements.GetString("/T"), widget => widget.Elements["/V"]?.ToString() ?? "")).ToList();
-            }
-        }
-
         [Fact]
         public void The_1099A_template_holds_a_field_for_every_name_of_ToFieldData_in_each_slot()
         {
             var template = typeof(Print_5146_LAA_1099A_2021_OUTPUT).Assembly.GetManifestResourceStream(Print_5146_LAA_1099A_2021_OUTPUT.RESOURCE_NAME);
 
-            var fields = PageFields(template).Single().Keys;
+            var fields = PrintTests.PageFields(template).Single().Keys;
 
             var expected = Enumerable.Range(1, Print_5146_LAA_1099A_2021_OUTPUT.FORMS_PER_PAGE)
                 .SelectMany(slot => new _1099_A().ToFieldData().Select(f => f.Name + slot));
@@ -59,7 +45,7 @@ namespace Forms2021.Tests.NewForms
         [Theory, MemberData(nameof(Forms))]
         public void A_print_class_of_each_new_form_fills_its_template_with_the_record(IPrint print, object record, string nameField, string amountField)
         {
-            var page = PageFields(print.PrintToPDF(new List<object> { record }, new PrintParameters())).Single();
+            var page = PrintTests.PageFields(print.PrintToPDF(new List<object> { record }, new PrintParameters())).Single();
 
             Assert.Equal("(Ann Lee)", page[nameField + "#1"]);
             Assert.Equal("(1200.50)", page[amountField + "#1"]);

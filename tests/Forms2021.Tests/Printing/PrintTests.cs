@@ -38,9 +38,9 @@ namespace Forms2021.Tests.Printing
         }
 
         /// <summary>Field name to value of every field on each page.</summary>
-        private static List<Dictionary<string, string>> PageFields(byte[] pdf)
+        internal static List<Dictionary<string, string>> PageFields(Stream pdf)
         {
-            using (PdfDocument doc = PdfReader.Open(new MemoryStream(pdf), PdfDocumentOpenMode.Import))
+            using (PdfDocument doc = PdfReader.Open(pdf, PdfDocumentOpenMode.Import))
             {
                 return doc.Pages.Cast<PdfPage>().Select(page =>
                     (page.Elements.GetArray("/Annots")?.Elements ?? Enumerable.Empty<PdfItem>())
@@ -59,7 +59,7 @@ namespace Forms2021.Tests.Printing
         [Fact]
         public void Records_share_pages_three_to_a_page_with_slot_numbered_fields()
         {
-            var pages = PageFields(PrintToPdf(Records(4), new PrintParameters()));
+            var pages = PageFields(new MemoryStream(PrintToPdf(Records(4), new PrintParameters())));
 
             Assert.Equal(2, pages.Count);
             Assert.Equal("(Holder 1)", pages[0]["SHAREHOLDERS_Name1_#1"]);
@@ -78,7 +78,7 @@ namespace Forms2021.Tests.Printing
         {
             var parameters = new PrintParameters { FormKind = PrintParameters.FormKindEnum.SameRecipientPerPage };
 
-            var pages = PageFields(PrintToPdf(Records(4), parameters));
+            var pages = PageFields(new MemoryStream(PrintToPdf(Records(4), parameters)));
 
             Assert.Equal(4, pages.Count);
             Assert.All(new[] { "#1", "#2", "#3" }, slot => Assert.Equal("(Holder 4)", pages[3]["SHAREHOLDERS_Name1_" + slot]));
@@ -98,7 +98,7 @@ namespace Forms2021.Tests.Printing
         {
             byte[] flat = PrintToPdf(Records(4), new PrintParameters { PrintType = PrintParameters.PrintTypeEnum.Flatten });
 
-            Assert.All(PageFields(flat), fields => Assert.Empty(fields));
+            Assert.All(PageFields(new MemoryStream(flat)), fields => Assert.Empty(fields));
             using (PdfDocument doc = PdfReader.Open(new MemoryStream(flat), PdfDocumentOpenMode.Import))
                 Assert.False(doc.Internals.Catalog.Elements.ContainsKey("/AcroForm"));
             Assert.Contains("Holder 3", PageText(flat));

@@ -168,7 +168,7 @@ namespace LanraNix.Utilities
                     UPDATE IrsFormData1099Misc SET IsStateFiling1 = 0 WHERE StateCode01 = '" + rhodeStateCode + @"';
                     UPDATE IrsFormData1099Misc SET IsStateFiling2 = 0 WHERE StateCode02 = '" + rhodeStateCode + @"';
                     UPDATE IrsFormDataW2 SET IsStateFiling1 = 0 WHERE StateCode1 = '" + rhodeStateCode + @"';
-                    UPDATE IrsFormDataW2 SET IsStateFiling1 = 0 WHERE StateCode2 = '" + rhodeStateCode + @"';
+                    UPDATE IrsFormDataW2 SET IsStateFiling2 = 0 WHERE StateCode2 = '" + rhodeStateCode + @"';
                     COMMIT;";
 
             return query;

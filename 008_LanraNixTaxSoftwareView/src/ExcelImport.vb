@@ -10,7 +10,9 @@ Public Class ExcelImport
         InitializeComponent()
         _vm = vm
         Owner = ownerForm
-        lblInfo.Text &= String.Join(", ", ExcelImportVm.Columns) & ". PayerTIN, PayerName, RecipientTIN and RecipientName are required."
+        lblInfo.Text &= String.Join(", ", ExcelImportVm.Columns) & ". PayerTIN, PayerName, RecipientTIN and RecipientName are required. " &
+            "A row with a FormType (1099-G, W-2G, ... as the Tax Forms menu names them) stores that recipient's form too, " &
+            "its boxes in columns named as the form's boxes (Unemployment_compensation_, Federal_tax_withheld_, ...)."
     End Sub
 
     Private Sub btnBrowse_Click(sender As Object, e As EventArgs) Handles btnBrowse.Click

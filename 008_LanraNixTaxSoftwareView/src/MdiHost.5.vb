@@ -94,10 +94,15 @@ Partial Class MdiHost
         Return UpdaterStatus.UpToDate
     End Function
 
-    ''' <summary>The newest downloaded update, or Nothing.</summary>
+    ''' <summary>
+    ''' The update being downloaded (as the .msi its .part file becomes, whose name holds its MD5),
+    ''' else the newest downloaded update, or Nothing.
+    ''' </summary>
     Friend Function GetUpdater() As FileInfo
         Dim folder As New DirectoryInfo(UpdateFolder)
         If Not folder.Exists Then Return Nothing
+        Dim part = folder.GetFiles("*.part").OrderByDescending(Function(f) f.LastWriteTimeUtc).FirstOrDefault()
+        If part IsNot Nothing Then Return New FileInfo(Path.ChangeExtension(part.FullName, Nothing))
         Return folder.GetFiles("*.msi").OrderByDescending(Function(f) f.LastWriteTimeUtc).FirstOrDefault()
     End Function
 

@@ -59,7 +59,7 @@ Public Class TaxPrint
         Try
             Cursor = Cursors.WaitCursor
             For Each entry In _vm.StoredForms(payer, CStr(cbFormType.SelectedItem))
-                clbForms.Items.Add(entry, entry.IsReady)
+                clbForms.SetItemChecked(clbForms.Items.Add(entry), entry.IsReady)
             Next
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, Text)

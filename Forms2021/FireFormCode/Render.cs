@@ -15,7 +15,7 @@ namespace FireFormCode
     /// Prints PDF files on the default printer: every page of every file, in order, as one print
     /// job. Each page is rendered to an image (PDFium, through Docnet.Core) and drawn shifted by
     /// the offset and grown by the size offset (both in hundredths of an inch), so the text lands
-    /// on the boxes of pre-printed paper.
+    /// on the boxes of pre-printed paper. The files are deleted once printed.
     /// </summary>
     public class Render
     {
@@ -34,6 +34,20 @@ namespace FireFormCode
         }
 
         public void PrintPdf()
+        {
+            try
+            {
+                PrintPages();
+            }
+            finally
+            {
+                // The page files are temporary (Generate.SaveToFiles); nothing keeps them.
+                foreach (string file in files)
+                    File.Delete(file);
+            }
+        }
+
+        private void PrintPages()
         {
             var pages = new List<KeyValuePair<string, int>>();
             foreach (string file in files)

@@ -2,6 +2,7 @@ Imports System.Diagnostics
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
+Imports ClosedXML.Excel
 Imports LanraNix.TaxSoftware.ViewModel
 Imports RalriTo.Forms2021
 Imports Xunit
@@ -123,5 +124,62 @@ Public Class FormListTests
         Assert.False(entries("Ed Invalid").IsReady)
         Assert.Contains(entries("Ed Invalid").Errors, Function(m) m.Contains("Kind of Payer"))
         Assert.False(entries("Flo Noform").IsReady)
+    End Sub
+
+    <Fact>
+    Public Sub NewFormOfEveryFormTypeShowsThePayersAndRecipientsTinNameAndAddress()
+        Dim payer = NewPayer()
+        Dim recipient = NewRecipient(payer, "Bo Smith")
+        For Each formType In FormListVm.DataClasses().Keys
+            Dim form = New FormListVm(formType).NewForm(payer, recipient)
+            ' What the form prints and e-files.
+            Dim values = CType(form.GetType().GetMethod("ToFieldData").Invoke(form, Nothing), List(Of LanviLor.FieldData)).
+                Select(Function(f) Convert.ToString(f.ObjectValue)).ToList()
+            For Each expected In {payer.TaxId, payer.EntityName1, "1 Main St", recipient.TaxId, "Smith", "2 Oak Ave"}
+                Assert.True(values.Any(Function(v) v.Contains(expected)), formType & " lacks " & expected)
+            Next
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ExcelImportStoresEachRowsFormAndListsTheRowsThatDontFit()
+        Dim existing = NewPayer()
+        existing.TaxId = "55-" & New Random().Next(1000000, 9999999)
+        existing.Save()
+        Dim newTin = "66" & New Random().Next(1000000, 9999999)
+        Dim file = Path.Combine(Path.GetTempPath(), "forms_" & Guid.NewGuid().ToString("N") & ".xlsx")
+        Dim row = Function(payerTin As String, payerName As String, tin As String, name As String, formType As String, g As Object, w As Object) _
+            New Object() {payerTin, payerName, "5 Oak Ave", "Austin", "TX", "73301", tin, name, "6 Pine Rd", "Austin", "TX", "73301", formType, g, w}
+        Dim rows = {
+            New Object() {"PayerTIN", "PayerName", "PayerAddress", "PayerCity", "PayerState", "PayerZip", "RecipientTIN", "RecipientName", "RecipientAddress",
+                          "RecipientCity", "RecipientState", "RecipientZip", "FormType", "Unemployment_compensation_", "Reportable_winnings_"},
+            row(newTin, "Beta LLC", "222-33-4444", "Carl Jones", "1099-G", 1500.25, ""),
+            row(existing.TaxId, existing.EntityName1, "333-44-5555", "Dana Lee", "1099-G", 700, ""),
+            row(existing.TaxId, existing.EntityName1, "444-55-6666", "Eve Ray", "W-2G", "", 2500),
+            row(existing.TaxId, existing.EntityName1, "555-66-7777", "Fay Ng", "1099-XYZ", 10, ""),
+            row(existing.TaxId, existing.EntityName1, "666-77-8888", "Gus Poe", "1099-G", "abc", "")}
+        Using wb As New XLWorkbook()
+            Dim ws = wb.Worksheets.Add("Forms")
+            For r = 0 To rows.Length - 1
+                For c = 0 To rows(r).Length - 1
+                    ws.Cell(r + 1, c + 1).Value = XLCellValue.FromObject(rows(r)(c))
+                Next
+            Next
+            wb.SaveAs(file)
+        End Using
+
+        Dim import As New ExcelImportVm()
+        import.Import(file)
+
+        Assert.Equal(3, import.Imported)
+        Dim amounts = Function(payer As FilerVm, formType As String, box As String) New FormListVm(formType).RecipientForms(payer).
+            Where(Function(e) e.Form IsNot Nothing).Select(Function(e) e.Recipient.EntityName1 & " " & CDec(e.Form.GetType().GetProperty(box).GetValue(e.Form)).ToString("0.00")).ToList()
+        Dim beta = FilerVm.LoadAll().Single(Function(p) p.TaxId = newTin)
+        Assert.Equal({"Carl Jones 1500.25"}, amounts(beta, "1099-G", "Unemployment_compensation_"))
+        Assert.Equal({"Dana Lee 700.00"}, amounts(existing, "1099-G", "Unemployment_compensation_"))
+        Assert.Equal({"Eve Ray 2500.00"}, amounts(existing, "W-2G", "Reportable_winnings_"))
+        Dim reasons = ImportErrorVm.LoadAll().Rows.Cast(Of DataRow)().Select(Function(r) r("Recipient") & ": " & r("Reason")).ToList()
+        Assert.Equal({"Fay Ng: Form type 1099-XYZ is not a form that can be filled in.",
+                      "Gus Poe: Unemployment_compensation_: ""abc"" is not an amount."}, reasons)
     End Sub
 End Class

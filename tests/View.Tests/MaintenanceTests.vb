@@ -81,6 +81,16 @@ Public Class MaintenanceTests
             served = "LaserLink_21.1.9.0_0123456789abcdef0123456789abcdef.msi"
             checker.CheckNewVersion()
             Assert.Equal(String.Empty, checker.NewVersionFile)
+
+            ' The update timer while an update is still being downloaded (only its .part file is there).
+            Dim part As String = Path.Combine(MdiHost.UpdateFolder, "LaserLink_21.1.10.0_0123456789abcdef0123456789abcdef.msi.part")
+            Directory.CreateDirectory(MdiHost.UpdateFolder)
+            File.WriteAllText(part, "")
+            AppDomain.CurrentDomain.SetData("DataDirectory", Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "Updates_" & Guid.NewGuid().ToString("N"))).FullName)
+            Using host As New MdiHost()
+                GetType(MdiHost).GetMethod("Timer_Tick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(host, {host, EventArgs.Empty})
+            End Using
+            File.Delete(part)
             listener.Stop()
         End Using
         settings("UpdateServiceAddress") = priorAddress

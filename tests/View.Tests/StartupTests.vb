@@ -33,6 +33,7 @@ Public Class StartupTests
         Assert.True(vm.IsDifferentVersion(appVersion))
         vm.UpdateDatabaseBeforeLaunch(appVersion)
         vm.UpdateTitleVersion(appVersion)
+        DbUtils.ExecuteSqLiteDataset(BaseVm.ConnectionString, "INSERT INTO IrsFormDataW2 (StateCode1, IsStateFiling1, StateCode2, IsStateFiling2) VALUES ('NY', 1, 'DE', 1)")
         vm.UpdateDetails(QueryBuilder.RemoveDirectStateFiling())
 
         Assert.False(vm.IsDifferentVersion(appVersion))
@@ -41,6 +42,10 @@ Public Class StartupTests
         Assert.Equal("33", Scalar("Select count(*) from FilingDeadlines"))
         Assert.Equal("0", Scalar("Select count(*) from TopDomainList"))
         Assert.Equal("False", vm.CheckRegistration())
+        ' The W-2's Delaware filing is switched off in its own slot only.
+        Assert.Equal("1|0", Scalar("Select IsStateFiling1 || '|' || IsStateFiling2 from IrsFormDataW2"))
+        ' "This is the latest version" and About show the version without the build's commit.
+        Assert.Equal("21.1.1.0", GetType(MdiHost).Assembly.GetCustomAttributes(False).OfType(Of Reflection.AssemblyInformationalVersionAttribute)().Single().InformationalVersion)
     End Sub
 
     <Fact>

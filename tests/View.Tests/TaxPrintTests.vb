@@ -72,4 +72,30 @@ Public Class TaxPrintTests
 
         Assert.Equal(TaxPrintVm.NoFormsSelected, ex.Message)
     End Sub
+
+    <Fact>
+    Public Sub FormsReadyToFileComeUpTicked()
+        Dim payer As New FilerVm With {.EntityName1 = "Tick Payer", .TaxId = "12-3456789",
+            .EntityAddress = New AddressInfo With {.AddressLine1 = "1 Main St", .City = "Austin", .StateOrProvince = "TX", .PostalCode = "78701"}}
+        payer.Save()
+        Dim list As New FormListVm("W-2C")
+        For Each name In {"Al Ready", "Bo Ready", "Cy Ready", "Di Notready"}
+            Dim recipient As New RecipientVm With {.ParentFilerVm = payer, .EntityName1 = name, .TaxId = "123-45-6789", .EntityAddress = payer.EntityAddress}
+            recipient.Save()
+            Dim form = CType(list.NewForm(payer, recipient), W_2C)
+            If name.EndsWith(" Ready") Then
+                form.Kind_of_Payer_Previous_ = "R" : form.Kind_of_Payer_Corrected_ = "R"
+                form.Kind_of_Employer_Previous_ = "N" : form.Kind_of_Employer_Corrected_ = "N"
+                form.Wages_tips_prev_ = 1000D : form.Wages_tips_corr_ = 1200D
+            End If
+            list.SaveForm(payer.Id, recipient.Id, form)
+        Next
+
+        Using window As New LanraNix.TaxSoftware.View.TaxPrint(Nothing, payer, LanraNix.TaxSoftware.Enums.IrsFormType.FormW2C)
+            window.Show()
+            Assert.Equal(4, window.clbForms.Items.Count)
+            Assert.Equal({"Al Ready", "Bo Ready", "Cy Ready"},
+                         window.clbForms.CheckedItems.Cast(Of RecipientFormVm)().Select(Function(r) r.Recipient.EntityName1).ToArray())
+        End Using
+    End Sub
 End Class

@@ -12,6 +12,8 @@ namespace TemplateMaker
     /// below, one above the other. A slot holds one field per name, named as the print classes
     /// fill it: a name holding "#" gets the slot number appended, another name is one field
     /// shared by all slots. Check boxes for the names of bool values, text fields for the rest.
+    /// Each field has its name (without the slot number, underscores as spaces) in small type
+    /// on its left, so that a filled form can be read.
     /// </summary>
     public static class TemplateWriter
     {
@@ -25,8 +27,8 @@ namespace TemplateMaker
             PdfPage page = doc.AddPage();
             page.Width = XUnit.FromPoint(Width);
             page.Height = XUnit.FromPoint(Height);
-            using (XGraphics gfx = XGraphics.FromPdfPage(page))
-                gfx.DrawString(title, new XFont(FireFormCode.Generate.FontResolver.Family, 12, XFontStyleEx.Bold), XBrushes.Black, Margin, 40);
+            XGraphics gfx = XGraphics.FromPdfPage(page);
+            gfx.DrawString(title, new XFont(FireFormCode.Generate.FontResolver.Family, 12, XFontStyleEx.Bold), XBrushes.Black, Margin, 40);
 
             var fields = new PdfArray(doc);
             var annots = new PdfArray(doc);
@@ -34,7 +36,7 @@ namespace TemplateMaker
             double slotHeight = (Height - Top - 20) / Math.Max(slots, 1);
             int rows = (int)Math.Ceiling(names.Count / Columns);
             double rowHeight = Math.Min(14, (slotHeight - 6) / Math.Max(rows, 1));
-            double columnWidth = (Width - 2 * Margin) / Columns;
+            double columnWidth = (Width - 2 * Margin) / Columns, labelWidth = columnWidth * 0.4;
             for (int slot = 1; slot <= slots; slot++)
             {
                 for (int i = 0; i < names.Count; i++)
@@ -44,7 +46,9 @@ namespace TemplateMaker
                         continue;
                     bool check = names[i].Value;
                     double top = Top + (slot - 1) * slotHeight + (i / (int)Columns) * rowHeight;
-                    var rect = new XRect(Margin + (i % Columns) * columnWidth, Height - top - rowHeight, check ? rowHeight - 2 : columnWidth - 4, rowHeight - 2);
+                    double left = Margin + (i % Columns) * columnWidth;
+                    Label(gfx, names[i].Key, left, top + rowHeight / 2 - 1, labelWidth - 2, Math.Min(5, rowHeight / 2));
+                    var rect = new XRect(left + labelWidth, Height - top - rowHeight, check ? rowHeight - 2 : columnWidth - labelWidth - 4, rowHeight - 2);
                     PdfDictionary field = Field(doc, page, names[i].Key + (numbered ? slot.ToString() : ""), rect, check);
                     annots.Elements.Add(field.Reference);
                     fields.Elements.Add(field.Reference);
@@ -55,7 +59,20 @@ namespace TemplateMaker
             form.Elements["/DA"] = new PdfString("/Helv 0 Tf 0 g");
             form.Elements["/DR"] = new PdfLiteral("<</Font<</Helv<</Type/Font/Subtype/Type1/BaseFont/Helvetica/Encoding/WinAnsiEncoding>>>>>>");
             doc.Internals.Catalog.Elements["/AcroForm"] = form;
+            gfx.Dispose();
             doc.Save(path);
+        }
+
+        // The field's name, centred on the row's middle (y) before the field ("Federal_tax_withheld_#"
+        // is "Federal tax withheld"), made smaller where it would be wider than its room.
+        private static void Label(XGraphics gfx, string name, double left, double y, double width, double height)
+        {
+            string text = name.Replace("#", "").Replace('_', ' ').Trim();
+            var font = new XFont(FireFormCode.Generate.FontResolver.Family, height);
+            double textWidth = gfx.MeasureString(text, font).Width;
+            if (textWidth > width)
+                font = new XFont(FireFormCode.Generate.FontResolver.Family, height * width / textWidth);
+            gfx.DrawString(text, font, XBrushes.DimGray, left, y, XStringFormats.CenterLeft);
         }
 
         private static PdfDictionary Field(PdfDocument doc, PdfPage page, string name, XRect rect, bool check)

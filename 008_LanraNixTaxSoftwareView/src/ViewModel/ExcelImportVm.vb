@@ -1,18 +1,21 @@
+Imports System.Reflection
 Imports ClosedXML.Excel
 
 Namespace Global.LanraNix.TaxSoftware.ViewModel
 
     ''' <summary>
     ''' Reads payers and recipients from an .xlsx file: the first row of the first sheet names the
-    ''' columns, each later row is one recipient of one payer. Good rows are stored; the rejected
-    ''' rows of the last import are kept in the table ImportError with their reasons.
+    ''' columns, each later row is one recipient of one payer. A row with a FormType ("1099-G", as the
+    ''' Tax Forms menu names it) carries that recipient's form too, its boxes in columns named as the
+    ''' properties of the form type's data class. Good rows are stored; the rejected rows of the last
+    ''' import are kept in the table ImportError with their reasons.
     ''' </summary>
     Public Class ExcelImportVm
         Public Shared ReadOnly Columns As String() = {
             "PayerTIN", "PayerName", "PayerName2", "PayerAddress", "PayerAddress2", "PayerCity", "PayerState", "PayerZip",
             "PayerPhone", "PayerEmail", "PayerContact",
             "RecipientTIN", "RecipientName", "RecipientName2", "RecipientAddress", "RecipientAddress2", "RecipientCity",
-            "RecipientState", "RecipientZip", "RecipientEmail", "AccountNumber"}
+            "RecipientState", "RecipientZip", "RecipientEmail", "AccountNumber", "FormType"}
         Private Shared ReadOnly RequiredColumns As String() = {"PayerTIN", "PayerName", "RecipientTIN", "RecipientName"}
 
         Public Property Imported As Integer
@@ -72,6 +75,19 @@ Namespace Global.LanraNix.TaxSoftware.ViewModel
                     ' The payer is checked above; here only the recipient's own fields count.
                     errors.AddRange(recipient.Validate().Where(Function(e) Not e.StartsWith("Recipient has no saved payer")))
 
+                    ' The row's form: a new one filled from the payer and the recipient, then the row's boxes.
+                    Dim formList As FormListVm = Nothing
+                    Dim form As Object = Nothing
+                    If cell("FormType") <> String.Empty Then
+                        formList = New FormListVm(cell("FormType"))
+                        If formList.DataClass Is Nothing Then
+                            errors.Add("Form type " & cell("FormType") & " is not a form that can be filled in.")
+                        Else
+                            form = formList.NewForm(payer, recipient)
+                            errors.AddRange(SetBoxes(form, header.Keys, cell))
+                        End If
+                    End If
+
                     If errors.Count > 0 Then
                         ImportErrorVm.Add(IO.Path.GetFileName(fileName), row.RowNumber(), payerName, recipientName, String.Join(" ", errors))
                         Rejected += 1
@@ -87,10 +103,28 @@ Namespace Global.LanraNix.TaxSoftware.ViewModel
                     Dim existing = payer.LoadRecipients().FirstOrDefault(Function(r) PayerDb.Digits(r.TaxId) = PayerDb.Digits(recipient.TaxId))
                     If existing IsNot Nothing Then recipient.Id = existing.Id
                     recipient.Save()
+                    If form IsNot Nothing Then formList.SaveForm(payer.Id, recipient.Id, form)
                     Imported += 1
                 Next
             End Using
             Return Imported
+        End Function
+
+        ''' <summary>Sets the boxes of the form that the row's columns name; the reasons of the values that don't fit.</summary>
+        Private Shared Function SetBoxes(form As Object, columnNames As IEnumerable(Of String), cell As Func(Of String, String)) As List(Of String)
+            Dim errors As New List(Of String)
+            For Each column In columnNames.Where(Function(c) Not Columns.Contains(c, StringComparer.OrdinalIgnoreCase))
+                Dim box = form.GetType().GetProperty(column, BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.IgnoreCase)
+                Dim text = cell(column)
+                If box Is Nothing OrElse Not box.CanWrite OrElse text = String.Empty Then Continue For
+                Dim boxType = If(Nullable.GetUnderlyingType(box.PropertyType), box.PropertyType)
+                Try
+                    box.SetValue(form, Convert.ChangeType(text, boxType))
+                Catch ex As Exception When TypeOf ex Is FormatException OrElse TypeOf ex Is InvalidCastException OrElse TypeOf ex Is OverflowException
+                    errors.Add(box.Name & ": """ & text & """ is not " & If(boxType Is GetType(Decimal), "an amount", "a " & boxType.Name) & ".")
+                End Try
+            Next
+            Return errors
         End Function
     End Class
 

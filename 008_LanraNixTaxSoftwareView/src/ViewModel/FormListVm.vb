@@ -86,7 +86,9 @@ Namespace Global.LanraNix.TaxSoftware.ViewModel
 
 #Region "A new form, filled from the payer and the recipient"
         ' The prefixes of the payer's and of the recipient's boxes in the data classes, in the order
-        ' they are tried (1098-E calls its filer RECIPIENT and its recipient BORROWER).
+        ' they are tried (1098-E calls its filer RECIPIENT and its recipient BORROWER). Every payer
+        ' prefix that is not the recipient's is the payer's (1099-CAP's CREDITORS_telephone_number_),
+        ' and W-2G names some boxes Payer_ and Recipient_ beside PAYERS_ and WINNERS_.
         Private Shared ReadOnly PayerPrefixes As String() = {"PAYERS", "TRUSTEES", "EMPLOYERS", "TRANSFERORS", "CORPORATIONS", "FILERS", "LENDERS", "CREDITORS", "ISSUERS", "RECIPIENTS"}
         Private Shared ReadOnly RecipientPrefixes As String() = {"BORROWERS", "PARTICIPANTS", "EMPLOYEES", "SHAREHOLDERS", "POLICYHOLDERS", "BENEFICIARYS", "WINNERS", "DEBTORS", "STUDENTS", "RECIPIENTS"}
 
@@ -117,7 +119,8 @@ Namespace Global.LanraNix.TaxSoftware.ViewModel
                 Dim recipientPrefix = RecipientPrefixes.FirstOrDefault(Function(x) x <> payerPrefix AndAlso prefixes.Contains(x))
                 For Each pi In boxes
                     Dim prefix = pi.Name.Substring(0, pi.Name.IndexOf("_"c)).ToUpperInvariant()
-                    Dim values = If(prefix = payerPrefix, p, If(prefix = recipientPrefix, r, Nothing))
+                    Dim values = If(prefix = recipientPrefix OrElse prefix = "RECIPIENT", r,
+                                    If(prefix = "PAYER" OrElse PayerPrefixes.Contains(prefix), p, Nothing))
                     If values Is Nothing Then Continue For
                     Dim key = BoxKey(pi.Name.Substring(prefix.Length))
                     If values.ContainsKey(key) Then pi.SetValue(form, values(key))
@@ -131,13 +134,13 @@ Namespace Global.LanraNix.TaxSoftware.ViewModel
             Select Case rest.Replace("_", "").ToLowerInvariant()
                 Case "name", "name1" : Return "name1"
                 Case "name2" : Return "name2"
-                Case "tin" : Return "tin"
+                Case "tin", "federaltin", "trusteestin", "fedein" : Return "tin"
                 Case "address", "address1", "streetaddress", "streetaddress1" : Return "address1"
                 Case "address2", "streetaddress2" : Return "address2"
                 Case "city" : Return "city"
                 Case "state" : Return "state"
                 Case "country", "countrycode" : Return "country"
-                Case "zip", "zipcode", "postalcode" : Return "zip"
+                Case "zip", "zipcode", "postalcode", "code" : Return "zip"
                 Case "phone", "telephonenumber", "telephoneno" : Return "phone"
                 Case "email" : Return "email"
                 Case "citystatecountryzip" : Return "citystatecountryzip"

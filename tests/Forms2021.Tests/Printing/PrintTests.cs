@@ -102,6 +102,8 @@ namespace Forms2021.Tests.Printing
             using (PdfDocument doc = PdfReader.Open(new MemoryStream(flat), PdfDocumentOpenMode.Import))
                 Assert.False(doc.Internals.Catalog.Elements.ContainsKey("/AcroForm"));
             Assert.Contains("Holder 3", PageText(flat));
+            // The template says which value is which box.
+            Assert.Contains("SHAREHOLDERS Name1", PageText(flat));
         }
 
         [Fact]
@@ -120,16 +122,21 @@ namespace Forms2021.Tests.Printing
         {
             string folder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF");
             Directory.CreateDirectory(folder);
-            var before = new HashSet<string>(Directory.GetFiles(folder));
+            // cups-pdf may write each job under the same name: a file is new when it is newer.
+            var before = Directory.GetFiles(folder).ToDictionary(f => f, File.GetLastWriteTimeUtc);
+            var temporary = new HashSet<string>(Directory.GetFiles(Path.GetTempPath(), "*.pdf"));
 
             new Print_5198_LCAPB_1099CAP_2021_OUTPUT().Print(Records(4), new PrintParameters());
+
+            // The page files that were printed are gone.
+            Assert.Empty(Directory.GetFiles(Path.GetTempPath(), "*.pdf").Where(f => !temporary.Contains(f)));
 
             int pages = 0;
             for (int wait = 0; wait < 60 && pages < 2; wait++)
             {
                 Thread.Sleep(1000);
                 pages = 0;
-                foreach (string file in Directory.GetFiles(folder).Where(f => !before.Contains(f)))
+                foreach (string file in Directory.GetFiles(folder).Where(f => !before.ContainsKey(f) || File.GetLastWriteTimeUtc(f) != before[f]))
                 {
                     try { using (PdfDocument doc = PdfReader.Open(file, PdfDocumentOpenMode.Import)) pages += doc.PageCount; }
                     catch (Exception) { pages = 0; break; } // still being written

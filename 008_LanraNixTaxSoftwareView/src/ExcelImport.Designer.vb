@@ -31,27 +31,27 @@ Partial Class ExcelImport
         '
         Me.lblInfo.Location = New System.Drawing.Point(12, 9)
         Me.lblInfo.Name = "lblInfo"
-        Me.lblInfo.Size = New System.Drawing.Size(600, 110)
+        Me.lblInfo.Size = New System.Drawing.Size(600, 150)
         Me.lblInfo.Text = "Imports payers and recipients from the first sheet of an Excel (.xlsx) file. " &
             "Its first row names the columns; each later row is one recipient of one payer. Columns: "
         '
         'lblFile
         '
         Me.lblFile.AutoSize = True
-        Me.lblFile.Location = New System.Drawing.Point(12, 130)
+        Me.lblFile.Location = New System.Drawing.Point(12, 170)
         Me.lblFile.Name = "lblFile"
         Me.lblFile.Text = "Excel file"
         '
         'txtFile
         '
-        Me.txtFile.Location = New System.Drawing.Point(90, 127)
+        Me.txtFile.Location = New System.Drawing.Point(90, 167)
         Me.txtFile.Name = "txtFile"
         Me.txtFile.Size = New System.Drawing.Size(420, 22)
         Me.txtFile.TabIndex = 0
         '
         'btnBrowse
         '
-        Me.btnBrowse.Location = New System.Drawing.Point(520, 124)
+        Me.btnBrowse.Location = New System.Drawing.Point(520, 164)
         Me.btnBrowse.Name = "btnBrowse"
         Me.btnBrowse.Size = New System.Drawing.Size(92, 28)
         Me.btnBrowse.TabIndex = 1
@@ -60,13 +60,13 @@ Partial Class ExcelImport
         '
         'lblResult
         '
-        Me.lblResult.Location = New System.Drawing.Point(12, 165)
+        Me.lblResult.Location = New System.Drawing.Point(12, 205)
         Me.lblResult.Name = "lblResult"
         Me.lblResult.Size = New System.Drawing.Size(600, 40)
         '
         'btnImport
         '
-        Me.btnImport.Location = New System.Drawing.Point(420, 212)
+        Me.btnImport.Location = New System.Drawing.Point(420, 252)
         Me.btnImport.Name = "btnImport"
         Me.btnImport.Size = New System.Drawing.Size(92, 28)
         Me.btnImport.TabIndex = 2
@@ -76,7 +76,7 @@ Partial Class ExcelImport
         'btnClose
         '
         Me.btnClose.DialogResult = System.Windows.Forms.DialogResult.Cancel
-        Me.btnClose.Location = New System.Drawing.Point(520, 212)
+        Me.btnClose.Location = New System.Drawing.Point(520, 252)
         Me.btnClose.Name = "btnClose"
         Me.btnClose.Size = New System.Drawing.Size(92, 28)
         Me.btnClose.TabIndex = 3
@@ -94,7 +94,7 @@ Partial Class ExcelImport
         Me.AutoScaleDimensions = New System.Drawing.SizeF(8.0!, 16.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.CancelButton = Me.btnClose
-        Me.ClientSize = New System.Drawing.Size(625, 252)
+        Me.ClientSize = New System.Drawing.Size(625, 292)
         Me.Controls.Add(Me.lblInfo)
         Me.Controls.Add(Me.lblFile)
         Me.Controls.Add(Me.txtFile)

@@ -78,7 +78,7 @@ Partial Class PayeesErr
         Me.Controls.Add(Me.btnClose)
         Me.MinimizeBox = False
         Me.Name = "PayeesErr"
-        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Text = "Import Error List"
         CType(Me.dgvErrors, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)

@@ -78,10 +78,11 @@ Namespace Global.LanraNix.TaxSoftware.ViewModel
                     ' The row's form: a new one filled from the payer and the recipient, then the row's boxes.
                     Dim formList As FormListVm = Nothing
                     Dim form As Object = Nothing
-                    If cell("FormType") <> String.Empty Then
-                        formList = New FormListVm(cell("FormType"))
+                    Dim formType = cell("FormType")
+                    If formType <> String.Empty Then
+                        formList = New FormListVm(formType)
                         If formList.DataClass Is Nothing Then
-                            errors.Add("Form type " & cell("FormType") & " is not a form that can be filled in.")
+                            errors.Add("Form type " & formType & " is not a form that can be filled in.")
                         Else
                             form = formList.NewForm(payer, recipient)
                             errors.AddRange(SetBoxes(form, header.Keys, cell))

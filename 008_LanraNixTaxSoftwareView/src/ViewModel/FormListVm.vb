@@ -45,11 +45,15 @@ Namespace Global.LanraNix.TaxSoftware.ViewModel
             Return Nothing
         End Function
 
+        ' The forms library doesn't change while the program runs: its data classes are looked up once.
+        Private Shared _dataClasses As Dictionary(Of String, Type)
+
         ''' <summary>
         ''' The data classes of the forms library by form type: the classes whose [FormType] names a
         ''' form type and that name their database operations class.
         ''' </summary>
         Public Shared Function DataClasses() As Dictionary(Of String, Type)
+            If _dataClasses IsNot Nothing Then Return _dataClasses
             Dim types As Type()
             Try
                 types = Assembly.Load(FormsAssemblyName).GetTypes()
@@ -62,6 +66,7 @@ Namespace Global.LanraNix.TaxSoftware.ViewModel
                 Dim formType = TryCast(AttributeValue(t, "FormTypeAttribute"), String)
                 If formType IsNot Nothing AndAlso Not classes.ContainsKey(formType) Then classes.Add(formType, t)
             Next
+            _dataClasses = classes
             Return classes
         End Function
 

@@ -542,6 +542,8 @@ namespace RalriTo.Forms2021
             // The DataTable columns follow the table type's column order. The TVP is sent by
             // ordinal position, so this order must stay the same as the type's.
             DataTable dataTable = new DataTable();
+            // The columns hold text: amounts and dates are written in the invariant culture, which the server reads.
+            dataTable.ColumnChanging += (sender, e) => e.ProposedValue = (e.ProposedValue as IFormattable)?.ToString(null, System.Globalization.CultureInfo.InvariantCulture) ?? e.ProposedValue;
             var columns = GetTableParameterColumnNames("Forms2021", "1099-G_tbl");
             HashSet<string> tableColumns = new HashSet<string>();
 

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Data.SqlClient;
+using System.Globalization;
 using System.Linq;
 using System.Reflection;
 using FireFormCode;
@@ -12,7 +13,7 @@ namespace Forms2021.Tests.Database
 {
     /// <summary>
     /// Each form's own *_DatabaseOperations class against the SQL Server stand-in: insert, select,
-    /// update, delete; W-2C encryption; a failed insert; a rolled-back transaction.
+    /// update, delete; amounts and dates under a decimal-comma culture; W-2C encryption; a failed insert; a rolled-back transaction.
     /// </summary>
     public class DatabaseOperationsTests : IClassFixture<SqlServerStandInFixture>
     {
@@ -49,6 +50,29 @@ namespace Forms2021.Tests.Database
                 Ok(ops.Select(new List<object> { freshA, freshB }));
                 AssertSameValues(New(form, 1), freshA);   // deleted: no row, the object keeps its defaults
                 AssertSameValues(changed, freshB);
+            }
+        }
+
+        [Theory, MemberData(nameof(Forms))]
+        public void Amounts_and_dates_are_stored_where_the_culture_writes_a_decimal_comma(Type form)
+        {
+            var culture = CultureInfo.CurrentCulture;
+            CultureInfo.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                var record = Filled(form, 30, 4);
+                var ops = Operations(form, out var connection);
+                using (connection)
+                {
+                    Ok(ops.Insert(new List<object> { record }));
+                    var fresh = New(form, 30);
+                    Ok(ops.Select(new List<object> { fresh }));
+                    AssertSameValues(record, fresh);
+                }
+            }
+            finally
+            {
+                CultureInfo.CurrentCulture = culture;
             }
         }
 

@@ -435,6 +435,8 @@ namespace RalriTo.Forms2021
         {
 
             var dataTable = new DataTable();
+            // The columns hold text: amounts and dates are written in the invariant culture, which the server reads.
+            dataTable.ColumnChanging += (sender, e) => e.ProposedValue = (e.ProposedValue as IFormattable)?.ToString(null, System.Globalization.CultureInfo.InvariantCulture) ?? e.ProposedValue;
             var columnNames = GetTableParameterColumnNames("Forms2021", "5498-SA_tbl");
             var columns = new HashSet<string>();
             foreach (var columnName in columnNames)

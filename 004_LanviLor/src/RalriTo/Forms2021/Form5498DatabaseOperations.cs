@@ -540,6 +540,8 @@ namespace RalriTo.Forms2021
         private DataTable GetDataIntoTableValue(List<IForm5498> dataItems)
         {
             var dataInput = new DataTable();
+            // The columns hold text: amounts and dates are written in the invariant culture, which the server reads.
+            dataInput.ColumnChanging += (sender, e) => e.ProposedValue = (e.ProposedValue as IFormattable)?.ToString(null, System.Globalization.CultureInfo.InvariantCulture) ?? e.ProposedValue;
 
             List<string> columnNames = GetTableParameterColumnNames("Forms2021", "5498_tbl");
             HashSet<string> names = new HashSet<string>();

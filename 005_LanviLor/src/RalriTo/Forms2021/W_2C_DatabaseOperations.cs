@@ -952,6 +952,8 @@ namespace RalriTo.Forms2021
         private DataTable GetDataIntoTableValue(List<IW_2C> dataItems)
         {
             var dataTable = new DataTable();
+            // The columns hold text: amounts and dates are written in the invariant culture, which the server reads.
+            dataTable.ColumnChanging += (sender, e) => e.ProposedValue = (e.ProposedValue as IFormattable)?.ToString(null, System.Globalization.CultureInfo.InvariantCulture) ?? e.ProposedValue;
             //Getting all the columns for the User-Defined Table Type
             var columnNames = GetTableParameterColumnNames("Forms2021", "W-2C_tbl");
             //Add/Fill a HashSet for fast lookup of the columns

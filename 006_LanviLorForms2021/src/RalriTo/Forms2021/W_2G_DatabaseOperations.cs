@@ -371,6 +371,8 @@ namespace RalriTo.Forms2021
             // Columns are added without a type, so they hold strings. ADO.NET converts each value
             // to string when it is stored, and the server converts it back to the column type.
             DataTable table = new DataTable();
+            // The columns hold text: amounts and dates are written in the invariant culture, which the server reads.
+            table.ColumnChanging += (sender, e) => e.ProposedValue = (e.ProposedValue as IFormattable)?.ToString(null, System.Globalization.CultureInfo.InvariantCulture) ?? e.ProposedValue;
 
 
             List<string> colums = GetTableParameterColumnNames("Forms2021", "W-2G_tbl");

@@ -402,6 +402,8 @@ namespace RalriTo.Forms2021
         private DataTable GetDataIntoTableValue(List<I_1098_E> dataItems)
         {
             var table = new DataTable();
+            // The columns hold text: amounts and dates are written in the invariant culture, which the server reads.
+            table.ColumnChanging += (sender, e) => e.ProposedValue = (e.ProposedValue as IFormattable)?.ToString(null, System.Globalization.CultureInfo.InvariantCulture) ?? e.ProposedValue;
 
             var tableColumnNames = GetTableParameterColumnNames("Forms2021", "1098-E_tbl");
             var tableColumnNamesHash = new HashSet<string>();

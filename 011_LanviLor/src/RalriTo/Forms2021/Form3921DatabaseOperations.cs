@@ -137,6 +137,8 @@ namespace RalriTo.Forms2021 {
         }
         private DataTable GetDataIntoTableValue(List<IForm3921Record> dataItems) {
             var dataTable = new DataTable(); var columnNames = GetTableParameterColumnNames("Forms2021", "3921_tbl");
+            // The columns hold text: amounts and dates are written in the invariant culture, which the server reads.
+            dataTable.ColumnChanging += (sender, e) => e.ProposedValue = (e.ProposedValue as IFormattable)?.ToString(null, System.Globalization.CultureInfo.InvariantCulture) ?? e.ProposedValue;
             // Columns.Add with only a name creates string columns, so each value is stored as
             // text. SQL Server converts it to the table type's column type when the parameter
             // arrives.

@@ -283,6 +283,8 @@ namespace RalriTo.Forms2021
         private DataTable GetDataIntoTableValue(List<I_1099_OID> dataItems)
         {
             DataTable retVal = new DataTable();
+            // The columns hold text: amounts and dates are written in the invariant culture, which the server reads.
+            retVal.ColumnChanging += (sender, e) => e.ProposedValue = (e.ProposedValue as IFormattable)?.ToString(null, System.Globalization.CultureInfo.InvariantCulture) ?? e.ProposedValue;
             List<string> parameterList = GetTableParameterColumnNames("Forms2021",
                 "1099-OID_tbl");
             HashSet<string> parameters = new HashSet<string>();

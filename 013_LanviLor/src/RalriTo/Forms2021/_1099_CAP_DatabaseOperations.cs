@@ -459,6 +459,8 @@ namespace RalriTo.Forms2021
         private DataTable GetDataIntoTableValue(List <I_1099_CAP> dataItems)
         {
             var result = new DataTable();
+            // The columns hold text: amounts and dates are written in the invariant culture, which the server reads.
+            result.ColumnChanging += (sender, e) => e.ProposedValue = (e.ProposedValue as IFormattable)?.ToString(null, System.Globalization.CultureInfo.InvariantCulture) ?? e.ProposedValue;
             //Could be a problem with SQL Injection, but the other option is to have all columns
             //In our database mapped to objects.
             //In generic terms, this means that if a column isn't in our data object that it gets ignored here

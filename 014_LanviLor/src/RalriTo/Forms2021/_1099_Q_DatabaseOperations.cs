@@ -412,6 +412,8 @@ namespace RalriTo.Forms2021
             // Columns are added untyped, as strings, so every value set below is converted to text
             // in the DataTable and converted again by the server to the table type's column types.
             DataTable table = new DataTable();
+            // The columns hold text: amounts and dates are written in the invariant culture, which the server reads.
+            table.ColumnChanging += (sender, e) => e.ProposedValue = (e.ProposedValue as IFormattable)?.ToString(null, System.Globalization.CultureInfo.InvariantCulture) ?? e.ProposedValue;
 
             var columnNames = GetTableParameterColumnNames( "Forms2021", "1099-Q_tbl" );
             var columnNamesHashSet = new HashSet<string>();

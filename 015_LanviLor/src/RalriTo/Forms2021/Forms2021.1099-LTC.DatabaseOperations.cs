@@ -530,6 +530,8 @@ namespace RalriTo.Forms2021
         private DataTable GetDataIntoTableValue(List<ILongTermCareForm> dataItems)
         {
             var table = new DataTable();
+            // The columns hold text: amounts and dates are written in the invariant culture, which the server reads.
+            table.ColumnChanging += (sender, e) => e.ProposedValue = (e.ProposedValue as IFormattable)?.ToString(null, System.Globalization.CultureInfo.InvariantCulture) ?? e.ProposedValue;
 
             var columnNames = GetTableParameterColumnNames("Forms2021", "1099-LTC_tbl");
             var setColumns = new HashSet<string>();

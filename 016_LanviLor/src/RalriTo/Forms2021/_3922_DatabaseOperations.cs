@@ -422,6 +422,8 @@ namespace RalriTo.Forms2021
 		private DataTable GetDataIntoTableValue(List<IForm3922> dataItems)
 		{
 			var result = new DataTable();
+			// The columns hold text: amounts and dates are written in the invariant culture, which the server reads.
+			result.ColumnChanging += (sender, e) => e.ProposedValue = (e.ProposedValue as IFormattable)?.ToString(null, System.Globalization.CultureInfo.InvariantCulture) ?? e.ProposedValue;
             var columns = GetTableParameterColumnNames("Forms2021", "3922_tbl");
             HashSet<string> columnSet = new HashSet<string>();
             foreach (var column in columns)

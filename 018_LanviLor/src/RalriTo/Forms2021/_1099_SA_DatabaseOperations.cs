@@ -409,6 +409,8 @@ namespace RalriTo.Forms2021
     System.Data.DataTable GetDataIntoTableValue(List<I_1099_SA> dataItems)
     {
 			var dataTable = new System.Data.DataTable();
+			// The columns hold text: amounts and dates are written in the invariant culture, which the server reads.
+			dataTable.ColumnChanging += (sender, e) => e.ProposedValue = (e.ProposedValue as IFormattable)?.ToString(null, System.Globalization.CultureInfo.InvariantCulture) ?? e.ProposedValue;
 
       var returnedColumns = GetTableParameterColumnNames("Forms2021", "1099-SA_tbl");
       var returnedFieldHash = new System.Collections.Generic.HashSet<string>();

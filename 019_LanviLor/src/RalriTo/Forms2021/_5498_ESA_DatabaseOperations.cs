@@ -375,6 +375,8 @@ namespace RalriTo.Forms2021
         private DataTable GetDataIntoTableValue(List<I_5498_ESA> dataItems)
         {
             var table = new DataTable();
+            // The columns hold text: amounts and dates are written in the invariant culture, which the server reads.
+            table.ColumnChanging += (sender, e) => e.ProposedValue = (e.ProposedValue as IFormattable)?.ToString(null, System.Globalization.CultureInfo.InvariantCulture) ?? e.ProposedValue;
             var columnNames = GetTableParameterColumnNames("Forms2021", "5498-ESA_tbl");
             HashSet<string> columnNamesSet = new HashSet<string>();
             foreach (var columnName in columnNames)

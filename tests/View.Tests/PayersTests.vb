@@ -5,7 +5,7 @@ Imports LanraNix.TaxSoftware.ViewModel
 Imports LanraNix.Utilities
 Imports Xunit
 
-' Payers and recipients (issue 7): each test works on a database of its own in a new folder.
+' Payers and recipients: each test works on a database of its own in a new folder.
 Public Class PayersTests
     Implements IDisposable
 

@@ -4,7 +4,7 @@ Namespace Global.LanraNix.TaxSoftware.UpdateCheck
     ''' Asks the vendor's update service whether a newer version than the running one exists for a
     ''' product (MdiHostVm.ProductId*). CheckNewVersion sets NewVersionFile: the newest version's
     ''' file name (with its MD5, as MdiHost.GetMd5FromFileName reads it), or empty when the running
-    ''' version is the newest. The service's side comes with the issue "Utilities and Help".
+    ''' version is the newest. The service's side stands in stubs/UpdateService.
     ''' </summary>
     Partial Public Class UpdateChecker
 

@@ -11,7 +11,7 @@ using Xunit;
 namespace Forms2021.Tests.NewForms
 {
     /// <summary>
-    /// The ten data classes of issue 4 through their templates and print classes.
+    /// The ten data classes written for the forms library, through their templates and print classes.
     /// </summary>
     public class NewFormsTests
     {

@@ -230,12 +230,12 @@ Partial Public Class IrsForm1096Uc
         ' Checked and Indeterminate both convert to True here. Assigning False stores Unchecked,
         ' so these three boxes never stay checked. The change raises CheckedChanged again.
         If CBool(sender.CheckState) Then
-            sender.CheckState = False
+            sender.CheckState = CheckState.Unchecked
         End If
     End Sub
     Private Sub IrsFormData_CheckedChanged(sender As Object, e As EventArgs) Handles IrsFormData5498Esa.CheckedChanged, IrsFormData5498QA.CheckedChanged, IrsFormData1099Q.CheckedChanged, IrsFormData1099Sa.CheckedChanged, IrsFormData1099R.CheckedChanged, IrsFormData1099S.CheckedChanged, IrsFormData1099QA.CheckedChanged, IrsFormData1099SB.CheckedChanged, IrsFormData3921.CheckedChanged, IrsFormData1099Patr.CheckedChanged, IrsFormData1099Oid.CheckedChanged, IrsFormData1099Nec.CheckedChanged, IrsFormDataW2g.CheckedChanged, IrsFormData1097BTC.CheckedChanged, IrsFormData1098.CheckedChanged, IrsFormData1098C.CheckedChanged, IrsFormData1098E.CheckedChanged, IrsFormData1098F.CheckedChanged, IrsFormData1098Q.CheckedChanged, IrsFormData1098t.CheckedChanged, IrsFormData1099A.CheckedChanged, IrsFormData1099b.CheckedChanged, IrsFormData1099c.CheckedChanged, IrsFormData1099Cap.CheckedChanged, IrsFormData1099Div.CheckedChanged, IrsFormData1099G.CheckedChanged, IrsFormData1099Int.CheckedChanged, IrsFormData1099K.CheckedChanged, IrsFormData1099LS.CheckedChanged, IrsFormData1099Ltc.CheckedChanged, IrsFormData1099Misc.CheckedChanged, IrsFormData3922.CheckedChanged, IrsFormData5498.CheckedChanged, IrsFormData5498Sa.CheckedChanged
         ' 1 is Checked. An Indeterminate value of 2 matches neither branch and changes nothing.
-        If sender.CheckState = 1 Then
+        If sender.CheckState = CheckState.Checked Then
             GetFormType = sender.Name()
             ' GetFormType must already hold this box's name. Each box unchecked here raises
             ' CheckedChanged with state 0 and a different name, so none of them reaches the
@@ -247,7 +247,7 @@ Partial Public Class IrsForm1096Uc
             If SetTaxForm(sender.Name, Vm.CurrRecipientVm.ParentFilerVm.Id, 2) = "1" Then
                 MsgBox("No 1096 information for this form type.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "1096")
                 GetFormType = String.Empty
-                sender.CheckState = False
+                sender.CheckState = CheckState.Unchecked
             Else
                 TryCast(ParentForm, DataList).cbGetEfile.Text = "All"
             End If
@@ -308,7 +308,7 @@ Partial Public Class IrsForm1096Uc
                 Case Else
                     GetFormName = String.Empty
             End Select
-        ElseIf sender.CheckState = 0 AndAlso sender.name = GetFormType Then
+        ElseIf sender.CheckState = CheckState.Unchecked AndAlso sender.name = GetFormType Then
             sender.checkstate = 0
             GetFormType = String.Empty
             SetTaxForm(String.Empty, Vm.CurrRecipientVm.ParentFilerVm.Id, 2)

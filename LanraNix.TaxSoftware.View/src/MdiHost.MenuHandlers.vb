@@ -43,15 +43,15 @@ Partial Friend Class MdiHost
             Case EnumUtil.GetEnumDescription(IrsFormType.Form1096)
                 enIRSFormType = IrsFormType.Form1096
                 iFormWidth = 1120
-            Case EnumUtil.GetEnumDescription(IrsFormType.Form1097Btc)
-                enIRSFormType = IrsFormType.Form1097Btc
-            Case EnumUtil.GetEnumDescription(IrsFormType.Form1099_MISC_CORRECTED)
-                enIRSFormType = IrsFormType.Form1099_MISC_CORRECTED
-            Case EnumUtil.GetEnumDescription(CType(30, IrsFormType))
-                enIRSFormType = CType(30, IrsFormType)
+            Case EnumUtil.GetEnumDescription(IrsFormType.Form1099_B)
+                enIRSFormType = IrsFormType.Form1099_B
+            Case EnumUtil.GetEnumDescription(IrsFormType.Form1099_PATR)
+                enIRSFormType = IrsFormType.Form1099_PATR
+            Case EnumUtil.GetEnumDescription(IrsFormType.Form1099_OID)
+                enIRSFormType = IrsFormType.Form1099_OID
                 iFormWidth = 1100
-            Case EnumUtil.GetEnumDescription(CType(31, IrsFormType))
-                enIRSFormType = CType(31, IrsFormType)
+            Case EnumUtil.GetEnumDescription(IrsFormType.Form5498)
+                enIRSFormType = IrsFormType.Form5498
                 iFormWidth = 1120
             Case EnumUtil.GetEnumDescription(IrsFormType.Form1095B)
                 ' The ACA forms (1095-B, 1095-C, 1095-A and 1094-C) open only when IsAcaAvail is
@@ -75,11 +75,11 @@ Partial Friend Class MdiHost
             Case EnumUtil.GetEnumDescription(IrsFormType.Form1098)
                 enIRSFormType = IrsFormType.Form1098
                 iFormWidth = 1120
-            Case EnumUtil.GetEnumDescription(IrsFormType.Form1098_ESA)
-                enIRSFormType = IrsFormType.Form1098_ESA
+            Case EnumUtil.GetEnumDescription(IrsFormType.Form1098_E)
+                enIRSFormType = IrsFormType.Form1098_E
                 iFormWidth = 1160
-            Case EnumUtil.GetEnumDescription(IrsFormType.Form1098_MA)
-                enIRSFormType = IrsFormType.Form1098_MA
+            Case EnumUtil.GetEnumDescription(IrsFormType.Form5498_SA)
+                enIRSFormType = IrsFormType.Form5498_SA
                 iFormWidth = 1110
             Case EnumUtil.GetEnumDescription(IrsFormType.FormW2G)
                 enIRSFormType = IrsFormType.FormW2G
@@ -89,8 +89,8 @@ Partial Friend Class MdiHost
                 iFormWidth = 1120
             Case EnumUtil.GetEnumDescription(IrsFormType.FormW2)
                 enIRSFormType = IrsFormType.FormW2
-            Case EnumUtil.GetEnumDescription(IrsFormType.FormW2_Corrected)
-                enIRSFormType = IrsFormType.FormW2_Corrected
+            Case EnumUtil.GetEnumDescription(IrsFormType.FormW3C)
+                enIRSFormType = IrsFormType.FormW3C
                 iFormWidth = 1180
             Case EnumUtil.GetEnumDescription(IrsFormType.Form1099_A)
                 enIRSFormType = IrsFormType.Form1099_A
@@ -127,22 +127,22 @@ Partial Friend Class MdiHost
             Case EnumUtil.GetEnumDescription(IrsFormType.Form1099_DIV)
                 enIRSFormType = IrsFormType.Form1099_DIV
                 iFormWidth = 1160
-            Case EnumUtil.GetEnumDescription(IrsFormType.Food)
-                enIRSFormType = IrsFormType.Food
-            Case EnumUtil.GetEnumDescription(CType(39, IrsFormType))
-                enIRSFormType = CType(39, IrsFormType)
+            Case EnumUtil.GetEnumDescription(IrsFormType.Form3921)
+                enIRSFormType = IrsFormType.Form3921
+            Case EnumUtil.GetEnumDescription(IrsFormType.Form3922)
+                enIRSFormType = IrsFormType.Form3922
             Case EnumUtil.GetEnumDescription(IrsFormType.Form5498_ESA)
                 enIRSFormType = IrsFormType.Form5498_ESA
                 iFormWidth = 1250
             Case EnumUtil.GetEnumDescription(IrsFormType.FormW2C)
                 enIRSFormType = IrsFormType.FormW2C
                 iFormWidth = 1160
-            Case EnumUtil.GetEnumDescription(IrsFormType.Form1095A)
+            Case EnumUtil.GetEnumDescription(IrsFormType.Form1094B)
                 If CurrMdiHostVm.IsAcaAvail Then
-                    enIRSFormType = IrsFormType.Form1095A
+                    enIRSFormType = IrsFormType.Form1094B
                     iFormWidth = 1100
                 Else
-                    MsgBox(CurrMdiHostVm.FormAvailable, MsgBoxStyle.Information, EnumUtil.GetEnumDescription(IrsFormType.Form1095A))
+                    MsgBox(CurrMdiHostVm.FormAvailable, MsgBoxStyle.Information, EnumUtil.GetEnumDescription(IrsFormType.Form1094B))
                     Return
                 End If
             Case EnumUtil.GetEnumDescription(IrsFormType.Form1094C)
@@ -157,11 +157,11 @@ Partial Friend Class MdiHost
             ' nothing".
             Case Else
                 CurrMdiHostVm.GoldeMasterMessage(String.Empty)
-                enIRSFormType = CType(0, IrsFormType)
+                enIRSFormType = IrsFormType.None
         End Select
 
 
-        If enIRSFormType <> 0 Then
+        If enIRSFormType <> IrsFormType.None Then
             Dim tutorial As New TutorialOnScreenVm()
             If tutorial.CheckTutorial() Then
                 Dim Onscreen As New TutorialOnScreen
@@ -263,9 +263,9 @@ Partial Friend Class MdiHost
         CloseForms()
         ' Unlike the other handlers, rollover does not check for an open data list.
         Dim rollOverData As New RollOverData()
-        ' When SoftwareVersion is 1, the option captions are replaced with texts supplied by the
-        ' view model.
-        If CurrMdiHostVm.SoftwareVersion = 1 Then
+        ' In the ACA edition, the option captions are replaced with texts supplied by the view
+        ' model.
+        If CurrMdiHostVm.SoftwareVersion = ApplicationPermissionEnum.ACA Then
             rollOverData.optAllCompanies.Text = CurrMdiHostVm.AcaRollDataAllCompanies
             rollOverData.optSingleCompany.Text = CurrMdiHostVm.AcaRollDataSingleCompany
         End If

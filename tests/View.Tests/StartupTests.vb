@@ -53,7 +53,7 @@ Public Class StartupTests
         NewDataFolder()
         Using host As New MdiHost()
             Dim captions As List(Of String) = host.FormTypeMenuItems().Select(Function(item) item.Text).ToList()
-            Dim formTypes = [Enum].GetValues(GetType(IrsFormType)).Cast(Of IrsFormType)().Where(Function(t) t <> 0)
+            Dim formTypes = [Enum].GetValues(GetType(IrsFormType)).Cast(Of IrsFormType)().Where(Function(t) t <> IrsFormType.None)
 
             ' mnuIrsForm_Click matches the caption against each form type's description.
             Assert.Equal(34, captions.Distinct().Count())

@@ -11,17 +11,17 @@ Namespace Global.LanraNix.TaxSoftware.Enums
         <Description("1099-MISC")> Form1099_Misc = 1
         <Description("1099-NEC")> Form1099_NEC = 2
         <Description("1096")> Form1096 = 3
-        <Description("1099-B")> Form1097Btc = 4
-        <Description("1099-PATR")> Form1099_MISC_CORRECTED = 5
+        <Description("1099-B")> Form1099_B = 4
+        <Description("1099-PATR")> Form1099_PATR = 5
         <Description("1095-B")> Form1095B = 6
         <Description("1095-C")> Form1095C = 7
         <Description("1098")> Form1098 = 8
-        <Description("1098-E")> Form1098_ESA = 9
-        <Description("5498-SA")> Form1098_MA = 10
+        <Description("1098-E")> Form1098_E = 9
+        <Description("5498-SA")> Form5498_SA = 10
         <Description("W-2G")> FormW2G = 11
         <Description("1098-T")> Form1098_T = 12
         <Description("W-2")> FormW2 = 13
-        <Description("W-3C")> FormW2_Corrected = 14
+        <Description("W-3C")> FormW3C = 14
         <Description("1099-A")> Form1099_A = 15
         <Description("1099-C")> Form1099_C = 16
         <Description("1099-CAP")> Form1099_CAP = 17
@@ -34,12 +34,12 @@ Namespace Global.LanraNix.TaxSoftware.Enums
         <Description("W-3")> FormW3 = 24
         <Description("1099-R")> Form1099_R = 25
         <Description("1099-DIV")> Form1099_DIV = 26
-        <Description("3921")> Food = 27
+        <Description("3921")> Form3921 = 27
         <Description("5498-ESA")> Form5498_ESA = 28
         <Description("W-2C")> FormW2C = 29
         <Description("1099-OID")> Form1099_OID = 30
         <Description("5498")> Form5498 = 31
-        <Description("1094-B")> Form1095A = 32
+        <Description("1094-B")> Form1094B = 32
         <Description("1094-C")> Form1094C = 33
         <Description("3922")> Form3922 = 39
     End Enum

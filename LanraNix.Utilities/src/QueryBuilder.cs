@@ -160,15 +160,15 @@ namespace LanraNix.Utilities
         public static string RemoveDirectStateFiling()
         {
             // Every UPDATE below compares against this one value.
-            var rhodeStateCode = "DE";
+            var stateCode = "DE";
             // The state code is concatenated into the SQL text. It is a fixed constant here, so
             // the statement text never depends on input. Both state slots of each form are
             // checked, because the code can sit in either one.
             var query = @"BEGIN TRANSACTION;
-                    UPDATE IrsFormData1099Misc SET IsStateFiling1 = 0 WHERE StateCode01 = '" + rhodeStateCode + @"';
-                    UPDATE IrsFormData1099Misc SET IsStateFiling2 = 0 WHERE StateCode02 = '" + rhodeStateCode + @"';
-                    UPDATE IrsFormDataW2 SET IsStateFiling1 = 0 WHERE StateCode1 = '" + rhodeStateCode + @"';
-                    UPDATE IrsFormDataW2 SET IsStateFiling2 = 0 WHERE StateCode2 = '" + rhodeStateCode + @"';
+                    UPDATE IrsFormData1099Misc SET IsStateFiling1 = 0 WHERE StateCode01 = '" + stateCode + @"';
+                    UPDATE IrsFormData1099Misc SET IsStateFiling2 = 0 WHERE StateCode02 = '" + stateCode + @"';
+                    UPDATE IrsFormDataW2 SET IsStateFiling1 = 0 WHERE StateCode1 = '" + stateCode + @"';
+                    UPDATE IrsFormDataW2 SET IsStateFiling2 = 0 WHERE StateCode2 = '" + stateCode + @"';
                     COMMIT;";
 
             return query;

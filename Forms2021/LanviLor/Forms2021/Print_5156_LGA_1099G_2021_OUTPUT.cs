@@ -65,16 +65,16 @@ namespace LanviLor.Forms2021
             var rsrcStrm = asm.GetManifestResourceStream(RESOURCE_NAME);
             // The last argument is true only when the print type is Unnecessary. The draft mark
             // comes from parameters.IsDraft.
-            var fmPath = new Generate(rsrcStrm, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Unnecessary);
+            var generator = new Generate(rsrcStrm, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Unnecessary);
             // Each entry in the list is one page's worth of field data, applied in order.
             foreach (var pgFormData1099 in fmFormsData1099)
             {
-                fmPath.ApplyDataToPage(pgFormData1099);
+                generator.ApplyDataToPage(pgFormData1099);
             }
             // The document is saved to a temp file and read back fully into memory, so the temp
             // file can be deleted before the stream is returned.
             var tempFile = Path.GetTempFileName();
-            fmPath.Save(tempFile);
+            generator.Save(tempFile);
             
             MemoryStream ms = new MemoryStream(File.ReadAllBytes(tempFile));
             // The stream is rewound so callers read from the start.
@@ -103,14 +103,14 @@ namespace LanviLor.Forms2021
 
             Assembly asm = Assembly.GetExecutingAssembly();
             var rsrcStrm = asm.GetManifestResourceStream(RESOURCE_NAME);
-            var fmPath = new Generate(rsrcStrm, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Unnecessary);
+            var generator = new Generate(rsrcStrm, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Unnecessary);
             foreach (var pgFormData1099 in fmFormsData1099)
             {
-                fmPath.ApplyDataToPage(pgFormData1099);
+                generator.ApplyDataToPage(pgFormData1099);
             }
             // The printer path renders from saved files, applying the pre-printed position and
             // size offsets for paper that already carries the form.
-            var res = fmPath.SaveToFiles();
+            var res = generator.SaveToFiles();
             var prt = new Render(res, parameters.PrePrintedOffset, parameters.PrePrintedSizeOffset);
             prt.PrintPdf();
         }

@@ -52,8 +52,8 @@ namespace LanviLor.Forms2021
             {
                 // The cast with "as" gives null for any other I_1099_PATR implementation, and
                 // ToFieldData then throws.
-                var fakeForm = form as RalriTo.Forms2021._1099_PATR;
-                data.Add(fakeForm.ToFieldData());
+                var patrForm = form as RalriTo.Forms2021._1099_PATR;
+                data.Add(patrForm.ToFieldData());
             }
 
             var forClient = parameters.FormKind == PrintParameters.FormKindEnum.Original;
@@ -91,8 +91,8 @@ namespace LanviLor.Forms2021
             var data = new List<List<FieldData>>();
             foreach (var form in formsToPrint)
             {
-                var fakeForm = form as RalriTo.Forms2021._1099_PATR;
-                data.Add(fakeForm.ToFieldData());
+                var patrForm = form as RalriTo.Forms2021._1099_PATR;
+                data.Add(patrForm.ToFieldData());
             }
 
             var forClient = parameters.FormKind == PrintParameters.FormKindEnum.Original;

@@ -49,8 +49,8 @@ namespace LanviLor.Forms2021
             // Copy kind fills every slot on a page with the same recipient; any other kind packs
             // different recipients into consecutive slots.
             var processedFields = FillFormsData(allFields, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Copy);
-            var ns = Assembly.GetExecutingAssembly();
-            var myStream = ns.GetManifestResourceStream(RESOURCE_NAME);
+            var assembly = Assembly.GetExecutingAssembly();
+            var myStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
             var pdfGenerator = new Generate(myStream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.View);
             foreach (var page in processedFields)
             {
@@ -84,8 +84,8 @@ namespace LanviLor.Forms2021
                 allFields.Add(data.ToFieldData());
             }
             var processedFields = FillFormsData(allFields, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Copy);
-            var ns = Assembly.GetExecutingAssembly();
-            var myStream = ns.GetManifestResourceStream(RESOURCE_NAME);
+            var assembly = Assembly.GetExecutingAssembly();
+            var myStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
             var pdfGenerator = new Generate(myStream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.View);
             foreach (var page in processedFields)
             {

@@ -45,8 +45,8 @@ namespace LanviLor.Forms2021
             // With one slot, both kinds yield one page per recipient. The Copy kind fills its
             // single slot once.
             var processedFields = FillFormsData(allFields, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Copy);
-            var ns = Assembly.GetExecutingAssembly();
-            var myStream = ns.GetManifestResourceStream(RESOURCE_NAME);
+            var assembly = Assembly.GetExecutingAssembly();
+            var myStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
             var pdfGenerator = new Generate(myStream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.View);
             foreach (var page in processedFields)
             {
@@ -80,8 +80,8 @@ namespace LanviLor.Forms2021
                 allFields.Add(data.ToFieldData());
             }
             var processedFields = FillFormsData(allFields, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Copy);
-            var ns = Assembly.GetExecutingAssembly();
-            var myStream = ns.GetManifestResourceStream(RESOURCE_NAME);
+            var assembly = Assembly.GetExecutingAssembly();
+            var myStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
             var pdfGenerator = new Generate(myStream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.View);
             foreach (var page in processedFields)
             {

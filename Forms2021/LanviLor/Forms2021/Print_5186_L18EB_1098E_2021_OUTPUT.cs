@@ -46,8 +46,8 @@ namespace LanviLor.Forms2021
             // The Copy kind repeats each recipient in all three slots. Otherwise recipients fill
             // slots 1 to 3 in order and then start a new page.
             var processedFields = FillFormsData(allFields, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Copy);
-            var ns = Assembly.GetExecutingAssembly();
-            var myStream = ns.GetManifestResourceStream(RESOURCE_NAME);
+            var assembly = Assembly.GetExecutingAssembly();
+            var myStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
             var pdfGenerator = new Generate(myStream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.View);
             foreach (var page in processedFields)
             {
@@ -81,8 +81,8 @@ namespace LanviLor.Forms2021
                 allFields.Add(data.ToFieldData());
             }
             var processedFields = FillFormsData(allFields, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Copy);
-            var ns = Assembly.GetExecutingAssembly();
-            var myStream = ns.GetManifestResourceStream(RESOURCE_NAME);
+            var assembly = Assembly.GetExecutingAssembly();
+            var myStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
             var pdfGenerator = new Generate(myStream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.View);
             foreach (var page in processedFields)
             {

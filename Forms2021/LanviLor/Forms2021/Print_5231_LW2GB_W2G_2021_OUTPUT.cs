@@ -36,12 +36,12 @@ namespace LanviLor.Forms2021
 			// Anything not implementing IW_2G is filtered out without error.
 			var t = typeof(IW_2G);
 
-            var iQ_1099s = objects
+            var w2gForms = objects
                     .Where(q => t.IsAssignableFrom(q.GetType()))
                     .Select(q => (IW_2G)q)
                     .ToList();
 
-			return iQ_1099s;
+			return w2gForms;
         }
 
         /// <summary>
@@ -52,17 +52,17 @@ namespace LanviLor.Forms2021
         /// <exception cref="Exception">Thrown when no printable forms are found.</exception>
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)
         {
-            var q_1099s = ExtractOperableItems(forms);
+            var w2gForms = ExtractOperableItems(forms);
 
             // An empty list and a list without W-2G items both end here.
-            if (q_1099s.Count == 0)
+            if (w2gForms.Count == 0)
                 throw new Exception("No printable forms found");
 
             var data = new List<List<FieldData>>();
-            foreach (var item in q_1099s)
+            foreach (var item in w2gForms)
             {
-                var q_1099 = item as W_2G;
-                data.Add(q_1099.ToFieldData());
+                var w2g = item as W_2G;
+                data.Add(w2g.ToFieldData());
             }
 
             // Plain mode repeats one form into every slot of its page. Otherwise forms fill slots
@@ -93,16 +93,16 @@ namespace LanviLor.Forms2021
 
         public void Print(List<object> forms, PrintParameters parameters)
         {
-            var q_1099s = ExtractOperableItems(forms);
+            var w2gForms = ExtractOperableItems(forms);
             
-			if (q_1099s.Count == 0)
+			if (w2gForms.Count == 0)
                 throw new Exception("No printable forms found");
 
             var data = new List<List<FieldData>>();
-            foreach (var item in q_1099s)
+            foreach (var item in w2gForms)
             {
-                var q_1099 = item as W_2G;
-                data.Add(q_1099.ToFieldData());
+                var w2g = item as W_2G;
+                data.Add(w2g.ToFieldData());
             }
 
             var parted_data = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Plain);

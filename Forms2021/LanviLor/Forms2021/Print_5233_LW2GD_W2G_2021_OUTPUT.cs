@@ -49,9 +49,9 @@ namespace LanviLor.Forms2021
             }
             var transformedData = FillFormsData(datas, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.OneRecipientPerPage);
             Assembly _assembly = Assembly.GetExecutingAssembly();
-            Stream xfdfStream = _assembly.GetManifestResourceStream(RESOURCE_NAME);
+            Stream templateStream = _assembly.GetManifestResourceStream(RESOURCE_NAME);
 
-            Generate generate = new Generate(xfdfStream,
+            Generate generate = new Generate(templateStream,
                                              parameters.IsDraft,
                                              parameters.PrintType == PrintParameters.PrintTypeEnum.AllForms);
             foreach (var data in transformedData)
@@ -84,9 +84,9 @@ namespace LanviLor.Forms2021
             }
             var transformedData = FillFormsData(datas, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.OneRecipientPerPage);
             Assembly _assembly = Assembly.GetExecutingAssembly();
-            Stream xfdfStream = _assembly.GetManifestResourceStream(RESOURCE_NAME);
+            Stream templateStream = _assembly.GetManifestResourceStream(RESOURCE_NAME);
 
-            Generate generate = new Generate(xfdfStream,
+            Generate generate = new Generate(templateStream,
                                              parameters.IsDraft,
                                              parameters.PrintType == PrintParameters.PrintTypeEnum.AllForms);
             foreach (var data in transformedData)

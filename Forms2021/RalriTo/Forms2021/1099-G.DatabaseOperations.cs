@@ -280,11 +280,11 @@ namespace RalriTo.Forms2021
         {
             // The cast requires the Id column to be bigint and non-null. Any other type throws
             // InvalidCastException.
-            var taxId = (long)row["Id"];
+            var id = (long)row["Id"];
 
-            if(_IdDataObjectDict.ContainsKey(taxId))
+            if(_IdDataObjectDict.ContainsKey(id))
             {
-                return _IdDataObjectDict[taxId];
+                return _IdDataObjectDict[id];
             }            
 
             return null;

@@ -261,8 +261,8 @@ namespace RalriTo.Forms2021
 			}
 			FormValidation();
 			var valid = true;
-			var valid2021 = true;
-			var valid2022 = true;
+			var isPayerValid = true;
+			var isRecipientValid = true;
 			List<string> fieldResults = new List<string>();
 			HashSet<string> _validateResults = new HashSet<string>();
 			// Only failed results are kept, grouped by field name, so a field with several
@@ -286,25 +286,24 @@ namespace RalriTo.Forms2021
 					_validateResults.Add( validatorResult.Message );
 				}
 				var joinedMessages = String.Join( "|", messages );
-				// Despite the year in its name, valid2021 tracks payer fields and valid2022 tracks
-				// recipient fields. Both sets are empty, so neither flag is ever cleared here.
+				// Both field sets are empty, so neither flag is ever cleared here.
 				if ( _payerFields.Contains( group.Field ) )
 				{
-					valid2021 = false;
+					isPayerValid = false;
 				}
 				if ( _recipientFields.Contains( group.Field ) )
 				{
-					valid2022 = false;
+					isRecipientValid = false;
 				}
 				// Messages are joined with "|" and inserted without escaping, so a quote in a
 				// message or field name would break the JSON-like output.
 				fieldResults.Add( $"\"{group.Field}\":\"{joinedMessages}\"" );
 			}
-			if ( !valid2021 )
+			if ( !isPayerValid )
 			{
 				fieldResults.Add( $"\"{"isPayerValid"}\":\"{"false"}\"" );
 			}
-			if ( !valid2022 )
+			if ( !isRecipientValid )
 			{
 				fieldResults.Add( $"\"{"isRecipientValid"}\":\"{"false"}\"" );
 			}

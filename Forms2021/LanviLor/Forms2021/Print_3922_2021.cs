@@ -65,25 +65,25 @@ namespace LanviLor.Forms2021
             // other kind packs different records onto shared pages.
             var dataToFill = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CopyA);
 
-            Assembly thisExe = System.Reflection.Assembly.GetExecutingAssembly();
-            Stream file = thisExe.GetManifestResourceStream(RESOURCE_NAME);
-            FireFormCode.Generate customPDF = new Generate(file, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Print);
+            Assembly assembly = System.Reflection.Assembly.GetExecutingAssembly();
+            Stream templateStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
+            FireFormCode.Generate generator = new Generate(templateStream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Print);
 
             // Pages are applied in the order FillFormsData produced them, so the output page order
             // follows the input record order.
             foreach (var page in dataToFill)
             {
-                customPDF.ApplyDataToPage(page);
+                generator.ApplyDataToPage(page);
             }
 
             // The document is saved to a temporary file and read back fully into memory. The file
             // is deleted before returning, so the stream does not depend on it.
             string tempFilePath = Path.GetTempFileName();
-            customPDF.Save(tempFilePath);
-            MemoryStream msr = new MemoryStream(File.ReadAllBytes(tempFilePath));
-            msr.Position = 0;
+            generator.Save(tempFilePath);
+            MemoryStream pdf = new MemoryStream(File.ReadAllBytes(tempFilePath));
+            pdf.Position = 0;
             File.Delete(tempFilePath);
-            return msr;
+            return pdf;
         }
 
         /// <summary>
@@ -107,17 +107,17 @@ namespace LanviLor.Forms2021
 
             var dataToFill = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CopyA);
 
-            Assembly thisExe = System.Reflection.Assembly.GetExecutingAssembly();
-            Stream file = thisExe.GetManifestResourceStream(RESOURCE_NAME);
-            FireFormCode.Generate customPDF = new FireFormCode.Generate(file, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Print);
+            Assembly assembly = System.Reflection.Assembly.GetExecutingAssembly();
+            Stream templateStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
+            FireFormCode.Generate generator = new FireFormCode.Generate(templateStream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Print);
 
             foreach (var page in dataToFill)
             {
-                customPDF.ApplyDataToPage(page);
+                generator.ApplyDataToPage(page);
             }
 
             // The saved files are handed to Render by path. This method does not delete them.
-            List<string> files = customPDF.SaveToFiles();
+            List<string> files = generator.SaveToFiles();
             FireFormInterfaces.Render printer = new FireFormInterfaces.Render(files, parameters.PrePrintedOffset, parameters.PrePrintedSizeOffset);
             printer.PrintPdf();
         }
@@ -245,23 +245,23 @@ namespace LanviLor.Forms2021
             // The CopyA flag changes the layout here as described at FORMS_PER_PAGE.
             var dataToFill = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CopyA);
 
-            Assembly thisExe = System.Reflection.Assembly.GetExecutingAssembly();
-            Stream file = thisExe.GetManifestResourceStream(RESOURCE_NAME);
-            FireFormCode.Generate customPDF = new Generate(file, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Print);
+            Assembly assembly = System.Reflection.Assembly.GetExecutingAssembly();
+            Stream templateStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
+            FireFormCode.Generate generator = new Generate(templateStream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Print);
 
             foreach (var page in dataToFill)
             {
-                customPDF.ApplyDataToPage(page);
+                generator.ApplyDataToPage(page);
             }
 
             // The temporary file is read back into memory and deleted before the stream is
             // returned.
             string tempFilePath = Path.GetTempFileName();
-            customPDF.Save(tempFilePath);
-            MemoryStream msr = new MemoryStream(File.ReadAllBytes(tempFilePath));
-            msr.Position = 0;
+            generator.Save(tempFilePath);
+            MemoryStream pdf = new MemoryStream(File.ReadAllBytes(tempFilePath));
+            pdf.Position = 0;
             File.Delete(tempFilePath);
-            return msr;
+            return pdf;
         }
 
         public void Print(List<object> forms, PrintParameters parameters)
@@ -281,18 +281,18 @@ namespace LanviLor.Forms2021
 
             var dataToFill = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CopyA);
 
-            Assembly thisExe = System.Reflection.Assembly.GetExecutingAssembly();
-            Stream file = thisExe.GetManifestResourceStream(RESOURCE_NAME);
-            FireFormCode.Generate customPDF = new FireFormCode.Generate(file, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Print);
+            Assembly assembly = System.Reflection.Assembly.GetExecutingAssembly();
+            Stream templateStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
+            FireFormCode.Generate generator = new FireFormCode.Generate(templateStream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Print);
 
             foreach (var page in dataToFill)
             {
-                customPDF.ApplyDataToPage(page);
+                generator.ApplyDataToPage(page);
             }
 
             // The output is saved to files and printed with the pre-printed offsets from the
             // parameters.
-            List<string> files = customPDF.SaveToFiles();
+            List<string> files = generator.SaveToFiles();
             FireFormInterfaces.Render printer = new FireFormInterfaces.Render(files, parameters.PrePrintedOffset, parameters.PrePrintedSizeOffset);
             printer.PrintPdf();
         }
@@ -402,22 +402,22 @@ namespace LanviLor.Forms2021
 
             var dataToFill = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CopyA);
 
-            Assembly thisExe = System.Reflection.Assembly.GetExecutingAssembly();
-            Stream file = thisExe.GetManifestResourceStream(RESOURCE_NAME);
-            FireFormCode.Generate customPDF = new Generate(file, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Print);
+            Assembly assembly = System.Reflection.Assembly.GetExecutingAssembly();
+            Stream templateStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
+            FireFormCode.Generate generator = new Generate(templateStream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Print);
 
             foreach (var page in dataToFill)
             {
-                customPDF.ApplyDataToPage(page);
+                generator.ApplyDataToPage(page);
             }
 
             // The temporary file exists only while it is being read back.
             string tempFilePath = Path.GetTempFileName();
-            customPDF.Save(tempFilePath);
-            MemoryStream msr = new MemoryStream(File.ReadAllBytes(tempFilePath));
-            msr.Position = 0;
+            generator.Save(tempFilePath);
+            MemoryStream pdf = new MemoryStream(File.ReadAllBytes(tempFilePath));
+            pdf.Position = 0;
             File.Delete(tempFilePath);
-            return msr;
+            return pdf;
         }
 
         public void Print(List<object> forms, PrintParameters parameters)
@@ -437,17 +437,17 @@ namespace LanviLor.Forms2021
 
             var dataToFill = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CopyA);
 
-            Assembly thisExe = System.Reflection.Assembly.GetExecutingAssembly();
-            Stream file = thisExe.GetManifestResourceStream(RESOURCE_NAME);
-            FireFormCode.Generate customPDF = new FireFormCode.Generate(file, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Print);
+            Assembly assembly = System.Reflection.Assembly.GetExecutingAssembly();
+            Stream templateStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
+            FireFormCode.Generate generator = new FireFormCode.Generate(templateStream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Print);
 
             foreach (var page in dataToFill)
             {
-                customPDF.ApplyDataToPage(page);
+                generator.ApplyDataToPage(page);
             }
 
             // Prints one viewing page per record.
-            List<string> files = customPDF.SaveToFiles();
+            List<string> files = generator.SaveToFiles();
             FireFormInterfaces.Render printer = new FireFormInterfaces.Render(files, parameters.PrePrintedOffset, parameters.PrePrintedSizeOffset);
             printer.PrintPdf();
         }
@@ -554,22 +554,22 @@ namespace LanviLor.Forms2021
             // Seven records give 3 pages, while seven records under CopyA give 7 pages.
             var dataToFill = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CopyA);
 
-            Assembly thisExe = System.Reflection.Assembly.GetExecutingAssembly();
-            Stream file = thisExe.GetManifestResourceStream(RESOURCE_NAME);
-            FireFormCode.Generate customPDF = new Generate(file, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Print);
+            Assembly assembly = System.Reflection.Assembly.GetExecutingAssembly();
+            Stream templateStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
+            FireFormCode.Generate generator = new Generate(templateStream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Print);
 
             foreach (var page in dataToFill)
             {
-                customPDF.ApplyDataToPage(page);
+                generator.ApplyDataToPage(page);
             }
 
             // The temporary file is read back into memory, then deleted.
             string tempFilePath = Path.GetTempFileName();
-            customPDF.Save(tempFilePath);
-            MemoryStream msr = new MemoryStream(File.ReadAllBytes(tempFilePath));
-            msr.Position = 0;
+            generator.Save(tempFilePath);
+            MemoryStream pdf = new MemoryStream(File.ReadAllBytes(tempFilePath));
+            pdf.Position = 0;
             File.Delete(tempFilePath);
-            return msr;
+            return pdf;
         }
 
         public void Print(List<object> forms, PrintParameters parameters)
@@ -589,17 +589,17 @@ namespace LanviLor.Forms2021
 
             var dataToFill = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CopyA);
 
-            Assembly thisExe = System.Reflection.Assembly.GetExecutingAssembly();
-            Stream file = thisExe.GetManifestResourceStream(RESOURCE_NAME);
-            FireFormCode.Generate customPDF = new FireFormCode.Generate(file, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Print);
+            Assembly assembly = System.Reflection.Assembly.GetExecutingAssembly();
+            Stream templateStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
+            FireFormCode.Generate generator = new FireFormCode.Generate(templateStream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.Print);
 
             foreach (var page in dataToFill)
             {
-                customPDF.ApplyDataToPage(page);
+                generator.ApplyDataToPage(page);
             }
 
             // The saved files are printed with the pre-printed offsets.
-            List<string> files = customPDF.SaveToFiles();
+            List<string> files = generator.SaveToFiles();
             FireFormInterfaces.Render printer = new FireFormInterfaces.Render(files, parameters.PrePrintedOffset, parameters.PrePrintedSizeOffset);
             printer.PrintPdf();
         }

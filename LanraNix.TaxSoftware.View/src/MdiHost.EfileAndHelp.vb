@@ -101,9 +101,9 @@ Partial Friend Class MdiHost
             MsgBox(CurrMdiHostVm.EfileAvailable, MsgBoxStyle.Information, "E-File")
             Return
         End If
-        Dim efIsoPath As String = CurrMdiHostVm.EfileInfoPath
+        Dim efileInfoPath As String = CurrMdiHostVm.EfileInfoPath
         ' A missing info file at EfileInfoPath is taken to mean no account was created yet.
-        If Not File.Exists(efIsoPath) Then
+        If Not File.Exists(efileInfoPath) Then
             MsgBox("You have not created an E-file account yet.", MsgBoxStyle.Exclamation, "E-file Account Information")
             Return
         End If
@@ -133,8 +133,8 @@ Partial Friend Class MdiHost
             End If
             ' The "TaxSoftwareConnection" entry must exist in the config file, or ToString is
             ' called on Nothing and throws.
-            Dim datasource As String = ConfigurationManager.ConnectionStrings("TaxSoftwareConnection").ToString()
-            Dim _ds As DataSet = DbUtils.ExecuteSqLiteDataset(datasource, QueryBuilder.GetPreparer)
+            Dim connectionString As String = ConfigurationManager.ConnectionStrings("TaxSoftwareConnection").ToString()
+            Dim _ds As DataSet = DbUtils.ExecuteSqLiteDataset(connectionString, QueryBuilder.GetPreparer)
             CurrMdiHostVm.CreateExportPayerTable()
             ' The query must return at least one row; Rows(0) throws otherwise. IsUsed is
             ' compared as text, so only a value whose string form is exactly "True" counts as
@@ -220,8 +220,8 @@ Partial Friend Class MdiHost
             mnuAboutEfileAcct.Enabled = False
         Else
 
-            Dim datasource As String = ConfigurationManager.ConnectionStrings("TaxSoftwareConnection").ToString()
-            Dim _ds As DataSet = DbUtils.ExecuteSqLiteDataset(datasource, QueryBuilder.GetPreparer)
+            Dim connectionString As String = ConfigurationManager.ConnectionStrings("TaxSoftwareConnection").ToString()
+            Dim _ds As DataSet = DbUtils.ExecuteSqLiteDataset(connectionString, QueryBuilder.GetPreparer)
             Dim _dt As DataTable = _ds.Tables(0)
             ' Same first-row rule as the export path. A used account disables account creation
             ' and enables the filing menus; otherwise the reverse, so exactly one of the two

@@ -67,8 +67,8 @@ Partial Class MdiHost
     Private Sub mnuBakRes_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         CloseForms()
         If MdiChildren.Where(Function(child) child.Name.ToLower().Contains("datalist")).Select(Function(child) 1).Count <= 0 Then
-            Dim f1 As New BackupRestore
-            f1.ShowDialog()
+            Dim backupForm As New BackupRestore
+            backupForm.ShowDialog()
         End If
     End Sub
 
@@ -76,32 +76,32 @@ Partial Class MdiHost
         CloseForms()
         If Application.OpenForms.OfType(Of RollOverMsg)().Count() = 0 Then
 
-            Dim f1 As New RollOverMsg
+            Dim benefits As New RollOverMsg
 
 
-            f1.Text = CurrMdiHostVm.BenefitPopup
+            benefits.Text = CurrMdiHostVm.BenefitPopup
             If CurrMdiHostVm.SoftwareVersion = ApplicationPermissionEnum.ACA Then
-                f1.pnlEfileACAmsg.Visible = True
-                f1.picEfileMsg.Visible = False
-                f1.picTestPrint.Visible = False
-                f1.Size = New Size(490, 270)
+                benefits.pnlEfileACAmsg.Visible = True
+                benefits.picEfileMsg.Visible = False
+                benefits.picTestPrint.Visible = False
+                benefits.Size = New Size(490, 270)
             Else
-                f1.picEfileMsg.Visible = True
-                f1.pnlEfileACAmsg.Visible = False
-                f1.picTestPrint.Visible = False
-                f1.cmdOK.Top = 190
-                f1.Size = New Size(490, 270)
+                benefits.picEfileMsg.Visible = True
+                benefits.pnlEfileACAmsg.Visible = False
+                benefits.picTestPrint.Visible = False
+                benefits.cmdOK.Top = 190
+                benefits.Size = New Size(490, 270)
             End If
 
 
-            f1.picTestPrint.Visible = False
-            f1.picEfileMsg.Left = 2
-            f1.pnlEfileACAmsg.Left = 2
+            benefits.picTestPrint.Visible = False
+            benefits.picEfileMsg.Left = 2
+            benefits.pnlEfileACAmsg.Left = 2
 
-            f1.cmdOK.Visible = True
-            f1.Show()
-            f1.Left = (Me.Width - f1.Width) / 2
-            f1.Top = 150
+            benefits.cmdOK.Visible = True
+            benefits.Show()
+            benefits.Left = (Me.Width - benefits.Width) / 2
+            benefits.Top = 150
         End If
     End Sub
 
@@ -146,8 +146,8 @@ Partial Class MdiHost
                 .ShowDialog()
             End With
         Else
-            Dim dl As New Downloading(version, GetProductId())
-            AddHandler dl.FormClosed, AddressOf DownLoadingForm_Closed
+            Dim downloadForm As New Downloading(version, GetProductId())
+            AddHandler downloadForm.FormClosed, AddressOf DownLoadingForm_Closed
         End If
 
     End Sub
@@ -210,9 +210,9 @@ Partial Class MdiHost
     End Sub
 
     Private Sub mnuRequest_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim browser As String = CurrMdiHostVm.ExtensionRequest
+        Dim requestPage As String = CurrMdiHostVm.ExtensionRequest
 
-        Process.Start(browser)
+        Process.Start(requestPage)
     End Sub
 
     Private Sub CheckForUpdate()
@@ -266,10 +266,10 @@ Partial Class MdiHost
             Try
                 CurrMdiHostVm.GetData()
 
-                Dim f1 = New Reports(CurrMdiHostVm)
-                f1.cboReports.Text = CurrMdiHostVm.ReportSummary
-                f1.cboReports_SelectedValueChanged(sender, e)
-                f1.ShowDialog()
+                Dim reportsForm = New Reports(CurrMdiHostVm)
+                reportsForm.cboReports.Text = CurrMdiHostVm.ReportSummary
+                reportsForm.cboReports_SelectedValueChanged(sender, e)
+                reportsForm.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.Information, "Reports List")
             End Try
@@ -282,15 +282,15 @@ Partial Class MdiHost
         If MdiChildren.Where(Function(child) child.Name.ToLower().Contains("datalist")).Select(Function(child) 1).Count <= 0 Then
             Try
                 CurrMdiHostVm.GetData()
-                Dim f1 = New Reports(CurrMdiHostVm)
-                f1.cboReports.Text = CurrMdiHostVm.ReportMaster
-                f1.pnlPayer.Enabled = False
-                f1.pnlRecipient.Enabled = False
-                f1.cboTaxForms.Items.Clear()
-                f1.cboTaxForms.Enabled = False
-                f1.pnlTaxForm.Enabled = False
+                Dim reportsForm = New Reports(CurrMdiHostVm)
+                reportsForm.cboReports.Text = CurrMdiHostVm.ReportMaster
+                reportsForm.pnlPayer.Enabled = False
+                reportsForm.pnlRecipient.Enabled = False
+                reportsForm.cboTaxForms.Items.Clear()
+                reportsForm.cboTaxForms.Enabled = False
+                reportsForm.pnlTaxForm.Enabled = False
 
-                f1.ShowDialog()
+                reportsForm.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.Information, "Reports List")
             End Try
@@ -302,22 +302,22 @@ Partial Class MdiHost
         If MdiChildren.Where(Function(child) child.Name.ToLower().Contains("datalist")).Select(Function(child) 1).Count <= 0 Then
             Try
                 CurrMdiHostVm.GetData()
-                Dim f1 As New Reports(CurrMdiHostVm)
+                Dim reportsForm As New Reports(CurrMdiHostVm)
                 If CurrMdiHostVm.SoftwareVersion = ApplicationPermissionEnum.ACA Then
-                    f1.Text = CurrMdiHostVm.AcaReportTitle
-                    f1.cboReports.Text = CurrMdiHostVm.AcaReportCompanyList
+                    reportsForm.Text = CurrMdiHostVm.AcaReportTitle
+                    reportsForm.cboReports.Text = CurrMdiHostVm.AcaReportCompanyList
                 Else
-                    f1.cboReports.Text = CurrMdiHostVm.ReportPayerList
+                    reportsForm.cboReports.Text = CurrMdiHostVm.ReportPayerList
 
                 End If
 
 
-                f1.cboReports_SelectedValueChanged(sender, e)
-                f1.cboSort.Enabled = True
-                f1.cmdPreview.Enabled = True
-                f1.cboRecipient.Enabled = False
-                f1.pnlRecipient.Enabled = False
-                f1.ShowDialog()
+                reportsForm.cboReports_SelectedValueChanged(sender, e)
+                reportsForm.cboSort.Enabled = True
+                reportsForm.cmdPreview.Enabled = True
+                reportsForm.cboRecipient.Enabled = False
+                reportsForm.pnlRecipient.Enabled = False
+                reportsForm.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.Information, "Reports List")
             End Try
@@ -331,10 +331,10 @@ Partial Class MdiHost
         If MdiChildren.Where(Function(child) child.Name.ToLower().Contains("datalist")).Select(Function(child) 1).Count <= 0 Then
             Try
                 CurrMdiHostVm.GetData()
-                Dim f1 = New Reports(CurrMdiHostVm)
-                f1.cboReports.Text = CurrMdiHostVm.ReportTotals
-                f1.cboReports_SelectedValueChanged(sender, e)
-                f1.ShowDialog()
+                Dim reportsForm = New Reports(CurrMdiHostVm)
+                reportsForm.cboReports.Text = CurrMdiHostVm.ReportTotals
+                reportsForm.cboReports_SelectedValueChanged(sender, e)
+                reportsForm.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.Information, "Reports List")
             End Try
@@ -393,19 +393,19 @@ Partial Class MdiHost
                 MsgBox("Unable to connect to the Internet." & vbCrLf & "Please check your Internet connection and try again.", MsgBoxStyle.Information, "E-file")
             Else
                 CloseForms()
-                Dim dt As New CreateAcount(CurrMdiHostVm)
+                Dim accountForm As New CreateAcount(CurrMdiHostVm)
 
-                dt.StartPosition = FormStartPosition.CenterParent
-                dt.ShowDialog()
+                accountForm.StartPosition = FormStartPosition.CenterParent
+                accountForm.ShowDialog()
 
-                If dt.GetLoginin = "getLoginin" Then
+                If accountForm.GetLoginin = "getLoginin" Then
                     mnuEfileAccount.Enabled = False
                     mnuElectronicFiling.Enabled = True
                     mnuEfileProgress.Enabled = True
                     mnuEfileSite.Enabled = True
                     mnuEfileSettings.Enabled = True
 
-                ElseIf dt.GetLoginin = "getchange" Then
+                ElseIf accountForm.GetLoginin = "getchange" Then
 
                     mnuEfileAccount.Enabled = False
                     mnuElectronicFiling.Enabled = True
@@ -431,9 +431,9 @@ Partial Class MdiHost
                 If Not CurrMdiHostVm.IsInternetConnected() Then
                     MsgBox(CurrMdiHostVm.InternetConnection(), MsgBoxStyle.Information, "E-file")
                 Else
-                    Dim frm1 = New LoginIn(CurrMdiHostVm, Me, "ElectronicFiling")
-                    frm1.StartPosition = FormStartPosition.CenterScreen
-                    frm1.ShowDialog()
+                    Dim loginForm = New LoginIn(CurrMdiHostVm, Me, "ElectronicFiling")
+                    loginForm.StartPosition = FormStartPosition.CenterScreen
+                    loginForm.ShowDialog()
 
                 End If
             End If
@@ -449,8 +449,8 @@ Partial Class MdiHost
     Private Sub FTECalculator_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         CloseForms()
         If MdiChildren.Where(Function(child) child.Name.ToLower().Contains("datalist")).Select(Function(child) 1).Count <= 0 Then
-            Dim f1 = New FteCalculator()
-            f1.ShowDialog()
+            Dim fteCalculator = New FteCalculator()
+            fteCalculator.ShowDialog()
         End If
     End Sub
 #End Region

@@ -156,7 +156,7 @@ Partial Friend Class MdiHost
             ' An unmatched caption leaves the type as 0, which the check below treats as "open
             ' nothing".
             Case Else
-                CurrMdiHostVm.GoldeMasterMessage(String.Empty)
+                CurrMdiHostVm.FormNotAvailableMessage(String.Empty)
                 enIRSFormType = IrsFormType.None
         End Select
 
@@ -278,8 +278,8 @@ Partial Friend Class MdiHost
         If MdiChildren.Where(Function(child) child.Name.ToLower().Contains("datalist")).Select(Function(child) 1).Count() <= 0 Then
             Try
                 CurrMdiHostVm.GetData()
-                Dim fRep As New Reports(CurrMdiHostVm)
-                fRep.ShowDialog()
+                Dim reportsForm As New Reports(CurrMdiHostVm)
+                reportsForm.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.Information, "Reports List")
             End Try

@@ -31,12 +31,12 @@ Partial Class MdiHost
 
     Public Function GetDefaultPrinterName() As String
         Dim strPrinterName As String
-        Dim setDefaultPrinterName As New System.Drawing.Printing.PrinterSettings
+        Dim printerSettings As New System.Drawing.Printing.PrinterSettings
         strPrinterName = String.Empty
         Try
             ' If reading the printer settings throws, the error is shown and an empty name is
             ' returned.
-            strPrinterName = setDefaultPrinterName.PrinterName
+            strPrinterName = printerSettings.PrinterName
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Capturing Default Printer")
         End Try
@@ -49,12 +49,12 @@ Partial Class MdiHost
             ' BInitial stays True until startup finishes or fails. While it is True, FormClosing
             ' and Exit refuse to close the window.
             CurrMdiHostVm.BInitial = True
-            Dim strConfig As String = Path.GetFileName(Environment.GetCommandLineArgs()(0))
+            Dim exeName As String = Path.GetFileName(Environment.GetCommandLineArgs()(0))
             ' The mutex is named after the executable's file name, so only one copy of that
             ' executable can run at a time. WaitOne(0) returns at once, and a second copy shows a
             ' message and ends the process. The field keeps the mutex alive for the life of this
             ' window.
-            _objMutex = New Mutex(False, strConfig)
+            _objMutex = New Mutex(False, exeName)
             If Not _objMutex.WaitOne(0, False) Then
                 _objMutex.Close()
                 _objMutex = Nothing
@@ -272,8 +272,8 @@ Partial Class MdiHost
         If MdiChildren.Where(Function(child) child.Name.ToLower.Contains("datalist")).Select(Function(child) 1).Count > 0 Then
             'do not allow user to use shot cut key to work on those screen
         Else
-            Dim siForm As New AboutSoftware
-            siForm.ShowDialog()
+            Dim aboutForm As New AboutSoftware
+            aboutForm.ShowDialog()
         End If
     End Sub
 

@@ -168,7 +168,7 @@ Namespace Global.LanraNix.TaxSoftware.ViewModel
         End Function
 
         ''' <summary>Shown for a menu caption that matches no form type of the program.</summary>
-        Public Sub GoldeMasterMessage(message As String)
+        Public Sub FormNotAvailableMessage(message As String)
             If String.IsNullOrEmpty(message) Then message = "This form type is not available in " & SoftwareTitle & "."
             MsgBox(message, MsgBoxStyle.Information, SoftwareTitle)
         End Sub

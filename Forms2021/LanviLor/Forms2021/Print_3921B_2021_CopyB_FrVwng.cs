@@ -46,7 +46,7 @@ namespace LanviLor.Forms2021
             }
             // Recipient prints repeat each form on its own page. Other kinds pack forms onto
             // pages, one per page here.
-            f_data = FillFormsData(f_data, 1, parameters.FormKind == PrintParameters.FormKindEnum.Recipient);
+            f_data = FillFormsData(f_data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Recipient);
             var assembly = Assembly.GetExecutingAssembly();
             var resourceStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
             
@@ -78,7 +78,7 @@ namespace LanviLor.Forms2021
             foreach (StockOptionTransferForm form in data) {
                 f_data.Add(form.ToFieldData());
             }
-            f_data = FillFormsData(f_data, 1, parameters.FormKind == PrintParameters.FormKindEnum.Recipient);
+            f_data = FillFormsData(f_data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Recipient);
             var assembly = Assembly.GetExecutingAssembly();
             var resourceStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
 

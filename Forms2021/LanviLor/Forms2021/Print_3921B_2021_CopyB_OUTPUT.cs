@@ -45,7 +45,7 @@ namespace LanviLor.Forms2021
             }
             // For recipient prints, each form fills all three slots on its own page. Otherwise,
             // consecutive forms share a page three at a time.
-            f_data = FillFormsData(f_data, 3, parameters.FormKind == PrintParameters.FormKindEnum.Recipient);
+            f_data = FillFormsData(f_data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Recipient);
             var assembly = Assembly.GetExecutingAssembly();
             var resourceStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
             
@@ -75,7 +75,7 @@ namespace LanviLor.Forms2021
             foreach (StockOptionTransferForm form in data) {
                 f_data.Add(form.ToFieldData());
             }
-            f_data = FillFormsData(f_data, 3, parameters.FormKind == PrintParameters.FormKindEnum.Recipient);
+            f_data = FillFormsData(f_data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Recipient);
             var assembly = Assembly.GetExecutingAssembly();
             var resourceStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
 

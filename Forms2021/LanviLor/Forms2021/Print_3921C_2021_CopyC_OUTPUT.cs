@@ -44,7 +44,7 @@ namespace LanviLor.Forms2021
             }
             // Recipient prints repeat each form in all three slots of its own page. Other prints
             // pack three different forms per page.
-            f_data = FillFormsData(f_data, 3, parameters.FormKind == PrintParameters.FormKindEnum.Recipient);
+            f_data = FillFormsData(f_data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Recipient);
             var assembly = Assembly.GetExecutingAssembly();
             var resourceStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
             
@@ -74,7 +74,7 @@ namespace LanviLor.Forms2021
             foreach (StockOptionTransferForm form in data) {
                 f_data.Add(form.ToFieldData());
             }
-            f_data = FillFormsData(f_data, 3, parameters.FormKind == PrintParameters.FormKindEnum.Recipient);
+            f_data = FillFormsData(f_data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Recipient);
             var assembly = Assembly.GetExecutingAssembly();
             var resourceStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
 

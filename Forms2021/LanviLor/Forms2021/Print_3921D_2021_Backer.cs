@@ -46,7 +46,7 @@ namespace LanviLor.Forms2021
             // With 0 per page, recipient prints get one empty field list per form, because the
             // repeat loop never runs. Other prints put each form on its own page with "#" names
             // ending in 1, since c starts at 1 and 1 >= 0.
-            f_data = FillFormsData(f_data, 0, parameters.FormKind == PrintParameters.FormKindEnum.Recipient);
+            f_data = FillFormsData(f_data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Recipient);
             var assembly = Assembly.GetExecutingAssembly();
             var resourceStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
             
@@ -76,7 +76,7 @@ namespace LanviLor.Forms2021
             foreach (StockOptionTransferForm form in data) {
                 f_data.Add(form.ToFieldData());
             }
-            f_data = FillFormsData(f_data, 0, parameters.FormKind == PrintParameters.FormKindEnum.Recipient);
+            f_data = FillFormsData(f_data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Recipient);
             var assembly = Assembly.GetExecutingAssembly();
             var resourceStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
 

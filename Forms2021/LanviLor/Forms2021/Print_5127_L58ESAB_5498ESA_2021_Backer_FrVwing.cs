@@ -67,7 +67,7 @@ namespace LanviLor.Forms2021
       // Multiple mode repeats each record on its own page; otherwise records fill pages in
       // sequence. With one form per page, each record gets one page either way, and field names
       // ending in '#' get the suffix 1.
-      var dataWithAddedInfo = FillFormsData(data, 1, parameters.FormKind == PrintParameters.FormKindEnum.Multiple);
+      var dataWithAddedInfo = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Multiple);
 
 
       var assembly = Assembly.GetExecutingAssembly();
@@ -112,7 +112,7 @@ namespace LanviLor.Forms2021
         data.Add(frm.ToFieldData());
       }
 
-      var dataWithAddedInfo = FillFormsData(data, 1, parameters.FormKind == PrintParameters.FormKindEnum.Multiple);
+      var dataWithAddedInfo = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Multiple);
 
 
       var assembly = Assembly.GetExecutingAssembly();

@@ -60,7 +60,7 @@ namespace LanviLor.Forms2021
       // Sequential mode packs records three to a page. For example, 7 records give pages of 3, 3
       // and 1, with '#' fields suffixed 1, 2 and 3 by slot. Multiple mode puts three copies of
       // each record on its own page.
-      var dataWithAddedInfo = FillFormsData(data, 3, parameters.FormKind == PrintParameters.FormKindEnum.Multiple);
+      var dataWithAddedInfo = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Multiple);
 
 
       var assembly = Assembly.GetExecutingAssembly();
@@ -105,7 +105,7 @@ namespace LanviLor.Forms2021
         data.Add(frm.ToFieldData());
       }
 
-      var dataWithAddedInfo = FillFormsData(data, 3, parameters.FormKind == PrintParameters.FormKindEnum.Multiple);
+      var dataWithAddedInfo = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Multiple);
 
 
       var assembly = Assembly.GetExecutingAssembly();

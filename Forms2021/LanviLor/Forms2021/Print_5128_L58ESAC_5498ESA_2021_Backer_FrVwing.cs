@@ -63,7 +63,7 @@ namespace LanviLor.Forms2021
 
       // With one slot per page, every record gets its own page in both modes, and '#' fields end
       // in 1.
-      var dataWithAddedInfo = FillFormsData(data, 1, parameters.FormKind == PrintParameters.FormKindEnum.Multiple);
+      var dataWithAddedInfo = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Multiple);
 
 
       var assembly = Assembly.GetExecutingAssembly();
@@ -107,7 +107,7 @@ namespace LanviLor.Forms2021
         data.Add(frm.ToFieldData());
       }
 
-      var dataWithAddedInfo = FillFormsData(data, 1, parameters.FormKind == PrintParameters.FormKindEnum.Multiple);
+      var dataWithAddedInfo = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.Multiple);
 
 
       var assembly = Assembly.GetExecutingAssembly();

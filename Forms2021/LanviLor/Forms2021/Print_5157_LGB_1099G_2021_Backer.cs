@@ -49,7 +49,7 @@ namespace LanviLor.Forms2021
             // The slot count here is 0. In AsPages mode the slot loop never runs, so each form
             // yields an empty field list. Otherwise count (1) is always at least 0, so each form
             // becomes its own page with "#" fields suffixed 1.
-            List<List<FieldData>> data = FillFormsData(fieldData, 0, parameters.FormKind == PrintParameters.FormKindEnum.AsPages);
+            List<List<FieldData>> data = FillFormsData(fieldData, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.AsPages);
 
             System.Reflection.Assembly _assembly = System.Reflection.Assembly.GetExecutingAssembly();
             // The template is loaded from the embedded resource of this name. An unmatched name
@@ -88,7 +88,7 @@ namespace LanviLor.Forms2021
                 fieldData.Add(form2.ToFieldData());
             }
 
-            List<List<FieldData>> data = FillFormsData(fieldData, 0, parameters.FormKind == PrintParameters.FormKindEnum.AsPages);
+            List<List<FieldData>> data = FillFormsData(fieldData, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.AsPages);
 
             System.Reflection.Assembly _assembly = System.Reflection.Assembly.GetExecutingAssembly();
             System.IO.Stream fileStream = _assembly.GetManifestResourceStream(RESOURCE_NAME);

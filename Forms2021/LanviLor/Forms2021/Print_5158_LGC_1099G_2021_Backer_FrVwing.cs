@@ -49,7 +49,7 @@ namespace LanviLor.Forms2021
 
             // This layout has one slot per page, so each form gets its own page. In AsPages mode
             // the "#" fields are suffixed with 1 only.
-            List<List<FieldData>> data = FillFormsData(fieldData, 1, parameters.FormKind == PrintParameters.FormKindEnum.AsPages);
+            List<List<FieldData>> data = FillFormsData(fieldData, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.AsPages);
 
             System.Reflection.Assembly _assembly = System.Reflection.Assembly.GetExecutingAssembly();
             // This looks up the blank template by its manifest resource name.
@@ -89,7 +89,7 @@ namespace LanviLor.Forms2021
                 fieldData.Add(form2.ToFieldData());
             }
 
-            List<List<FieldData>> data = FillFormsData(fieldData, 1, parameters.FormKind == PrintParameters.FormKindEnum.AsPages);
+            List<List<FieldData>> data = FillFormsData(fieldData, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.AsPages);
 
             System.Reflection.Assembly _assembly = System.Reflection.Assembly.GetExecutingAssembly();
             System.IO.Stream fileStream = _assembly.GetManifestResourceStream(RESOURCE_NAME);

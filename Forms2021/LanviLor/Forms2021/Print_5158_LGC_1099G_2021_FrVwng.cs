@@ -45,7 +45,7 @@ namespace LanviLor.Forms2021
 
             // With one form per page, every input form becomes its own page. Whichever branch
             // runs, "#" fields end up with the suffix 1.
-            List<List<FieldData>> data = FillFormsData(fieldData, 1, parameters.FormKind == PrintParameters.FormKindEnum.AsPages);
+            List<List<FieldData>> data = FillFormsData(fieldData, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.AsPages);
 
             System.Reflection.Assembly _assembly = System.Reflection.Assembly.GetExecutingAssembly();
             // The template is read from an embedded resource by this name. A name that matches no
@@ -85,7 +85,7 @@ namespace LanviLor.Forms2021
                 fieldData.Add(form2.ToFieldData());
             }
 
-            List<List<FieldData>> data = FillFormsData(fieldData, 1, parameters.FormKind == PrintParameters.FormKindEnum.AsPages);
+            List<List<FieldData>> data = FillFormsData(fieldData, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.AsPages);
 
             System.Reflection.Assembly _assembly = System.Reflection.Assembly.GetExecutingAssembly();
             System.IO.Stream fileStream = _assembly.GetManifestResourceStream(RESOURCE_NAME);

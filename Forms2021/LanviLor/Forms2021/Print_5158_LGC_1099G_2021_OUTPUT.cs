@@ -49,7 +49,7 @@ namespace LanviLor.Forms2021
             // Three slots per page. In the default mode, forms fill slots in order. For example,
             // forms A, B, C and D give pages [A#1, B#2, C#3] and [D#1]. In AsPages mode, each form
             // fills all three slots of its own page.
-            List<List<FieldData>> data = FillFormsData(fieldData, 3, parameters.FormKind == PrintParameters.FormKindEnum.AsPages);
+            List<List<FieldData>> data = FillFormsData(fieldData, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.AsPages);
 
             System.Reflection.Assembly _assembly = System.Reflection.Assembly.GetExecutingAssembly();
             // The blank template is the embedded resource with this name. If no resource matches,
@@ -89,7 +89,7 @@ namespace LanviLor.Forms2021
                 fieldData.Add(form2.ToFieldData());
             }
 
-            List<List<FieldData>> data = FillFormsData(fieldData, 3, parameters.FormKind == PrintParameters.FormKindEnum.AsPages);
+            List<List<FieldData>> data = FillFormsData(fieldData, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.AsPages);
 
             System.Reflection.Assembly _assembly = System.Reflection.Assembly.GetExecutingAssembly();
             System.IO.Stream fileStream = _assembly.GetManifestResourceStream(RESOURCE_NAME);

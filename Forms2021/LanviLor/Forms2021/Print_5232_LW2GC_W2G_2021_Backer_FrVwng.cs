@@ -55,7 +55,7 @@ namespace LanviLor.Forms2021
             }
 
             // One slot means one page per record in either mode, with "#" fields suffixed 1.
-            List<List<FieldData>> preparedFormsData = FillFormsData(formData, 1, parameters.FormKind == PrintParameters.FormKindEnum.CORRECTION);
+            List<List<FieldData>> preparedFormsData = FillFormsData(formData, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CORRECTION);
 
             var assembly = Assembly.GetExecutingAssembly();
             Stream stream = assembly.GetManifestResourceStream(RESOURCE_NAME);
@@ -91,7 +91,7 @@ namespace LanviLor.Forms2021
                 formData.Add(formPrint.ToFieldData());
             }
 
-            List<List<FieldData>> preparedFormsData = FillFormsData(formData, 1, parameters.FormKind == PrintParameters.FormKindEnum.CORRECTION);
+            List<List<FieldData>> preparedFormsData = FillFormsData(formData, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CORRECTION);
 
             var assembly = Assembly.GetExecutingAssembly();
             Stream stream = assembly.GetManifestResourceStream(RESOURCE_NAME);

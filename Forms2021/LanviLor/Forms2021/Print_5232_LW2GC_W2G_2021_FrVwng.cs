@@ -57,7 +57,7 @@ namespace LanviLor.Forms2021
 
             // With one slot, both branches give one page per record, and "#" fields are suffixed
             // 1. For example, 3 records give 3 pages.
-            List<List<FieldData>> preparedFormsData = FillFormsData(formData, 1, parameters.FormKind == PrintParameters.FormKindEnum.CORRECTION);
+            List<List<FieldData>> preparedFormsData = FillFormsData(formData, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CORRECTION);
 
             var assembly = Assembly.GetExecutingAssembly();
             Stream stream = assembly.GetManifestResourceStream(RESOURCE_NAME);
@@ -93,7 +93,7 @@ namespace LanviLor.Forms2021
                 formData.Add(formPrint.ToFieldData());
             }
 
-            List<List<FieldData>> preparedFormsData = FillFormsData(formData, 1, parameters.FormKind == PrintParameters.FormKindEnum.CORRECTION);
+            List<List<FieldData>> preparedFormsData = FillFormsData(formData, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CORRECTION);
 
             var assembly = Assembly.GetExecutingAssembly();
             Stream stream = assembly.GetManifestResourceStream(RESOURCE_NAME);

@@ -57,7 +57,7 @@ namespace LanviLor.Forms2021
             // For example, records A, B and C in normal mode give page 1 with A in slot #1 and B
             // in slot #2, then page 2 with C in #1. In correction mode each record gets its own
             // page in slots #1 and #2.
-            List<List<FieldData>> preparedFormsData = FillFormsData(formData, 2, parameters.FormKind == PrintParameters.FormKindEnum.CORRECTION);
+            List<List<FieldData>> preparedFormsData = FillFormsData(formData, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CORRECTION);
 
             var assembly = Assembly.GetExecutingAssembly();
             Stream stream = assembly.GetManifestResourceStream(RESOURCE_NAME);
@@ -93,7 +93,7 @@ namespace LanviLor.Forms2021
                 formData.Add(formPrint.ToFieldData());
             }
 
-            List<List<FieldData>> preparedFormsData = FillFormsData(formData, 2, parameters.FormKind == PrintParameters.FormKindEnum.CORRECTION);
+            List<List<FieldData>> preparedFormsData = FillFormsData(formData, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CORRECTION);
 
             var assembly = Assembly.GetExecutingAssembly();
             Stream stream = assembly.GetManifestResourceStream(RESOURCE_NAME);

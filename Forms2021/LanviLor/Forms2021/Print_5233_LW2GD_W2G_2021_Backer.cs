@@ -25,8 +25,7 @@ namespace LanviLor.Forms2021
         /// </summary>
         public const string RESOURCE_NAME = "e209f4cb-662e-41b1-bbce-fab04fbd97ea";
         /// <summary>
-        /// Zero is also the count passed to FillFormsData below, so this constant and that argument
-        /// move together.
+        /// The count passed to FillFormsData below.
         /// </summary>
         public const int FORMS_PER_PAGE = 0;
 
@@ -59,7 +58,7 @@ namespace LanviLor.Forms2021
 
             // A count of 0 in the non-correction branch starts a page after every record, because
             // counter 1 >= 0. Each record then gets its own page, with "#" fields suffixed 1.
-            List<List<FieldData>> preparedFormsData = FillFormsData(formData, 0, parameters.FormKind == PrintParameters.FormKindEnum.CORRECTION);
+            List<List<FieldData>> preparedFormsData = FillFormsData(formData, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CORRECTION);
 
             var assembly = Assembly.GetExecutingAssembly();
             Stream stream = assembly.GetManifestResourceStream(RESOURCE_NAME);
@@ -97,7 +96,7 @@ namespace LanviLor.Forms2021
                 formData.Add(formPrint.ToFieldData());
             }
 
-            List<List<FieldData>> preparedFormsData = FillFormsData(formData, 0, parameters.FormKind == PrintParameters.FormKindEnum.CORRECTION);
+            List<List<FieldData>> preparedFormsData = FillFormsData(formData, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CORRECTION);
 
             var assembly = Assembly.GetExecutingAssembly();
             Stream stream = assembly.GetManifestResourceStream(RESOURCE_NAME);

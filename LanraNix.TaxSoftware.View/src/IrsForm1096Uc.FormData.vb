@@ -90,10 +90,10 @@ Partial Public Class IrsForm1096Uc
     ''' Only contact details and two totals are copied. Total forms and the filer address are not.
     ''' </summary>
     Private Sub CopyViewToVm()
-        Vm.ContactName = txtPersonName.Text.ToString()
+        Vm.ContactName = txtPersonName.Text
         Vm.ContactNum = txtPhone.Text
-        Vm.ContactEmail = txtEmailAddress.Text.ToString()
-        Vm.ContactFaxNum = txtFaxNum.Text.ToString()
+        Vm.ContactEmail = txtEmailAddress.Text
+        Vm.ContactFaxNum = txtFaxNum.Text
         Vm.TotalAmout = txtTotalAmout.Text
         Vm.Federal = txtFederal.Text
     End Sub

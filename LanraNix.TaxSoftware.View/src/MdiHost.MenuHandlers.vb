@@ -310,7 +310,7 @@ Partial Friend Class MdiHost
             End If
         Else
             ' Choosing Cancel skips the updater and continues to the print window.
-            If MsgBox(GetProductName() & " has new update ready to install. Click " & Chr(34) & "OK" & Chr(34) & " to close the application and install the update. " & vbCrLf & vbCrLf & "Note: The application needs to be updated to print/view the forms.", CType(MsgBoxStyle.OkCancel, MsgBoxStyle), "New version found") = MsgBoxResult.Ok Then
+            If MsgBox(GetProductName() & " has new update ready to install. Click " & Chr(34) & "OK" & Chr(34) & " to close the application and install the update. " & vbCrLf & vbCrLf & "Note: The application needs to be updated to print/view the forms.", MsgBoxStyle.OkCancel, "New version found") = MsgBoxResult.Ok Then
                 RunUpdater(GetUpdater())
             End If
         End If

@@ -81,7 +81,7 @@ namespace LanviLor.Forms2021
             memoryStream.Position = 0;
             File.Delete(tempFile);
 
-            return (Stream) memoryStream;
+            return memoryStream;
         }
 
         public void Print(List<object> forms, PrintParameters parameters)

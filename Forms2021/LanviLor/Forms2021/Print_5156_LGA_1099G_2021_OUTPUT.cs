@@ -16,7 +16,7 @@ namespace LanviLor.Forms2021
     /// One printer for the 1099-G output template. The PDF is embedded as a manifest resource under
     /// RESOURCE_NAME, and fields are laid out FORMS_PER_PAGE copies to a page.
     /// </summary>
-    [FormType("1099-G"), FormYear((short)2021), Print("5156_LGA-1099G-2021-OUTPUT.pdf")]
+    [FormType("1099-G"), FormYear(2021), Print("5156_LGA-1099G-2021-OUTPUT.pdf")]
     public class Print_5156_LGA_1099G_2021_OUTPUT : IPrint
     {
         public const string RESOURCE_NAME = "c469597e-c707-4c69-9223-8c4dac1aa5bd";

@@ -15,7 +15,7 @@ namespace LanviLor.Forms2021
     /// <summary>
     /// One printer for the 1099-G backer front-viewing template, with one form slot per page.
     /// </summary>
-    [FormType("1099-G"), FormYear((short)2021), Print("5157_LGB-1099G-2021-Backer-FrVwing.pdf")]
+    [FormType("1099-G"), FormYear(2021), Print("5157_LGB-1099G-2021-Backer-FrVwing.pdf")]
     public class Print_5157_LGB_1099G_2021_Backer_FrVwing : IPrint
     {
         public const string RESOURCE_NAME = "53c42b70-8b3d-4bb3-81b5-a38da1bcba81";
@@ -178,7 +178,7 @@ namespace LanviLor.Forms2021
     /// One printer for the 1099-G front-viewing template, with one form slot per page. Apart from
     /// the embedded resource, the flow is the same as the backer front-viewing printer.
     /// </summary>
-    [FormType("1099-G"), FormYear((short)2021), Print("5157_LGB-1099G-2021-FrVwng.pdf")]
+    [FormType("1099-G"), FormYear(2021), Print("5157_LGB-1099G-2021-FrVwng.pdf")]
     public class Print_5157_LGB_1099G_2021_FrVwng : IPrint
     {
         public const string RESOURCE_NAME = "b2893fb1-9ad1-4da7-981f-fa5aea4e3439";

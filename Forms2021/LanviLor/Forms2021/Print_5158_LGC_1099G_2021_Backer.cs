@@ -16,7 +16,7 @@ namespace LanviLor.Forms2021
     /// One printer for the 1099-G backer template. The flow is the same as the other 1099-G
     /// printers, with a different embedded resource and FORMS_PER_PAGE value.
     /// </summary>
-    [FormType("1099-G"), FormYear((short)2021), Print("5158_LGC-1099G-2021-Backer.pdf")]
+    [FormType("1099-G"), FormYear(2021), Print("5158_LGC-1099G-2021-Backer.pdf")]
     public class Print_5158_LGC_1099G_2021_Backer : IPrint
     {
         public const string RESOURCE_NAME = "b8f62623-e088-4960-8da3-ceb224298c2a";

@@ -17,7 +17,7 @@ namespace LanviLor.Forms2021
     /// chosen for that form and year.
     /// </summary>
     [FormType("5498")]
-    [FormYear((short)2021)]
+    [FormYear(2021)]
     [Print("5171_L58B-5498-2021-Backer.pdf")]
     public class Print_5171_L58B_5498_2021_Backer : IPrint
     {

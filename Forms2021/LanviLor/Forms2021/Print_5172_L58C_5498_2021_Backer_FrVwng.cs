@@ -17,7 +17,7 @@ namespace LanviLor.Forms2021
     /// chosen for that form and year.
     /// </summary>
     [FormType("5498")]
-    [FormYear((short)2021)]
+    [FormYear(2021)]
     [Print("5172_L58C-5498-2021-Backer-FrVwng.pdf")]
     public class Print_5172_L58C_5498_2021_Backer_FrVwng : IPrint
     {

@@ -11,7 +11,7 @@ namespace LanviLor.Forms2021
     /// Printable 1098-E template that places up to three recipient forms on each page.
     /// </summary>
     [FormType("1098-E")]
-    [FormYear((short)2021)]
+    [FormYear(2021)]
     [Print("5185_L18EA-1098E-2021-OUTPUT.pdf")]
     public class Print_5185_L18EA_1098E_2021_OUTPUT : IPrint
     {

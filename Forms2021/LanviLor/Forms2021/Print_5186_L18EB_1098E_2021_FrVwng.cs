@@ -11,7 +11,7 @@ namespace LanviLor.Forms2021
     /// Single-form 1098-E template: one recipient per page.
     /// </summary>
     [FormType("1098-E")]
-    [FormYear((short)2021)]
+    [FormYear(2021)]
     [Print("5186_L18EB-1098E-2021-FrVwng.pdf")]
     public class Print_5186_L18EB_1098E_2021_FrVwng : IPrint
     {

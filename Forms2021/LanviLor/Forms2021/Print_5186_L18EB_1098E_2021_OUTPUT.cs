@@ -11,7 +11,7 @@ namespace LanviLor.Forms2021
     /// Three-per-page 1098-E output template, filled the same way as the other three-slot layout.
     /// </summary>
     [FormType("1098-E")]
-    [FormYear((short)2021)]
+    [FormYear(2021)]
     [Print("5186_L18EB-1098E-2021-OUTPUT.pdf")]
     public class Print_5186_L18EB_1098E_2021_OUTPUT : IPrint
     {

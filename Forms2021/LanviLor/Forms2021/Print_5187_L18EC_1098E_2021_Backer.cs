@@ -11,7 +11,7 @@ namespace LanviLor.Forms2021
     /// Backer template for 1098-E with FORMS_PER_PAGE set to 0.
     /// </summary>
     [FormType("1098-E")]
-    [FormYear((short)2021)]
+    [FormYear(2021)]
     [Print("5187_L18EC-1098E-2021-Backer.pdf")]
     public class Print_5187_L18EC_1098E_2021_Backer : IPrint
     {

@@ -16,7 +16,7 @@ namespace LanviLor.Forms2021
     /// Attributes tie this class to the W-2G form, the 2021 year and the template file name it
     /// prints onto.
     /// </summary>
-    [FormType("W-2G"),FormYear((Int16)2021), Print("5232_LW2GC-W2G-2021-FrVwng.pdf")]
+    [FormType("W-2G"),FormYear(2021), Print("5232_LW2GC-W2G-2021-FrVwng.pdf")]
     public class Print_5232_LW2GC_W2G_2021_FrVwng : IPrint
     {
         /// <summary>

@@ -16,7 +16,7 @@ namespace LanviLor.Forms2021
     /// Attributes tie this class to the W-2G form, the 2021 year and the template file name it
     /// prints onto.
     /// </summary>
-    [FormType("W-2G"),FormYear((Int16)2021), Print("5233_LW2GD-W2G-2021-Backer.pdf")]
+    [FormType("W-2G"),FormYear(2021), Print("5233_LW2GD-W2G-2021-Backer.pdf")]
     public class Print_5233_LW2GD_W2G_2021_Backer : IPrint
     {
         /// <summary>

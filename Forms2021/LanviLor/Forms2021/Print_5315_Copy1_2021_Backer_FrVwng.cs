@@ -13,7 +13,7 @@ namespace LanviLor.Forms2021
     /// under.
     /// </summary>
     [FormType("W-2C"),
-     FormYear((short)2021),
+     FormYear(2021),
      Print("5315_Copy1-2021-Backer-FrVwng.pdf")]
     public class Print_5315_Copy1_2021_Backer_FrVwng: IPrint
     {

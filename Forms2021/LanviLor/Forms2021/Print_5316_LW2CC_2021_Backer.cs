@@ -13,7 +13,7 @@ namespace LanviLor.Forms2021
     /// under.
     /// </summary>
     [FormType("W-2C"),
-     FormYear((short)2021),
+     FormYear(2021),
      Print("5316_LW2CC-2021-Backer.pdf")]
     public class Print_5316_LW2CC_2021_Backer: IPrint
     {

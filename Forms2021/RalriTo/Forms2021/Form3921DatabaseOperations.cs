@@ -2,7 +2,7 @@ using FireFormInterfaces; using FireFormInterfaces.Forms2021; using System; usin
 using System.Data; using System.Data.SqlClient; using System.Linq;
 
 namespace RalriTo.Forms2021 {
-    [FormType("3921"), FormYear((short)2021), DataOperations]
+    [FormType("3921"), FormYear(2021), DataOperations]
     public class Form3921DatabaseOperations : IDatabaseOperations {
         
         public void SetEncryptionMethods(Func<string, string> encrypt,

@@ -13,7 +13,7 @@ namespace RalriTo.Forms2021
     /// the form or year means changing those names too.
     /// </summary>
     [FormType("1099-CAP")]
-    [FormYear((short)2021)]
+    [FormYear(2021)]
     [DataOperations]
     public class _1099_CAP_DatabaseOperations : IDatabaseOperations 
     {

@@ -9,7 +9,7 @@ using FireFormInterfaces.Forms2021;
 namespace RalriTo.Forms2021
 {
     [FormType("1099-Q")]
-    [FormYear((short)2021)]
+    [FormYear(2021)]
     [DataOperations]
     public class _1099_Q_DatabaseOperations : IDatabaseOperations
     {

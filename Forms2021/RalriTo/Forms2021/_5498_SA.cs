@@ -9,7 +9,7 @@ using FireFormInterfaces.Forms2021;
 namespace RalriTo.Forms2021
 {
     [FireFormInterfaces.FormType("5498-SA")]
-    [FireFormInterfaces.FormYear((short)2021)]
+    [FireFormInterfaces.FormYear(2021)]
     [FireFormInterfaces.DataObject]
     [FireFormInterfaces.DataOperationClass(typeof(RalriTo.Forms2021._5498_SA_DatabaseOperations))]
     public class _5498_SA : FireFormInterfaces.Forms2021.I_5498_SA, IId, IFormValidation

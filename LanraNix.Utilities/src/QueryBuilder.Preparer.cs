@@ -7,8 +7,7 @@ namespace LanraNix.Utilities
         /// </summary>
         public static string GetPreparer()
         {
-            var query = "Select * from Preparer order by Id;";
-            return query;
+            return "Select * from Preparer order by Id;";
         }
     }
 }

@@ -109,8 +109,7 @@ namespace LanraNix.Utilities
         /// </summary>
         public static string IsExistedVersion()
         {
-            var query = "Select TitleVersion from Setting;";
-            return query;
+            return "Select TitleVersion from Setting;";
         }
         #endregion
 
@@ -147,8 +146,7 @@ namespace LanraNix.Utilities
         /// </summary>
         public static string GetTitleVersion()
         {
-            var query = "Select TitleVersion from Setting;";
-            return query;
+            return "Select TitleVersion from Setting;";
         }
         #endregion
 
@@ -196,8 +194,7 @@ namespace LanraNix.Utilities
         /// </summary>
         public static string IsExistedOptionToEfile()
         {
-            var query = "Select OptionToEfile from Preparer;";
-            return query;
+            return "Select OptionToEfile from Preparer;";
         }
         #endregion
 
@@ -278,8 +275,7 @@ namespace LanraNix.Utilities
 		/// </summary>
 		public static string CheckDeadlineTable()
 		{
-			var query = @"Select * from FilingDeadlines;";
-			return query;
+			return @"Select * from FilingDeadlines;";
 		}
 
 		/// <summary>
@@ -338,8 +334,7 @@ namespace LanraNix.Utilities
 		{
 			// Errors when TopDomainList is absent, and returns no rows when it exists but is
 			// empty.
-			var query = @"Select * from TopDomainList;";
-			return query;
+			return @"Select * from TopDomainList;";
 		}
 
         /// <summary>

@@ -31,9 +31,8 @@ namespace LanviLor.Forms2021
         public List<I_1099_Q> ExtractOperableItems(List<Object> objects)
         {
             var type = typeof(I_1099_Q);
-            var retList = objects.Where(q => type.IsAssignableFrom(q.GetType())).Select(q => (I_1099_Q) q)
+            return objects.Where(q => type.IsAssignableFrom(q.GetType())).Select(q => (I_1099_Q) q)
                 .ToList();
-            return retList;
         }
 
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)

@@ -28,8 +28,7 @@ namespace LanviLor.Forms2021
         public List<IForm3921Record> ExtractOperableItems(List<object> objects)
         {
             var t = typeof(IForm3921Record);
-            var __drawform = objects.Where(q => t.IsAssignableFrom(q.GetType())).Select(q => (IForm3921Record)q).ToList();
-            return __drawform;
+            return objects.Where(q => t.IsAssignableFrom(q.GetType())).Select(q => (IForm3921Record)q).ToList();
         }
 
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)

@@ -37,8 +37,7 @@ namespace LanviLor.Forms2021
             var returnType = typeof(IForm3922);
             // Objects that don't implement IForm3922 are dropped without error. A null entry
             // throws here, because GetType is called on it.
-            var results = objects.Where(q => returnType.IsAssignableFrom(q.GetType())).Select(q => (IForm3922)q).ToList();
-            return results;
+            return objects.Where(q => returnType.IsAssignableFrom(q.GetType())).Select(q => (IForm3922)q).ToList();
         }
     
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)

@@ -36,8 +36,7 @@ namespace LanviLor.Forms2021
         public List<IForm3922> ExtractOperableItems(List<object> objects)
         {
             Type forms = typeof(IForm3922);
-            var results = objects.Where(q => forms.IsAssignableFrom(q.GetType())).Select(q => (IForm3922)q).ToList();
-            return results;
+            return objects.Where(q => forms.IsAssignableFrom(q.GetType())).Select(q => (IForm3922)q).ToList();
         }
 
         /// <summary>
@@ -220,8 +219,7 @@ namespace LanviLor.Forms2021
         public List<IForm3922> ExtractOperableItems(List<object> objects)
         {
             Type forms = typeof(IForm3922);
-            var results = objects.Where(q => forms.IsAssignableFrom(q.GetType())).Select(q => (IForm3922)q).ToList();
-            return results;
+            return objects.Where(q => forms.IsAssignableFrom(q.GetType())).Select(q => (IForm3922)q).ToList();
         }
 
         /// <summary>
@@ -378,8 +376,7 @@ namespace LanviLor.Forms2021
         public List<IForm3922> ExtractOperableItems(List<object> objects)
         {
             Type forms = typeof(IForm3922);
-            var results = objects.Where(q => forms.IsAssignableFrom(q.GetType())).Select(q => (IForm3922)q).ToList();
-            return results;
+            return objects.Where(q => forms.IsAssignableFrom(q.GetType())).Select(q => (IForm3922)q).ToList();
         }
 
         /// <summary>
@@ -529,8 +526,7 @@ namespace LanviLor.Forms2021
         public List<IForm3922> ExtractOperableItems(List<object> objects)
         {
             Type forms = typeof(IForm3922);
-            var results = objects.Where(q => forms.IsAssignableFrom(q.GetType())).Select(q => (IForm3922)q).ToList();
-            return results;
+            return objects.Where(q => forms.IsAssignableFrom(q.GetType())).Select(q => (IForm3922)q).ToList();
         }
 
         /// <summary>

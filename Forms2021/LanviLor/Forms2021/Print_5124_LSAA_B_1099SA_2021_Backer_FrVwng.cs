@@ -37,8 +37,7 @@ namespace LanviLor.Forms2021
 		public List<I_1099_SA> ExtractOperableItems(List<object> objects)
 		{
 			var formType = typeof(I_1099_SA);
-			var List = objects.Where(q => formType.IsAssignableFrom(q.GetType())).Select(q=> (I_1099_SA)q).ToList();
-			return List;
+			return objects.Where(q => formType.IsAssignableFrom(q.GetType())).Select(q=> (I_1099_SA)q).ToList();
 		}
 
         /// <summary>
@@ -192,8 +191,7 @@ namespace LanviLor.Forms2021
 		public List<I_1099_SA> ExtractOperableItems(List<object> objects)
 		{
 			var formType = typeof(I_1099_SA);
-			var List = objects.Where(q => formType.IsAssignableFrom(q.GetType())).Select(q=> (I_1099_SA)q).ToList();
-			return List;
+			return objects.Where(q => formType.IsAssignableFrom(q.GetType())).Select(q=> (I_1099_SA)q).ToList();
 		}
 		
 		public Stream PrintToPDF(List<object> forms, PrintParameters parameters)

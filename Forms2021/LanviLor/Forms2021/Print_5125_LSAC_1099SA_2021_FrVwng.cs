@@ -36,8 +36,7 @@ namespace LanviLor.Forms2021
 		public List<I_1099_SA> ExtractOperableItems(List<object> objects)
 		{
 			var formType = typeof(I_1099_SA);
-			var List = objects.Where(q => formType.IsAssignableFrom(q.GetType())).Select(q=> (I_1099_SA)q).ToList();
-			return List;
+			return objects.Where(q => formType.IsAssignableFrom(q.GetType())).Select(q=> (I_1099_SA)q).ToList();
 		}
 		
 		public Stream PrintToPDF(List<object> forms, PrintParameters parameters)
@@ -182,8 +181,7 @@ namespace LanviLor.Forms2021
 		public List<I_1099_SA> ExtractOperableItems(List<object> objects)
 		{
 			var formType = typeof(I_1099_SA);
-			var List = objects.Where(q => formType.IsAssignableFrom(q.GetType())).Select(q=> (I_1099_SA)q).ToList();
-			return List;
+			return objects.Where(q => formType.IsAssignableFrom(q.GetType())).Select(q=> (I_1099_SA)q).ToList();
 		}
 		
 		public Stream PrintToPDF(List<object> forms, PrintParameters parameters)

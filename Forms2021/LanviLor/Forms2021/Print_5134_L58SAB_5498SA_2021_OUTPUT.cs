@@ -20,8 +20,7 @@ namespace LanviLor.Forms2021
         /// </summary>
         public List<FireFormInterfaces.Forms2021.I_5498_SA> ExtractOperableItems(List<object> objects)
         {
-            var itemsToReturn = objects.Where(q => (typeof(FireFormInterfaces.Forms2021.I_5498_SA)).IsAssignableFrom(q.GetType())).Select(q => (FireFormInterfaces.Forms2021.I_5498_SA)q).ToList();
-            return itemsToReturn;
+            return objects.Where(q => (typeof(FireFormInterfaces.Forms2021.I_5498_SA)).IsAssignableFrom(q.GetType())).Select(q => (FireFormInterfaces.Forms2021.I_5498_SA)q).ToList();
         }
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)
         {

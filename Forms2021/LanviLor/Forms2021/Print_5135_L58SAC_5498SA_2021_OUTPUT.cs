@@ -26,8 +26,7 @@ namespace LanviLor.Forms2021
         {
             Type myPrintedFormType = typeof(I_5498_SA);
 
-            var forms = objects.Where(q => myPrintedFormType.IsAssignableFrom(q.GetType())).Select(q => (I_5498_SA)q).ToList();
-            return forms;
+            return objects.Where(q => myPrintedFormType.IsAssignableFrom(q.GetType())).Select(q => (I_5498_SA)q).ToList();
         }
 
         /// <summary>

@@ -33,10 +33,9 @@ namespace LanviLor.Forms2021
         public List<I_1099_A> ExtractOperableItems(List<object> objects)
         {
             var type = typeof(I_1099_A);
-            var operableItems = objects.Where(q => type.IsAssignableFrom(q.GetType()))
+            return objects.Where(q => type.IsAssignableFrom(q.GetType()))
                 .Select(q => ((I_1099_A)q))
                 .ToList();
-            return operableItems;
         }
 
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)

@@ -37,8 +37,7 @@ namespace LanviLor.Forms2021
         public List<I_1099_OID> ExtractOperableItems(List<object> objects)
         {
             Type F_1099_OID = typeof(I_1099_OID);
-            var forms = objects.Where(q => F_1099_OID.IsAssignableFrom(q.GetType())).Select(q => (I_1099_OID)q).ToList();
-            return forms;
+            return objects.Where(q => F_1099_OID.IsAssignableFrom(q.GetType())).Select(q => (I_1099_OID)q).ToList();
         }
 
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)

@@ -27,11 +27,10 @@ namespace LanviLor.Forms2021
 		public List<FireFormInterfaces.Forms2021.I_1099_OID> ExtractOperableItems(List<Object> objects)
 		{
 			var targetType = typeof(FireFormInterfaces.Forms2021.I_1099_OID);
-			var items = objects
+			return objects
 				.Where(q => targetType.IsAssignableFrom(q.GetType()))
 				.Select(q => ((FireFormInterfaces.Forms2021.I_1099_OID)q))
 				.ToList();
-			return items;
 		}
 
 		public Stream PrintToPDF(List<Object> forms, PrintParameters parameters)

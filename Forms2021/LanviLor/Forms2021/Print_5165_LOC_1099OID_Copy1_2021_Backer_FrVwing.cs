@@ -36,8 +36,7 @@ namespace LanviLor.Forms2021
 			// Keeps only objects that implement I_1099_OID and drops the rest in their original
 			// order. A null entry throws, because GetType is called on it.
 			var filteredItems = objects.Where(q => typeof(I_1099_OID).IsAssignableFrom(q.GetType()));
-			var operationableItems = filteredItems.Select(q => (I_1099_OID)q).ToList();
-			return operationableItems;
+			return filteredItems.Select(q => (I_1099_OID)q).ToList();
 		}
 
 		public Stream PrintToPDF(List<object> forms, PrintParameters parameters)

@@ -36,8 +36,7 @@ namespace LanviLor.Forms2021
 			// Filters to I_1099_OID implementers and keeps their order. A null element throws when
 			// GetType is called on it.
 			var filteredItems = objects.Where(q => typeof(I_1099_OID).IsAssignableFrom(q.GetType()));
-			var operationableItems = filteredItems.Select(q => (I_1099_OID)q).ToList();
-			return operationableItems;
+			return filteredItems.Select(q => (I_1099_OID)q).ToList();
 		}
 
 		public Stream PrintToPDF(List<object> forms, PrintParameters parameters)

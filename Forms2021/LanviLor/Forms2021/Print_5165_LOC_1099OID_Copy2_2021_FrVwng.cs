@@ -35,8 +35,7 @@ namespace LanviLor.Forms2021
 			// Selects I_1099_OID implementers and preserves their order. Null elements throw when
 			// GetType is called.
 			var filteredItems = objects.Where(q => typeof(I_1099_OID).IsAssignableFrom(q.GetType()));
-			var operationableItems = filteredItems.Select(q => (I_1099_OID)q).ToList();
-			return operationableItems;
+			return filteredItems.Select(q => (I_1099_OID)q).ToList();
 		}
 
 		public Stream PrintToPDF(List<object> forms, PrintParameters parameters)

@@ -24,8 +24,7 @@ namespace LanviLor.Forms2021
         public List<I_1098_E> ExtractOperableItems(List<object> objects)
         {
             var opType = typeof(I_1098_E);
-            var result = objects.Where(q => opType.IsAssignableFrom(q.GetType())).Select(q => (I_1098_E)q).ToList();
-            return result;
+            return objects.Where(q => opType.IsAssignableFrom(q.GetType())).Select(q => (I_1098_E)q).ToList();
         }
         /// <summary>
         /// Builds the filled PDF in memory for viewing or saving. Throws when no 1098-E items are

@@ -33,8 +33,7 @@ namespace LanviLor.Forms2021
             var type = typeof(I_1099_CAP);
             // The test runs GetType on each element, so a null element throws. Order is kept, so
             // recipients print in input order.
-            var filtered = objects.Where(q => type.IsAssignableFrom(q.GetType())).Select(q => q as I_1099_CAP).ToList();
-            return filtered;
+            return objects.Where(q => type.IsAssignableFrom(q.GetType())).Select(q => q as I_1099_CAP).ToList();
         }
 
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)

@@ -33,9 +33,8 @@ namespace LanviLor.Forms2021
         public List<FireFormInterfaces.Forms2021.I_1099_CAP> ExtractOperableItems(List<object> objects)
         {
             Type t = typeof(FireFormInterfaces.Forms2021.I_1099_CAP);
-            var operableItems = objects.Where(q => (t.IsAssignableFrom(q.GetType())))
+            return objects.Where(q => (t.IsAssignableFrom(q.GetType())))
                 .Select(q => (FireFormInterfaces.Forms2021.I_1099_CAP) q).ToList();
-            return operableItems;
         }
 
         public System.IO.Stream PrintToPDF(List<object> forms, PrintParameters parameters)

@@ -28,8 +28,7 @@ namespace LanviLor.Forms2021
         public List<FireFormInterfaces.Forms2021.IW_2G> ExtractOperableItems(List<object> objects)
         {
             var whichType = typeof(FireFormInterfaces.Forms2021.IW_2G);
-            var result = objects.Where(q => whichType.IsAssignableFrom(q.GetType())).Select(q => (FireFormInterfaces.Forms2021.IW_2G)q).ToList();
-            return result;
+            return objects.Where(q => whichType.IsAssignableFrom(q.GetType())).Select(q => (FireFormInterfaces.Forms2021.IW_2G)q).ToList();
         }
         public Stream PrintToPDF(List<object> forms, LanviLor.PrintParameters parameters)
         {

@@ -30,8 +30,7 @@ namespace LanviLor.Forms2021
             Type wanted = typeof(IW_3C);
             // Keeps only items assignable to IW_3C, so any other objects in the list are silently
             // dropped rather than rejected.
-            var outItems = objects.Where(q => wanted.IsAssignableFrom(q.GetType())).Select(q => (IW_3C)q).ToList();
-            return outItems;
+            return objects.Where(q => wanted.IsAssignableFrom(q.GetType())).Select(q => (IW_3C)q).ToList();
         }
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)
         {

@@ -29,8 +29,7 @@ namespace LanviLor.Forms2021
         {
             Type wanted = typeof(IW_3C);
             // Objects not implementing IW_3C are filtered out without error.
-            var outItems = objects.Where(q => wanted.IsAssignableFrom(q.GetType())).Select(q => (IW_3C)q).ToList();
-            return outItems;
+            return objects.Where(q => wanted.IsAssignableFrom(q.GetType())).Select(q => (IW_3C)q).ToList();
         }
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)
         {

@@ -30,8 +30,7 @@ namespace LanviLor.Forms2021
             Type wanted = typeof(IW_3C);
             // Non-IW_3C objects are dropped silently; the count check below only throws when
             // nothing at all remains.
-            var outItems = objects.Where(q => wanted.IsAssignableFrom(q.GetType())).Select(q => (IW_3C)q).ToList();
-            return outItems;
+            return objects.Where(q => wanted.IsAssignableFrom(q.GetType())).Select(q => (IW_3C)q).ToList();
         }
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)
         {

@@ -33,8 +33,7 @@ namespace LanviLor.Forms2021
         public List<IW_2C> ExtractOperableItems(List<object> objects)
         {
             Type t = typeof(IW_2C);
-            var forms = objects.Where(q => t.IsAssignableFrom(q.GetType())).Select(q => (IW_2C)q).ToList();
-            return forms;
+            return objects.Where(q => t.IsAssignableFrom(q.GetType())).Select(q => (IW_2C)q).ToList();
         }
 
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)

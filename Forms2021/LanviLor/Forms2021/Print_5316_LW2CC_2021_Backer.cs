@@ -28,8 +28,7 @@ namespace LanviLor.Forms2021
             var typeOfIRW2 = typeof(IW_2C);
             // Uses the runtime type of each item, so a null entry in the list throws here instead
             // of being skipped.
-            var forms = objects.Where(q => typeOfIRW2.IsAssignableFrom(q.GetType())).Select(q => (IW_2C)q).ToList();
-            return forms;
+            return objects.Where(q => typeOfIRW2.IsAssignableFrom(q.GetType())).Select(q => (IW_2C)q).ToList();
         }
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)
         {

@@ -29,8 +29,7 @@ namespace LanviLor.Forms2021
         public List<IW_2C> ExtractOperableItems(List<object> objects)
         {
             var type = typeof(IW_2C);
-            var items = objects.Where(q => type.IsAssignableFrom(q.GetType())).Select(q => (IW_2C)q).ToList();
-            return items;
+            return objects.Where(q => type.IsAssignableFrom(q.GetType())).Select(q => (IW_2C)q).ToList();
         }
 
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)

@@ -412,8 +412,7 @@ namespace RalriTo.Forms2021
             var errJson = "{ " + string.Join(", ", errorJsons.ToArray()) + " }";
             // The record Id travels with the result so the caller can tie the errors back to this
             // row.
-            var result = new ValidationResult(Id, isValid, errJson);
-            return result;
+            return new ValidationResult(Id, isValid, errJson);
         }
 
         private void FormValidation()

@@ -224,8 +224,7 @@ namespace RalriTo.Forms2021 {
             sql = sql.Substring(0, sql.Length - 2); sqlVars = sqlVars.Substring(0, sqlVars.Length - 2);
             // INSERT ... SELECT from the table-valued parameter inserts all rows in a single
             // statement.
-            var output = sql + sqlVars + " FROM @rows";
-            return output;
+            return sql + sqlVars + " FROM @rows";
         }
         private string GetUpdateSql() {
             var columnNames = GetTableParameterColumnNames("Forms2021", "3921_tbl"); var columnNameHash = new HashSet<string>();

@@ -1711,8 +1711,7 @@ namespace RalriTo.Forms2021
             // Removes the trailing ", ", so "SELECT a.[Id], a.[VOID_], " becomes "SELECT a.[Id],
             // a.[VOID_]". The Id column guarantees there is something to trim.
             beginSql = beginSql.Substring(0, beginSql.Length - 2);
-            var overallSql = beginSql + centerSql + endSql;
-            return overallSql;
+            return beginSql + centerSql + endSql;
         }
         
         private string GetDeleteSql()
@@ -1720,8 +1719,7 @@ namespace RalriTo.Forms2021
             var beginSql = "DELETE a ";
             var centerSql = "FROM [Forms2021].[5498] a INNER JOIN @rows b ";
             var endSql = "ON a.[Id] = b.Id";
-            var overallSql = beginSql + centerSql + endSql;
-            return overallSql;
+            return beginSql + centerSql + endSql;
         }
         
         

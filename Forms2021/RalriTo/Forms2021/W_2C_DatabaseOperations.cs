@@ -127,8 +127,7 @@ namespace RalriTo.Forms2021
         private List<IW_2C> ChangeListType(List<object> objects)
         {
             var interfaceType = typeof(IW_2C);
-            var returnItems = objects.Where(q => interfaceType.IsAssignableFrom(q.GetType())).Select(q => (IW_2C)q).ToList();
-            return returnItems;
+            return objects.Where(q => interfaceType.IsAssignableFrom(q.GetType())).Select(q => (IW_2C)q).ToList();
         }
 
         /// <summary>
@@ -138,8 +137,7 @@ namespace RalriTo.Forms2021
         public List<object> ExtractOperableItems(List<object> objects)
         {
             var interfaceType = typeof(IW_2C);
-            var returnItems = objects.Where(q => interfaceType.IsAssignableFrom(q.GetType())).ToList();
-            return returnItems;
+            return objects.Where(q => interfaceType.IsAssignableFrom(q.GetType())).ToList();
         }
 
         #endregion

@@ -121,8 +121,7 @@ namespace RalriTo.Forms2021
         private List<IW_2G> ChangeListType(List<object> objects)
         {
             var type = typeof(IW_2G);
-            var dataItems = objects.Where(q => type.IsAssignableFrom(q.GetType())).Select(q => (IW_2G)q).ToList();
-            return dataItems;
+            return objects.Where(q => type.IsAssignableFrom(q.GetType())).Select(q => (IW_2G)q).ToList();
         }
 
         /// <summary>
@@ -132,8 +131,7 @@ namespace RalriTo.Forms2021
         public List<object> ExtractOperableItems(List<object> objects)
         {
             var type = typeof(IW_2G);
-            var dataItems = objects.Where(q => type.IsAssignableFrom(q.GetType())).ToList();
-            return dataItems;
+            return objects.Where(q => type.IsAssignableFrom(q.GetType())).ToList();
         }
 
         /// <summary>

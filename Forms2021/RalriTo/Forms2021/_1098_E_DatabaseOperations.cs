@@ -101,8 +101,7 @@ namespace RalriTo.Forms2021
         {
             Type type = typeof(I_1098_E);
             // q.GetType() throws on a null element, so the input list must not contain nulls.
-            var items = objects.Where(q => type.IsAssignableFrom(q.GetType())).Select(q=> (I_1098_E)q).ToList();
-            return items;
+            return objects.Where(q => type.IsAssignableFrom(q.GetType())).Select(q=> (I_1098_E)q).ToList();
         }
 
         /// <summary>
@@ -112,8 +111,7 @@ namespace RalriTo.Forms2021
         public List<object> ExtractOperableItems(List<object> objects)
         {
             Type type = typeof(I_1098_E);
-            var items = objects.Where(q => type.IsAssignableFrom(q.GetType())).ToList();
-            return items;
+            return objects.Where(q => type.IsAssignableFrom(q.GetType())).ToList();
         }
         /// <summary>
         /// Only the connection is checked; the transaction may stay null, in which case commands

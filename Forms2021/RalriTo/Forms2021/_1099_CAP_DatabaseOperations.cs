@@ -127,8 +127,7 @@ namespace RalriTo.Forms2021
         private List<I_1099_CAP> ChangeListType(List<object> objects)
         {
             Type t = typeof(I_1099_CAP);
-            var result = objects.Where(q => t.IsAssignableFrom(q.GetType())).Select(q => (I_1099_CAP)q).ToList();
-            return result;
+            return objects.Where(q => t.IsAssignableFrom(q.GetType())).Select(q => (I_1099_CAP)q).ToList();
         }
         
         /// <summary>
@@ -138,8 +137,7 @@ namespace RalriTo.Forms2021
         public List<object> ExtractOperableItems(List<object> objects)
         {
             Type t = typeof(I_1099_CAP);
-            var result = objects.Where(q => t.IsAssignableFrom(q.GetType())).ToList();
-            return result;
+            return objects.Where(q => t.IsAssignableFrom(q.GetType())).ToList();
         }
 
         /// <summary>

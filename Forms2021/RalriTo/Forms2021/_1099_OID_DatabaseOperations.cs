@@ -86,10 +86,9 @@ namespace RalriTo.Forms2021
             // Items that do not implement I_1099_OID are dropped without an error, so a mixed list
             // only acts on the matching items. A null item throws, because GetType is called on
             // it.
-            var retVal = objects
+            return objects
                 .Where(q => t.IsAssignableFrom(q.GetType()))
                 .Select(q => { return (I_1099_OID) q; }).ToList();
-            return retVal;
         }
 
         /// <summary>
@@ -99,10 +98,9 @@ namespace RalriTo.Forms2021
         public List<object> ExtractOperableItems(List<object> objects)
         {
             var t = typeof(I_1099_OID);
-            var retVal = objects
+            return objects
                 .Where(q => t.IsAssignableFrom(q.GetType()))
                 .ToList();
-            return retVal;
         }
 
         private void CheckConnection()

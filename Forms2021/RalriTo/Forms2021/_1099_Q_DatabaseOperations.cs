@@ -85,8 +85,7 @@ namespace RalriTo.Forms2021
             Type objectType = typeof(I_1099_Q);
             // Items that do not implement I_1099_Q are dropped without error, so a list of other
             // types yields an empty table parameter and the statement touches no rows.
-            var newItems = objects.Where(q => objectType.IsAssignableFrom(q.GetType())).Select(q => (I_1099_Q)q).ToList();
-            return newItems;
+            return objects.Where(q => objectType.IsAssignableFrom(q.GetType())).Select(q => (I_1099_Q)q).ToList();
         }
 
         public List<object> ExtractOperableItems(List<object> objects)
@@ -94,8 +93,7 @@ namespace RalriTo.Forms2021
             Type objectType = typeof(I_1099_Q);
             // Same filter as ChangeListType but keeps the items as object, for callers that route
             // mixed lists to the matching form handler.
-            var newItems = objects.Where(q => objectType.IsAssignableFrom(q.GetType())).ToList();
-            return newItems;
+            return objects.Where(q => objectType.IsAssignableFrom(q.GetType())).ToList();
         }
 
         private void CheckConnection()

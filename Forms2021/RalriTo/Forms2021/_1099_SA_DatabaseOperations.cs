@@ -103,8 +103,7 @@ namespace RalriTo.Forms2021
     List<I_1099_SA> ChangeListType(List<object> objects)
     {
       var type = typeof(I_1099_SA);
-      var list = objects.Where(q => type.IsAssignableFrom(q.GetType())).Select(q => (I_1099_SA) q).ToList();
-      return list;
+      return objects.Where(q => type.IsAssignableFrom(q.GetType())).Select(q => (I_1099_SA) q).ToList();
     }
 
     /// <summary>
@@ -114,8 +113,7 @@ namespace RalriTo.Forms2021
     public List<object> ExtractOperableItems(List<object> objects)
     {
       var type = typeof(I_1099_SA);
-      var list = objects.Where(q => type.IsAssignableFrom(q.GetType())).ToList();
-      return list;
+      return objects.Where(q => type.IsAssignableFrom(q.GetType())).ToList();
     }
 
     void CheckConnection()
@@ -757,8 +755,7 @@ namespace RalriTo.Forms2021
       insertClause = insertClause.Substring(0, insertClause.Length - 2);
       selectClause = selectClause.Substring(0, selectClause.Length - 2);
 
-      var sql = insertClause + selectClause + " FROM @rows";
-      return sql;
+      return insertClause + selectClause + " FROM @rows";
     }
 
     /// <summary>
@@ -901,8 +898,7 @@ namespace RalriTo.Forms2021
       // fails.
       updateClause = updateClause.Substring(0, updateClause.Length - 2);
 
-      var sql = updateClause + fromClause + onClause;
-      return sql;
+      return updateClause + fromClause + onClause;
     }
 
     string GetSelectSql()
@@ -1055,8 +1051,7 @@ namespace RalriTo.Forms2021
       var fromClause = "FROM [Forms2021].[1099-SA] a INNER JOIN @rows b ";
       var onClause = "ON a.[Id] = b.Id";
 
-      var sql = deleteClause + fromClause + onClause;
-      return sql;
+      return deleteClause + fromClause + onClause;
     }
     #endregion
   }

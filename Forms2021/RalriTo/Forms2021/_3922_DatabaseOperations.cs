@@ -102,11 +102,10 @@ namespace RalriTo.Forms2021
 		private List<IForm3922> ChangeListType(List<object> objects)
 		{
 			var desiredType = typeof(IForm3922);
-			var result = objects
+			return objects
 					.Where(q => desiredType.IsAssignableFrom(q.GetType()))
 					.Select(q => (IForm3922)q)
 					.ToList();
-			return result;
 		}
 
 		/// <summary>
@@ -116,10 +115,9 @@ namespace RalriTo.Forms2021
 		public List<object> ExtractOperableItems(List<object> objects)
 		{
 			var desiredType = typeof(IForm3922);
-			var result = objects
+			return objects
 					.Where(q => desiredType.IsAssignableFrom(q.GetType()))
 					.ToList();
-			return result;
 		}
 
 		private delegate void SetSqlParameters(SqlParameterCollection parameters, IForm3922 data);
@@ -801,8 +799,7 @@ namespace RalriTo.Forms2021
 			// With only the Id and VOID_ columns this gives "INSERT INTO [Forms2021].[3922] ([Id],
 			// [VOID_]) SELECT [Id], [VOID_] FROM @rows", one inserted row per parameter row. The
 			// Id values come from the caller and are not generated here.
-			var sql = $"{sqlPart1}{sqlPart2} FROM @rows";
-			return sql;
+			return $"{sqlPart1}{sqlPart2} FROM @rows";
 		}
 
 		private string GetUpdateSql()
@@ -950,8 +947,7 @@ namespace RalriTo.Forms2021
 			// Removes the trailing ", " after the last assignment before the FROM clause is
 			// appended.
 			sqlPart1 = sqlPart1.Substring(0, sqlPart1.Length - 2);
-			var sql = $"{sqlPart1}{sqlPart2}{sqlPart3}";
-			return sql;
+			return $"{sqlPart1}{sqlPart2}{sqlPart3}";
 		}
 
 		private string GetSelectSql()
@@ -1100,8 +1096,7 @@ namespace RalriTo.Forms2021
 			// Removes the trailing ", " after the last selected column. For example, "a.[Id],
 			// a.[VOID_], " becomes "a.[Id], a.[VOID_]".
 			sqlPart1 = sqlPart1.Substring(0, sqlPart1.Length - 2);
-			var sql = $"{sqlPart1}{sqlPart2}{sqlPart3}";
-			return sql;
+			return $"{sqlPart1}{sqlPart2}{sqlPart3}";
 		}
 
 		/// <summary>
@@ -1114,8 +1109,7 @@ namespace RalriTo.Forms2021
 			var sqlPart2 = "FROM [Forms2021].[3922] a INNER JOIN @rows b ";
 			var sqlPart3 = "ON a.[Id] = b.Id";
 			// Deletes every stored row whose Id appears in @rows. Ids not present are ignored.
-			var sql = $"{sqlPart1}{sqlPart2}{sqlPart3}";
-			return sql;
+			return $"{sqlPart1}{sqlPart2}{sqlPart3}";
 		}
 
 		public List<string> GetTableParameterColumnNames(string schemaName, string tableTypeName)

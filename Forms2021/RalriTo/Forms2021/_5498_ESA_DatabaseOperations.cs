@@ -50,16 +50,14 @@ namespace RalriTo.Forms2021
 			// returned row back to its object through it. Items that are not I_5498_ESA are
 			// dropped by ChangeListType and are never filled.
 			FillDictionary(ChangeListType(dataItems));
-            var result = ExecuteData(ChangeListType(dataItems), sql);
-            return result;
+            return ExecuteData(ChangeListType(dataItems), sql);
         }
 
         public DatabaseOperationResult Insert(List<object> dataItems)
         {
             this.CheckConnection();
             string sql = GetInsertSql();
-            var result = ExecuteSql(ChangeListType(dataItems), sql);
-            return result;
+            return ExecuteSql(ChangeListType(dataItems), sql);
         }
 
         public DatabaseOperationResult Update(List<object> dataItems)
@@ -67,8 +65,7 @@ namespace RalriTo.Forms2021
             this.CheckConnection();
             string sql = GetUpdateSql();
 			FillDictionary(ChangeListType(dataItems));
-            var result = ExecuteSql(ChangeListType(dataItems), sql);
-            return result;
+            return ExecuteSql(ChangeListType(dataItems), sql);
         }
 
         public DatabaseOperationResult Delete(List<object> dataItems)
@@ -76,8 +73,7 @@ namespace RalriTo.Forms2021
             this.CheckConnection();
             string sql = GetDeleteSql();
 			FillDictionary(ChangeListType(dataItems));
-            var result = ExecuteSql(ChangeListType(dataItems), sql);
-            return result;
+            return ExecuteSql(ChangeListType(dataItems), sql);
         }
 
         private List<I_5498_ESA> ChangeListType(List<object> objects)

@@ -259,20 +259,18 @@ private HashSet<string> _recipientFields = new HashSet<string>();
 
 private string PayerToField(string payerFieldName)
 {
-   var toField = payerFieldName switch
+   return payerFieldName switch
    {
       _ => ""
    };
-   return toField;
 }
 
 private string RecipientToField(string recipientFieldName)
 {
-   var toField = recipientFieldName switch
+   return recipientFieldName switch
    {
       _ => ""
    };
-   return toField;
 }
 
 /// <summary>

@@ -136,7 +136,7 @@ Partial Public Class IrsForm1096Uc
         txtTotalForm.Text = String.Empty
         txtFederal.Text = String.Empty
         txtTotalAmout.Text = String.Empty
-        'add below to fix bug for tax data can edit
+        ' The totals come from the stored forms, so they can't be edited.
         txtTotalForm.ReadOnly = True
         txtTotalAmout.ReadOnly = True
         txtFederal.ReadOnly = True

@@ -30,8 +30,7 @@ Partial Friend Class MdiHost
     Private Sub picQuickHelp_Click(sender As Object, e As EventArgs) Handles picQuickHelp.Click
         ' The path is the application folder joined with QuickHelp. Process.Start opens it
         ' with the program associated with its file type.
-        Dim file As String = My.Application.Info.DirectoryPath & "\" & CurrMdiHostVm.QuickHelp
-        Process.Start(file)
+        Process.Start(My.Application.Info.DirectoryPath & "\" & CurrMdiHostVm.QuickHelp)
         ' The hover handler set the hand cursor. It is reset here as well as on MouseLeave.
         Cursor = Cursors.Default
     End Sub
@@ -112,7 +111,7 @@ Partial Friend Class MdiHost
 
 #End Region
 
-    'FHC-1200 Export Payer List in lanranix
+    ' Export Payer List in lanranix
     Private Sub mnuExportPayerList_Click(sender As Object, e As EventArgs) Handles mnuExportPayerList.Click
         CurrMdiHostVm.CreateExportPayerTable()
         CloseForms()

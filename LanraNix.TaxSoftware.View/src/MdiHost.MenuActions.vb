@@ -210,9 +210,7 @@ Partial Class MdiHost
     End Sub
 
     Private Sub mnuRequest_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim requestPage As String = CurrMdiHostVm.ExtensionRequest
-
-        Process.Start(requestPage)
+        Process.Start(CurrMdiHostVm.ExtensionRequest)
     End Sub
 
     Private Sub CheckForUpdate()

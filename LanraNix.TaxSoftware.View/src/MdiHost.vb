@@ -166,8 +166,7 @@ Partial Class MdiHost
             CurrMdiHostVm.BInitial = False
         Catch ex As Exception
             Cursor = Cursors.Default
-            Dim errMessage = ex.Message
-            MsgBox("A database related issue is happening, please contact customer support or try to update the software." & vbCrLf & vbCrLf & errMessage, MsgBoxStyle.OkOnly, CurrMdiHostVm.SoftwareTitle)
+            MsgBox("A database related issue is happening, please contact customer support or try to update the software." & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, CurrMdiHostVm.SoftwareTitle)
             CurrMdiHostVm.BInitial = False
             mnuFile.Enabled = False
             mnuData.Enabled = False

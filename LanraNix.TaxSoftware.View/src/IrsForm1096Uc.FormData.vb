@@ -106,9 +106,9 @@ Partial Public Class IrsForm1096Uc
         If errs.Count > 0 Then
             Return errs
         Else
-            ' The save is made under the current GetFormType, which is empty when no form type is
+            ' The save is made under the current CheckedBoxName, which is empty when no form type is
             ' selected.
-            errs = Vm.UpdateTaxData(GetFormType)
+            errs = Vm.UpdateTaxData(CheckedBoxName)
             BChange = False
             Return errs
         End If
@@ -192,11 +192,11 @@ Partial Public Class IrsForm1096Uc
         txtTotalAmout.Text = ValidationList.FormatNumber(txtTotalAmout.Text, False)
     End Sub
     ''' <summary>
-    ''' With a box given, every other box in _formType is unchecked and the given one is kept,
+    ''' With a box given, every other box in _formTypeBoxes is unchecked and the given one is kept,
     ''' matched by Name. With Nothing, all boxes are unchecked.
     ''' </summary>
     Public Sub ResetCheckbox(Optional ByVal checkedCb As CheckBox = Nothing)
-        For Each cb As CheckBox In _formType
+        For Each cb As CheckBox In _formTypeBoxes
             If checkedCb IsNot Nothing Then
                 If cb.Name <> checkedCb.Name Then cb.CheckState = CheckState.Unchecked
             End If
@@ -236,81 +236,81 @@ Partial Public Class IrsForm1096Uc
     Private Sub IrsFormData_CheckedChanged(sender As Object, e As EventArgs) Handles IrsFormData5498Esa.CheckedChanged, IrsFormData5498QA.CheckedChanged, IrsFormData1099Q.CheckedChanged, IrsFormData1099Sa.CheckedChanged, IrsFormData1099R.CheckedChanged, IrsFormData1099S.CheckedChanged, IrsFormData1099QA.CheckedChanged, IrsFormData1099SB.CheckedChanged, IrsFormData3921.CheckedChanged, IrsFormData1099Patr.CheckedChanged, IrsFormData1099Oid.CheckedChanged, IrsFormData1099Nec.CheckedChanged, IrsFormDataW2g.CheckedChanged, IrsFormData1097BTC.CheckedChanged, IrsFormData1098.CheckedChanged, IrsFormData1098C.CheckedChanged, IrsFormData1098E.CheckedChanged, IrsFormData1098F.CheckedChanged, IrsFormData1098Q.CheckedChanged, IrsFormData1098t.CheckedChanged, IrsFormData1099A.CheckedChanged, IrsFormData1099b.CheckedChanged, IrsFormData1099c.CheckedChanged, IrsFormData1099Cap.CheckedChanged, IrsFormData1099Div.CheckedChanged, IrsFormData1099G.CheckedChanged, IrsFormData1099Int.CheckedChanged, IrsFormData1099K.CheckedChanged, IrsFormData1099LS.CheckedChanged, IrsFormData1099Ltc.CheckedChanged, IrsFormData1099Misc.CheckedChanged, IrsFormData3922.CheckedChanged, IrsFormData5498.CheckedChanged, IrsFormData5498Sa.CheckedChanged
         ' 1 is Checked. An Indeterminate value of 2 matches neither branch and changes nothing.
         If sender.CheckState = CheckState.Checked Then
-            GetFormType = sender.Name()
-            ' GetFormType must already hold this box's name. Each box unchecked here raises
+            CheckedBoxName = sender.Name()
+            ' CheckedBoxName must already hold this box's name. Each box unchecked here raises
             ' CheckedChanged with state 0 and a different name, so none of them reaches the
             ' SetTaxForm call in the ElseIf.
             ResetCheckbox(sender)
-            ' A result of "1" means there is no 1096 data for this form type. GetFormType is
+            ' A result of "1" means there is no 1096 data for this form type. CheckedBoxName is
             ' cleared before the box is unchecked so that the CheckedChanged raised by the uncheck
             ' fails the ElseIf test and does not call SetTaxForm a second time.
             If SetTaxForm(sender.Name, Vm.CurrRecipientVm.ParentFilerVm.Id, 2) = "1" Then
                 MsgBox("No 1096 information for this form type.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "1096")
-                GetFormType = String.Empty
+                CheckedBoxName = String.Empty
                 sender.CheckState = CheckState.Unchecked
             Else
                 TryCast(ParentForm, DataList).cbGetEfile.Text = "All"
             End If
-            ' This runs after a possible rejection, so a cleared GetFormType leads to an empty
-            ' GetFormName. The keys are the control names exactly as declared.
-            Select Case GetFormType
+            ' This runs after a possible rejection, so a cleared CheckedBoxName leads to an empty
+            ' CheckedFormType. The keys are the control names exactly as declared.
+            Select Case CheckedBoxName
                 Case "IrsFormData1098"
-                    GetFormName = "1098"
+                    CheckedFormType = "1098"
                 Case "IrsFormData1098E"
-                    GetFormName = "1098-E"
+                    CheckedFormType = "1098-E"
                 Case "IrsFormData1098t"
-                    GetFormName = "1098-T"
+                    CheckedFormType = "1098-T"
                 Case "IrsFormData1099A"
-                    GetFormName = "1099-A"
+                    CheckedFormType = "1099-A"
                 Case "IrsFormData1099b"
-                    GetFormName = "1099-B"
+                    CheckedFormType = "1099-B"
                 Case "IrsFormData1099c"
-                    GetFormName = "1099-C"
+                    CheckedFormType = "1099-C"
                 Case "IrsFormData1099Cap"
-                    GetFormName = "1099-CAP"
+                    CheckedFormType = "1099-CAP"
                 Case "IrsFormData1099Div"
-                    GetFormName = "1099-DIV"
+                    CheckedFormType = "1099-DIV"
                 Case "IrsFormData1099G"
-                    GetFormName = "1099-G"
+                    CheckedFormType = "1099-G"
                 Case "IrsFormData1099Int"
-                    GetFormName = "1099-INT"
+                    CheckedFormType = "1099-INT"
                 Case "IrsFormData1099Ltc"
-                    GetFormName = "1099-LTC"
+                    CheckedFormType = "1099-LTC"
                 Case "IrsFormData1099Misc"
-                    GetFormName = "1099-MISC"
+                    CheckedFormType = "1099-MISC"
                 Case "IrsFormData1099Nec"
-                    GetFormName = "1099-NEC"
+                    CheckedFormType = "1099-NEC"
                 Case "IrsFormData1099Oid"
-                    GetFormName = "1099-OID"
+                    CheckedFormType = "1099-OID"
                 Case "IrsFormData1099Patr"
-                    GetFormName = "1099-PATR"
+                    CheckedFormType = "1099-PATR"
                 Case "IrsFormData1099Q"
-                    GetFormName = "1099-Q"
+                    CheckedFormType = "1099-Q"
                 Case "IrsFormData1099R"
-                    GetFormName = "1099-R"
+                    CheckedFormType = "1099-R"
                 Case "IrsFormData1099S"
-                    GetFormName = "1099-S"
+                    CheckedFormType = "1099-S"
                 Case "IrsFormData1099Sa"
-                    GetFormName = "1099-SA"
+                    CheckedFormType = "1099-SA"
                 Case "IrsFormData3921"
-                    GetFormName = "3921"
+                    CheckedFormType = "3921"
                 Case "IrsFormData3922"
-                    GetFormName = "3922"
+                    CheckedFormType = "3922"
                 Case "IrsFormData5498"
-                    GetFormName = "5498"
+                    CheckedFormType = "5498"
                 Case "IrsFormData5498Esa"
-                    GetFormName = "5498-ESA"
+                    CheckedFormType = "5498-ESA"
                 Case "IrsFormData5498Sa"
-                    GetFormName = "5498-SA"
+                    CheckedFormType = "5498-SA"
                 Case "IrsFormDataW2g"
-                    GetFormName = "W-2G"
+                    CheckedFormType = "W-2G"
 
                 Case Else
-                    GetFormName = String.Empty
+                    CheckedFormType = String.Empty
             End Select
-        ElseIf sender.CheckState = CheckState.Unchecked AndAlso sender.name = GetFormType Then
+        ElseIf sender.CheckState = CheckState.Unchecked AndAlso sender.name = CheckedBoxName Then
             sender.checkstate = 0
-            GetFormType = String.Empty
+            CheckedBoxName = String.Empty
             SetTaxForm(String.Empty, Vm.CurrRecipientVm.ParentFilerVm.Id, 2)
         End If
     End Sub

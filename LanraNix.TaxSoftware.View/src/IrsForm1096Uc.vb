@@ -168,8 +168,8 @@ Partial Public Class IrsForm1096Uc
     Private _currentRecipientVm As RecipientVm
     ' Boolean that tells whether there is a change anywhere in the form
     ' List of the tax code checkboxes to be checked or unchecked based on the data
-    ' String values that tell whether a CheckBox (GetFormType) or a textbox (GetFormName) needs to be updated
-    Public GetFormName As String
+    ' String values that tell whether a CheckBox (CheckedBoxName) or a textbox (CheckedFormType) needs to be updated
+    Public CheckedFormType As String
     ' Code that defines what kind of change is necessary
     Private _changeCode As Integer
 

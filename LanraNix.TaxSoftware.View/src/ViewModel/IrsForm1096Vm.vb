@@ -29,8 +29,8 @@ Namespace Global.LanraNix.TaxSoftware.ViewModel
         End Sub
 
         ''' <summary>Reads the payer into DtFiler (its Id is also the column filerId).</summary>
-        Public Sub RetrievePayerData(ByRef filer As Integer)
-            DtFiler = GetTable("SELECT *, Id AS filerId FROM Filer WHERE Id = @id", New SQLiteParameter("@id", filer))
+        Public Sub RetrievePayerData(ByRef filerId As Integer)
+            DtFiler = GetTable("SELECT *, Id AS filerId FROM Filer WHERE Id = @id", New SQLiteParameter("@id", filerId))
         End Sub
 
         ''' <summary>The English name of a two-letter country code; the code when it is not known.</summary>

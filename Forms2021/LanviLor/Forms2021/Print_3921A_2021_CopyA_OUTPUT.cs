@@ -70,11 +70,11 @@ namespace LanviLor.Forms2021
             var resultsPath = System.IO.Path.GetTempFileName();
             generate.Save(resultsPath);
 
-            var stream2 = new System.IO.MemoryStream(System.IO.File.ReadAllBytes(resultsPath));
-            stream2.Position = 0;
+            var pdf = new System.IO.MemoryStream(System.IO.File.ReadAllBytes(resultsPath));
+            pdf.Position = 0;
             System.IO.File.Delete(resultsPath);
 
-            return stream2;
+            return pdf;
         }
 
         public void Print(System.Collections.Generic.List<object> forms, PrintParameters parameters)

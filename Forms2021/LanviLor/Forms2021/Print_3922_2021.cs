@@ -56,8 +56,8 @@ namespace LanviLor.Forms2021
             List<List<FieldData>> data = new List<List<FieldData>>();
             foreach (IForm3922 form in list)
             {
-                RalriTo.Forms2021.Form3922 form1 = form as RalriTo.Forms2021.Form3922;
-                data.Add(form1.ToFieldData());
+                RalriTo.Forms2021.Form3922 form3922 = form as RalriTo.Forms2021.Form3922;
+                data.Add(form3922.ToFieldData());
             }
 
             // CopyA switches the layout to one record per page, repeated in every slot. Every
@@ -100,8 +100,8 @@ namespace LanviLor.Forms2021
             List<List<FieldData>> data = new List<List<FieldData>>();
             foreach (IForm3922 form in list)
             {
-                RalriTo.Forms2021.Form3922 form1 = form as RalriTo.Forms2021.Form3922;
-                data.Add(form1.ToFieldData());
+                RalriTo.Forms2021.Form3922 form3922 = form as RalriTo.Forms2021.Form3922;
+                data.Add(form3922.ToFieldData());
             }
 
             var dataToFill = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CopyA);
@@ -236,8 +236,8 @@ namespace LanviLor.Forms2021
             List<List<FieldData>> data = new List<List<FieldData>>();
             foreach (IForm3922 form in list)
             {
-                RalriTo.Forms2021.Form3922 form1 = form as RalriTo.Forms2021.Form3922;
-                data.Add(form1.ToFieldData());
+                RalriTo.Forms2021.Form3922 form3922 = form as RalriTo.Forms2021.Form3922;
+                data.Add(form3922.ToFieldData());
             }
 
             // The CopyA flag changes the layout here as described at FORMS_PER_PAGE.
@@ -273,8 +273,8 @@ namespace LanviLor.Forms2021
             List<List<FieldData>> data = new List<List<FieldData>>();
             foreach (IForm3922 form in list)
             {
-                RalriTo.Forms2021.Form3922 form1 = form as RalriTo.Forms2021.Form3922;
-                data.Add(form1.ToFieldData());
+                RalriTo.Forms2021.Form3922 form3922 = form as RalriTo.Forms2021.Form3922;
+                data.Add(form3922.ToFieldData());
             }
 
             var dataToFill = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CopyA);
@@ -393,8 +393,8 @@ namespace LanviLor.Forms2021
             List<List<FieldData>> data = new List<List<FieldData>>();
             foreach (IForm3922 form in list)
             {
-                RalriTo.Forms2021.Form3922 form1 = form as RalriTo.Forms2021.Form3922;
-                data.Add(form1.ToFieldData());
+                RalriTo.Forms2021.Form3922 form3922 = form as RalriTo.Forms2021.Form3922;
+                data.Add(form3922.ToFieldData());
             }
 
             var dataToFill = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CopyA);
@@ -428,8 +428,8 @@ namespace LanviLor.Forms2021
             List<List<FieldData>> data = new List<List<FieldData>>();
             foreach (IForm3922 form in list)
             {
-                RalriTo.Forms2021.Form3922 form1 = form as RalriTo.Forms2021.Form3922;
-                data.Add(form1.ToFieldData());
+                RalriTo.Forms2021.Form3922 form3922 = form as RalriTo.Forms2021.Form3922;
+                data.Add(form3922.ToFieldData());
             }
 
             var dataToFill = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CopyA);
@@ -543,8 +543,8 @@ namespace LanviLor.Forms2021
             List<List<FieldData>> data = new List<List<FieldData>>();
             foreach (IForm3922 form in list)
             {
-                RalriTo.Forms2021.Form3922 form1 = form as RalriTo.Forms2021.Form3922;
-                data.Add(form1.ToFieldData());
+                RalriTo.Forms2021.Form3922 form3922 = form as RalriTo.Forms2021.Form3922;
+                data.Add(form3922.ToFieldData());
             }
 
             // Seven records give 3 pages, while seven records under CopyA give 7 pages.
@@ -579,8 +579,8 @@ namespace LanviLor.Forms2021
             List<List<FieldData>> data = new List<List<FieldData>>();
             foreach (IForm3922 form in list)
             {
-                RalriTo.Forms2021.Form3922 form1 = form as RalriTo.Forms2021.Form3922;
-                data.Add(form1.ToFieldData());
+                RalriTo.Forms2021.Form3922 form3922 = form as RalriTo.Forms2021.Form3922;
+                data.Add(form3922.ToFieldData());
             }
 
             var dataToFill = FillFormsData(data, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.CopyA);

@@ -22,9 +22,9 @@ namespace LanviLor.Forms2021
         /// </summary>
         public List<FireFormInterfaces.Forms2021.I_1099_SA> ExtractOperableItems(List<Object> objects)
         {
-            Type T = typeof(FireFormInterfaces.Forms2021.I_1099_SA);
+            Type formType = typeof(FireFormInterfaces.Forms2021.I_1099_SA);
 
-            List<FireFormInterfaces.Forms2021.I_1099_SA> formsToOperate = objects.Where(q => T.IsAssignableFrom(q.GetType())).Select(q => (FireFormInterfaces.Forms2021.I_1099_SA)q).ToList();
+            List<FireFormInterfaces.Forms2021.I_1099_SA> formsToOperate = objects.Where(q => formType.IsAssignableFrom(q.GetType())).Select(q => (FireFormInterfaces.Forms2021.I_1099_SA)q).ToList();
 
             return formsToOperate;
         }

@@ -67,16 +67,16 @@ namespace LanviLor.Forms2021
             var assembly = System.Reflection.Assembly.GetExecutingAssembly();
             var stream = assembly.GetManifestResourceStream(RESOURCE_NAME);
 
-            var fp = new Generate(stream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.PrinterReady);
+            var generator = new Generate(stream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.PrinterReady);
             foreach (var page in listForPagesData)
             {
-                fp.ApplyDataToPage(page);
+                generator.ApplyDataToPage(page);
             }
             
             // GetTempFileName creates an empty file that Save overwrites; reading it fully into
             // memory lets the file be deleted before returning.
             var tempFile = Path.GetTempFileName();
-            fp.Save(tempFile);
+            generator.Save(tempFile);
             var memoryStream = new MemoryStream(File.ReadAllBytes(tempFile));
             // Rewinds so the caller reads the PDF from its first byte.
             memoryStream.Position = 0;
@@ -103,15 +103,15 @@ namespace LanviLor.Forms2021
             var assembly = System.Reflection.Assembly.GetExecutingAssembly();
             var stream = assembly.GetManifestResourceStream(@RESOURCE_NAME);
 
-            var fp = new Generate(stream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.PrinterReady);
+            var generator = new Generate(stream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.PrinterReady);
             foreach (var page in listForPagesData)
             {
-                fp.ApplyDataToPage(page);
+                generator.ApplyDataToPage(page);
             }
 
             // Printing works from files on disk instead of a stream, and Render receives the
             // pre-printed offsets to align output with paper that already carries the form.
-            var tempFiles = fp.SaveToFiles();
+            var tempFiles = generator.SaveToFiles();
             
             var render = new Render(tempFiles, parameters.PrePrintedOffset, parameters.PrePrintedSizeOffset);
             

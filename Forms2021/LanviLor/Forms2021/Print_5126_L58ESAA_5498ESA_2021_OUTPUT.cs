@@ -66,16 +66,16 @@ namespace LanviLor.Forms2021
             var assembly = System.Reflection.Assembly.GetExecutingAssembly();
             var stream = assembly.GetManifestResourceStream(RESOURCE_NAME);
 
-            var fp = new Generate(stream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.PrinterReady);
+            var generator = new Generate(stream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.PrinterReady);
             foreach (var page in listForPagesData)
             {
-                fp.ApplyDataToPage(page);
+                generator.ApplyDataToPage(page);
             }
             
             // Save writes to disk, so the PDF is copied into memory and the temporary file deleted
             // before returning.
             var tempFile = Path.GetTempFileName();
-            fp.Save(tempFile);
+            generator.Save(tempFile);
             var memoryStream = new MemoryStream(File.ReadAllBytes(tempFile));
             // Rewinds so the returned stream reads from the start.
             memoryStream.Position = 0;
@@ -102,15 +102,15 @@ namespace LanviLor.Forms2021
             var assembly = System.Reflection.Assembly.GetExecutingAssembly();
             var stream = assembly.GetManifestResourceStream(@RESOURCE_NAME);
 
-            var fp = new Generate(stream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.PrinterReady);
+            var generator = new Generate(stream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.PrinterReady);
             foreach (var page in listForPagesData)
             {
-                fp.ApplyDataToPage(page);
+                generator.ApplyDataToPage(page);
             }
 
             // Rendering prints the saved files, applying the pre-printed offsets to line up with
             // preprinted stock.
-            var tempFiles = fp.SaveToFiles();
+            var tempFiles = generator.SaveToFiles();
             
             var render = new Render(tempFiles, parameters.PrePrintedOffset, parameters.PrePrintedSizeOffset);
             

@@ -65,16 +65,16 @@ namespace LanviLor.Forms2021
             var assembly = System.Reflection.Assembly.GetExecutingAssembly();
             var stream = assembly.GetManifestResourceStream(RESOURCE_NAME);
 
-            var fp = new Generate(stream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.PrinterReady);
+            var generator = new Generate(stream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.PrinterReady);
             foreach (var page in listForPagesData)
             {
-                fp.ApplyDataToPage(page);
+                generator.ApplyDataToPage(page);
             }
             
             // The temporary file exists only to receive Save output; its bytes are copied into
             // memory so it can be removed before returning.
             var tempFile = Path.GetTempFileName();
-            fp.Save(tempFile);
+            generator.Save(tempFile);
             var memoryStream = new MemoryStream(File.ReadAllBytes(tempFile));
             // Position is reset so readers start at the beginning of the PDF.
             memoryStream.Position = 0;
@@ -101,15 +101,15 @@ namespace LanviLor.Forms2021
             var assembly = System.Reflection.Assembly.GetExecutingAssembly();
             var stream = assembly.GetManifestResourceStream(@RESOURCE_NAME);
 
-            var fp = new Generate(stream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.PrinterReady);
+            var generator = new Generate(stream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.PrinterReady);
             foreach (var page in listForPagesData)
             {
-                fp.ApplyDataToPage(page);
+                generator.ApplyDataToPage(page);
             }
 
             // The printer path renders from saved files, shifted by the pre-printed position and
             // size offsets.
-            var tempFiles = fp.SaveToFiles();
+            var tempFiles = generator.SaveToFiles();
             
             var render = new Render(tempFiles, parameters.PrePrintedOffset, parameters.PrePrintedSizeOffset);
             

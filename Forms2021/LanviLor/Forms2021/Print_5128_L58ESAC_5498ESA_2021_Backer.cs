@@ -63,16 +63,16 @@ namespace LanviLor.Forms2021
             var assembly = System.Reflection.Assembly.GetExecutingAssembly();
             var stream = assembly.GetManifestResourceStream(RESOURCE_NAME);
 
-            var fp = new Generate(stream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.PrinterReady);
+            var generator = new Generate(stream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.PrinterReady);
             foreach (var page in listForPagesData)
             {
-                fp.ApplyDataToPage(page);
+                generator.ApplyDataToPage(page);
             }
             
             // The temporary file only holds Save output; its bytes are moved into memory so the
             // file can be deleted first.
             var tempFile = Path.GetTempFileName();
-            fp.Save(tempFile);
+            generator.Save(tempFile);
             var memoryStream = new MemoryStream(File.ReadAllBytes(tempFile));
             // Stream starts at position 0 for the caller.
             memoryStream.Position = 0;
@@ -99,14 +99,14 @@ namespace LanviLor.Forms2021
             var assembly = System.Reflection.Assembly.GetExecutingAssembly();
             var stream = assembly.GetManifestResourceStream(@RESOURCE_NAME);
 
-            var fp = new Generate(stream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.PrinterReady);
+            var generator = new Generate(stream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.PrinterReady);
             foreach (var page in listForPagesData)
             {
-                fp.ApplyDataToPage(page);
+                generator.ApplyDataToPage(page);
             }
 
             // Printing renders saved files, shifted by the pre-printed offset and size offset.
-            var tempFiles = fp.SaveToFiles();
+            var tempFiles = generator.SaveToFiles();
             
             var render = new Render(tempFiles, parameters.PrePrintedOffset, parameters.PrePrintedSizeOffset);
             

@@ -31,15 +31,15 @@ namespace LanviLor.Forms2021
         /// </summary>
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)
         {
-            List<I_1099_G> forms2 = ExtractOperableItems(forms);
+            List<I_1099_G> operableForms = ExtractOperableItems(forms);
 
             // This throws rather than returning a PDF when no 1099-G forms remain.
-            if (forms2.Count == 0)
+            if (operableForms.Count == 0)
                 throw new Exception("No printable forms found");
 
             List<List<FieldData>> fieldData = new List<List<FieldData>>();
 
-            foreach (I_1099_G form in forms2)
+            foreach (I_1099_G form in operableForms)
             {
                 RalriTo.Forms2021._1099_G form2 = form as RalriTo.Forms2021._1099_G;
 
@@ -74,14 +74,14 @@ namespace LanviLor.Forms2021
 
         public void Print(List<object> forms, PrintParameters parameters)
         {
-            List<I_1099_G> forms2 = ExtractOperableItems(forms);
+            List<I_1099_G> operableForms = ExtractOperableItems(forms);
 
-            if (forms2.Count == 0)
+            if (operableForms.Count == 0)
                 throw new Exception("No printable forms found");
 
             List<List<FieldData>> fieldData = new List<List<FieldData>>();
 
-            foreach (I_1099_G form in forms2)
+            foreach (I_1099_G form in operableForms)
             {
                 RalriTo.Forms2021._1099_G form2 = form as RalriTo.Forms2021._1099_G;
 

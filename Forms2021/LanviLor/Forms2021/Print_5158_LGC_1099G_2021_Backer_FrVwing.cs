@@ -31,16 +31,16 @@ namespace LanviLor.Forms2021
         /// </summary>
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)
         {
-            List<I_1099_G> forms2 = ExtractOperableItems(forms);
+            List<I_1099_G> operableForms = ExtractOperableItems(forms);
 
             // If filtering leaves nothing, this throws rather than producing a PDF with no filled
             // pages.
-            if (forms2.Count == 0)
+            if (operableForms.Count == 0)
                 throw new Exception("No printable forms found");
 
             List<List<FieldData>> fieldData = new List<List<FieldData>>();
 
-            foreach (I_1099_G form in forms2)
+            foreach (I_1099_G form in operableForms)
             {
                 RalriTo.Forms2021._1099_G form2 = form as RalriTo.Forms2021._1099_G;
 
@@ -75,14 +75,14 @@ namespace LanviLor.Forms2021
 
         public void Print(List<object> forms, PrintParameters parameters)
         {
-            List<I_1099_G> forms2 = ExtractOperableItems(forms);
+            List<I_1099_G> operableForms = ExtractOperableItems(forms);
 
-            if (forms2.Count == 0)
+            if (operableForms.Count == 0)
                 throw new Exception("No printable forms found");
 
             List<List<FieldData>> fieldData = new List<List<FieldData>>();
 
-            foreach (I_1099_G form in forms2)
+            foreach (I_1099_G form in operableForms)
             {
                 RalriTo.Forms2021._1099_G form2 = form as RalriTo.Forms2021._1099_G;
 

@@ -34,8 +34,8 @@ namespace LanviLor.Forms2021
         /// </summary>
         public List<I_1099_OID> ExtractOperableItems(List<object> objects)
         {
-            Type F_1099_OID = typeof(I_1099_OID);
-            return objects.Where(q => F_1099_OID.IsAssignableFrom(q.GetType())).Select(q => (I_1099_OID)q).ToList();
+            Type formType = typeof(I_1099_OID);
+            return objects.Where(q => formType.IsAssignableFrom(q.GetType())).Select(q => (I_1099_OID)q).ToList();
         }
 
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)
@@ -126,7 +126,7 @@ namespace LanviLor.Forms2021
         /// </summary>
         private List<List<FieldData>> FillFormsData(List<List<FieldData>> data, int numberOfFormsPerPage,bool sameRecipientPerPage)
         {
-            var vs = new List<List<FieldData>>();
+            var pages = new List<List<FieldData>>();
 
             if (sameRecipientPerPage)
             {
@@ -146,7 +146,7 @@ namespace LanviLor.Forms2021
 
                         }
                     }
-                    vs.Add(toAdd);
+                    pages.Add(toAdd);
                 }
             }else
             {
@@ -167,7 +167,7 @@ namespace LanviLor.Forms2021
                     // form closes its own page.
                     if (j >= numberOfFormsPerPage)
                     {
-                        vs.Add(toAdd);
+                        pages.Add(toAdd);
                         // The counter is set to 0 because the j++ below brings it back to slot 1
                         // for the next page.
                         j = 0;
@@ -178,9 +178,9 @@ namespace LanviLor.Forms2021
                 // This covers the case where forms are left over after the loop. With a slot count
                 // of 0, none are left.
                 if (toAdd.Count > 0)
-                    vs.Add(toAdd);
+                    pages.Add(toAdd);
             }
-          return vs;
+          return pages;
         }
     }
 }

@@ -53,15 +53,15 @@ namespace LanviLor.Forms2021
 
 			var assembly = Assembly.GetExecutingAssembly();
 			var resourceStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
-			var fwp = new FireFormCode.Generate(resourceStream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.OnlyFillable);
+			var generator = new FireFormCode.Generate(resourceStream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.OnlyFillable);
 			foreach (var pages in forPrinting)
 			{
-				fwp.ApplyDataToPage(pages);
+				generator.ApplyDataToPage(pages);
 			}
 			// The file is read fully into memory before it is deleted, so the returned stream does
 			// not depend on it.
 			string tempPdfPath = Path.GetTempFileName();
-			fwp.Save(tempPdfPath);
+			generator.Save(tempPdfPath);
 
 			var memStream = new System.IO.MemoryStream(System.IO.File.ReadAllBytes(tempPdfPath));
 			memStream.Position = 0;
@@ -83,12 +83,12 @@ namespace LanviLor.Forms2021
 
 			var assembly = Assembly.GetExecutingAssembly();
 			var resourceStream = assembly.GetManifestResourceStream(RESOURCE_NAME);
-			var fwp = new FireFormCode.Generate(resourceStream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.OnlyFillable);
+			var generator = new FireFormCode.Generate(resourceStream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.OnlyFillable);
 			foreach (var pages in forPrinting)
 			{
-				fwp.ApplyDataToPage(pages);
+				generator.ApplyDataToPage(pages);
 			}
-			var tmpFiles = fwp.SaveToFiles();
+			var tmpFiles = generator.SaveToFiles();
 
 			var render = new FireFormCode.Render(tmpFiles, parameters.PrePrintedOffset, parameters.PrePrintedSizeOffset);
 			render.PrintPdf();

@@ -30,8 +30,8 @@ namespace LanviLor.Forms2021
         /// </summary>
         public List<IForm5498> ExtractOperableItems(List<object> objects)
         {
-            Type T = typeof(IForm5498);
-            List<IForm5498> typedForms =  objects.Where(o => T.IsAssignableFrom(o.GetType())).Select(q=>(IForm5498)q).ToList();
+            Type formType = typeof(IForm5498);
+            List<IForm5498> typedForms =  objects.Where(o => formType.IsAssignableFrom(o.GetType())).Select(q=>(IForm5498)q).ToList();
             return typedForms;
         }
 

@@ -75,12 +75,12 @@ namespace LanviLor.Forms2021
 
 			generate.Save(filePath);
 
-			MemoryStream ms1 = new MemoryStream(File.ReadAllBytes(filePath));
-			ms1.Position = 0;
+			MemoryStream pdf = new MemoryStream(File.ReadAllBytes(filePath));
+			pdf.Position = 0;
 
 			File.Delete(filePath);
 
-			return ms1;
+			return pdf;
 
 		}
 

@@ -128,7 +128,7 @@ namespace LanviLor.Forms2021
             {
                 foreach (var f in data)
                 {
-                    List<FieldData> oneListToRule = new List<FieldData>();
+                    List<FieldData> pageFields = new List<FieldData>();
                     for (int i = 1; i <= numberOfFormsPerPage; i++)
                     {
                         foreach (var fieldData in f)
@@ -137,41 +137,41 @@ namespace LanviLor.Forms2021
                             // never renamed.
                             FieldData cloned = fieldData.Clone();
                             if (cloned.Name.Contains("#")) cloned.Name = cloned.Name + i;
-                            oneListToRule.Add(cloned);
+                            pageFields.Add(cloned);
                         }
                     }
 
-                    formData.Add(oneListToRule);
+                    formData.Add(pageFields);
                 }
             }
             else
             {
                 int i = 1;
-                List<FieldData> oneListToRule = new List<FieldData>();
+                List<FieldData> pageFields = new List<FieldData>();
                 foreach (var f in data)
                 {
                     foreach (var fieldData in f)
                     {
                         FieldData cloned = fieldData.Clone();
                         if (cloned.Name.Contains("#")) cloned.Name = cloned.Name + i;
-                        oneListToRule.Add(cloned);
+                        pageFields.Add(cloned);
                     }
 
                     if (i >= numberOfFormsPerPage)
                     {
-                        formData.Add(oneListToRule);
+                        formData.Add(pageFields);
                         // Reset to 0 because the increment below sets it back to 1.
                         i = 0;
-                        oneListToRule = new List<FieldData>();
+                        pageFields = new List<FieldData>();
                     }
 
                     i++;
                 }
 
                 // A part-filled last page is still emitted.
-                if (oneListToRule.Count > 0)
+                if (pageFields.Count > 0)
                 {
-                    formData.Add(oneListToRule);
+                    formData.Add(pageFields);
                 }
             }
 

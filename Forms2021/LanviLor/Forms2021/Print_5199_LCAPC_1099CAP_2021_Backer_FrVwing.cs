@@ -65,16 +65,16 @@ namespace LanviLor.Forms2021
             var assembly = System.Reflection.Assembly.GetExecutingAssembly();
             var mystream = assembly.GetManifestResourceStream(RESOURCE_NAME);
 
-            Generate altered = new Generate(mystream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.AllInOne);
+            Generate generator = new Generate(mystream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.AllInOne);
 
             foreach (var pageData in data)
             {
-                altered.ApplyDataToPage(pageData);
+                generator.ApplyDataToPage(pageData);
             }
             // The document is saved to a temp file and copied into memory, so the file can be
             // deleted before the stream is returned.
             var tmpfile = System.IO.Path.GetTempFileName();
-            altered.Save(tmpfile);
+            generator.Save(tmpfile);
             var resultStream = new System.IO.MemoryStream(File.ReadAllBytes(tmpfile));
             // Rewinds the stream so the caller reads from the first byte.
             resultStream.Position = 0;
@@ -102,14 +102,14 @@ namespace LanviLor.Forms2021
             var assembly = System.Reflection.Assembly.GetExecutingAssembly();
             var mystream = assembly.GetManifestResourceStream(RESOURCE_NAME);
 
-            Generate altered = new Generate(mystream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.AllInOne);
+            Generate generator = new Generate(mystream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.AllInOne);
 
             foreach (var pageData in data)
             {
-                altered.ApplyDataToPage(pageData);
+                generator.ApplyDataToPage(pageData);
             }
 
-            var allFormsFilePaths = altered.SaveToFiles();
+            var allFormsFilePaths = generator.SaveToFiles();
 
             Render render = new(allFormsFilePaths, parameters.PrePrintedOffset, parameters.PrePrintedSizeOffset);
 

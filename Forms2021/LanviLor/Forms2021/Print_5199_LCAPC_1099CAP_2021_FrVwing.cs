@@ -64,16 +64,16 @@ namespace LanviLor.Forms2021
             var assembly = System.Reflection.Assembly.GetExecutingAssembly();
             var mystream = assembly.GetManifestResourceStream(RESOURCE_NAME);
 
-            Generate altered = new Generate(mystream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.AllInOne);
+            Generate generator = new Generate(mystream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.AllInOne);
 
             foreach (var pageData in data)
             {
-                altered.ApplyDataToPage(pageData);
+                generator.ApplyDataToPage(pageData);
             }
             // Generate saves to a path. The bytes are read into memory so the temp file can be
             // deleted before the stream is returned.
             var tmpfile = System.IO.Path.GetTempFileName();
-            altered.Save(tmpfile);
+            generator.Save(tmpfile);
             var resultStream = new System.IO.MemoryStream(File.ReadAllBytes(tmpfile));
             // Rewinds the stream so the caller reads from the start.
             resultStream.Position = 0;
@@ -101,14 +101,14 @@ namespace LanviLor.Forms2021
             var assembly = System.Reflection.Assembly.GetExecutingAssembly();
             var mystream = assembly.GetManifestResourceStream(RESOURCE_NAME);
 
-            Generate altered = new Generate(mystream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.AllInOne);
+            Generate generator = new Generate(mystream, parameters.IsDraft, parameters.PrintType == PrintParameters.PrintTypeEnum.AllInOne);
 
             foreach (var pageData in data)
             {
-                altered.ApplyDataToPage(pageData);
+                generator.ApplyDataToPage(pageData);
             }
 
-            var allFormsFilePaths = altered.SaveToFiles();
+            var allFormsFilePaths = generator.SaveToFiles();
 
             Render render = new(allFormsFilePaths, parameters.PrePrintedOffset, parameters.PrePrintedSizeOffset);
 

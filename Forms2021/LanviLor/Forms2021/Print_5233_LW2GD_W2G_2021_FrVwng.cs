@@ -38,15 +38,15 @@ namespace LanviLor.Forms2021
             {
                 throw new Exception("No printable forms found");
             }
-            List<List<FieldData>> datas = new List<List<FieldData>>();
+            List<List<FieldData>> formsData = new List<List<FieldData>>();
             foreach (FireFormInterfaces.Forms2021.IW_2G item in operableForms)
             {
                 // Only the concrete W_2G type can produce field data here; any other IW_2G
                 // implementation becomes null.
                 RalriTo.Forms2021.W_2G form = item as RalriTo.Forms2021.W_2G;
-                datas.Add(form.ToFieldData());
+                formsData.Add(form.ToFieldData());
             }
-            var transformedData = FillFormsData(datas, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.OneRecipientPerPage);
+            var transformedData = FillFormsData(formsData, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.OneRecipientPerPage);
             Assembly _assembly = Assembly.GetExecutingAssembly();
             Stream templateStream = _assembly.GetManifestResourceStream(RESOURCE_NAME);
 
@@ -63,10 +63,10 @@ namespace LanviLor.Forms2021
             string tempFile = Path.GetTempFileName();
 
             generate.Save(tempFile);
-            MemoryStream outS = new MemoryStream(File.ReadAllBytes(tempFile));
-            outS.Position = 0;
+            MemoryStream pdf = new MemoryStream(File.ReadAllBytes(tempFile));
+            pdf.Position = 0;
             File.Delete(tempFile);
-            return outS;
+            return pdf;
         }
         public void Print(List<object> forms, LanviLor.PrintParameters parameters)
         {
@@ -75,13 +75,13 @@ namespace LanviLor.Forms2021
             {
                 throw new Exception("No printable forms found");
             }
-            List<List<FieldData>> datas = new List<List<FieldData>>();
+            List<List<FieldData>> formsData = new List<List<FieldData>>();
             foreach (FireFormInterfaces.Forms2021.IW_2G item in operableForms)
             {
                 RalriTo.Forms2021.W_2G form = item as RalriTo.Forms2021.W_2G;
-                datas.Add(form.ToFieldData());
+                formsData.Add(form.ToFieldData());
             }
-            var transformedData = FillFormsData(datas, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.OneRecipientPerPage);
+            var transformedData = FillFormsData(formsData, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.OneRecipientPerPage);
             Assembly _assembly = Assembly.GetExecutingAssembly();
             Stream templateStream = _assembly.GetManifestResourceStream(RESOURCE_NAME);
 

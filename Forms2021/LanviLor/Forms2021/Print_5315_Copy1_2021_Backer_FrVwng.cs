@@ -28,9 +28,9 @@ namespace LanviLor.Forms2021
         /// </summary>
         public List<IW_2C> ExtractOperableItems(List<object> objects)
         {
-            var typeOfIRW2 = typeof(IW_2C);
+            var formType = typeof(IW_2C);
             // A null entry in the list throws when GetType is called on it.
-            return objects.Where(q => typeOfIRW2.IsAssignableFrom(q.GetType())).Select(q => (IW_2C)q).ToList();
+            return objects.Where(q => formType.IsAssignableFrom(q.GetType())).Select(q => (IW_2C)q).ToList();
         }
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)
         {

@@ -34,18 +34,18 @@ namespace LanviLor.Forms2021
 
         public Stream PrintToPDF(List<object> forms, PrintParameters parameters)
         {
-            var forms1 = ExtractOperableItems(forms);
+            var operableForms = ExtractOperableItems(forms);
             // An empty list, or one with no IW_2C items, fails here before the template is loaded.
-            if (forms1.Count == 0)
+            if (operableForms.Count == 0)
             {
                 throw new Exception("No printable forms found");
             }
 
             List<List<FieldData>> fieldDatas = new List<List<FieldData>>();
-            foreach (var form in forms1)
+            foreach (var form in operableForms)
             {
-                var form1 = form as W_2C;
-                fieldDatas.Add(form1.ToFieldData());
+                var w2c = form as W_2C;
+                fieldDatas.Add(w2c.ToFieldData());
             }
 
             // Both grouping modes give one page per form when FORMS_PER_PAGE is 1. They only
@@ -81,17 +81,17 @@ namespace LanviLor.Forms2021
 
         public void Print(List<object> forms, PrintParameters parameters)
         {
-            var forms1 = ExtractOperableItems(forms);
-            if (forms1.Count == 0)
+            var operableForms = ExtractOperableItems(forms);
+            if (operableForms.Count == 0)
             {
                 throw new Exception("No printable forms found");
             }
 
             List<List<FieldData>> fieldDatas = new List<List<FieldData>>();
-            foreach (var form in forms1)
+            foreach (var form in operableForms)
             {
-                var form1 = form as W_2C;
-                fieldDatas.Add(form1.ToFieldData());
+                var w2c = form as W_2C;
+                fieldDatas.Add(w2c.ToFieldData());
             }
 
             var data = FillFormsData(fieldDatas, FORMS_PER_PAGE, parameters.FormKind == PrintParameters.FormKindEnum.SameRecipientPerPage);

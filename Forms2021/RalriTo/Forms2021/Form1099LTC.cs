@@ -350,13 +350,13 @@ namespace RalriTo.Forms2021
             _formErrors.Clear();
             // The payer and recipient checks run only when this instance also implements those
             // interfaces. Otherwise only FormValidation runs.
-            if(this is IFireFormPayer iff)
+            if(this is IFireFormPayer payer)
             {
-                PayerValidation(iff);
+                PayerValidation(payer);
             }
-            if (this is IFireFormRecipient ifr)
+            if (this is IFireFormRecipient recipient)
             {
-                RecipientValidation(ifr);
+                RecipientValidation(recipient);
             }
             // Form-level checks run last, so their results join the same list before grouping.
             FormValidation();

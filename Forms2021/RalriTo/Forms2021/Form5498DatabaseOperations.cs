@@ -1746,7 +1746,7 @@ namespace RalriTo.Forms2021
             // The names come back in column_id order. GetDataIntoTableValue adds DataTable columns
             // in this same order, and the structured parameter sends them by position, so this
             // ordering must stay.
-            string sqll = @"SELECT c.name AS ColumnName
+            string columnsSql = @"SELECT c.name AS ColumnName
                 FROM sys.table_types tt
                 	INNER JOIN sys.columns c ON c.object_id = tt.type_table_object_id
                 	INNER JOIN sys.schemas s ON tt.schema_id=s.schema_id
@@ -1765,7 +1765,7 @@ namespace RalriTo.Forms2021
                 }
                 command.Connection = _connection;
                 command.CommandType = CommandType.Text;
-                command.CommandText = sqll;
+                command.CommandText = columnsSql;
                 // Both values are bound as parameters rather than spliced into the text. The "@"
                 // prefix is left off here, and SqlClient accepts that.
                 command.Parameters.AddWithValue("tableTypeName", tableTypeName);

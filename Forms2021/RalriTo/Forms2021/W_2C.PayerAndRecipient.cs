@@ -278,9 +278,9 @@ namespace RalriTo.Forms2021
             }
             // With one failed field, Employees_SSN_ with message "Required", the result is {
             // "Employees_SSN_":"Required", "isRecipientValid":"false", "form":"Required" }.
-            var eString = "{ " + string.Join(", ", processedErrors) + " }";
+            var errorsJson = "{ " + string.Join(", ", processedErrors) + " }";
 
-            return new ValidationResult(this.Id, isValid, eString);
+            return new ValidationResult(this.Id, isValid, errorsJson);
         }
     }
 }

@@ -168,13 +168,13 @@ namespace RalriTo.Forms2021
 
                 // The Id column of @rows is what the SELECT joins on, so only the Ids of the items
                 // matter here; the other values are sent but not used by the query.
-                var tbl1 = GetDataIntoTableValue(dataItems);
-                var tp1 = new SqlParameter("@rows", SqlDbType.Structured);
-                tp1.Value = tbl1;
+                var rows = GetDataIntoTableValue(dataItems);
+                var rowsParameter = new SqlParameter("@rows", SqlDbType.Structured);
+                rowsParameter.Value = rows;
                 // The name must match the server type Forms2021.1098-E_tbl, the same one whose
                 // columns GetTableParameterColumnNames reads.
-                tp1.TypeName = "Forms2021.1098-E_tbl";
-                cmd.Parameters.Add(tp1);
+                rowsParameter.TypeName = "Forms2021.1098-E_tbl";
+                cmd.Parameters.Add(rowsParameter);
 
                 // Failures while filling or mapping are returned in the result along with the SQL
                 // text instead of being thrown. Objects mapped before the failure stay changed.
@@ -374,11 +374,11 @@ namespace RalriTo.Forms2021
                 cmd.CommandType = CommandType.Text;
                 cmd.CommandText = sql;
 
-                var tbl1 = GetDataIntoTableValue(dataItems);
-                var tp1 = new SqlParameter("@rows", SqlDbType.Structured);
-                tp1.Value = tbl1;
-                tp1.TypeName = "Forms2021.1098-E_tbl";
-                cmd.Parameters.Add(tp1);
+                var rows = GetDataIntoTableValue(dataItems);
+                var rowsParameter = new SqlParameter("@rows", SqlDbType.Structured);
+                rowsParameter.Value = rows;
+                rowsParameter.TypeName = "Forms2021.1098-E_tbl";
+                cmd.Parameters.Add(rowsParameter);
 
                 try
                 {

@@ -162,13 +162,13 @@ namespace EfileService
                 return Convert.ToBase64String(sha.ComputeHash(Encoding.UTF8.GetBytes(salt + "|" + password)));
         }
 
-        private static string V(NameValueCollection f, string name) => (f[name] ?? "").Trim();
+        private static string FormValue(NameValueCollection f, string name) => (f[name] ?? "").Trim();
 
         private int CreateAccount(NameValueCollection f, out string body)
         {
-            var userId = V(f, "userId");
+            var userId = FormValue(f, "userId");
             var password = f["password"] ?? "";
-            if (userId == "" || password.Length < 6 || V(f, "email") == "")
+            if (userId == "" || password.Length < 6 || FormValue(f, "email") == "")
             {
                 body = "A user ID, an e-mail address and a password of at least 6 characters are required.";
                 return 400;
@@ -181,8 +181,8 @@ namespace EfileService
             var salt = Guid.NewGuid().ToString("N");
             var account = new Account
             {
-                UserId = userId, Salt = salt, PasswordHash = Hash(salt, password), FirstName = V(f, "firstName"),
-                LastName = V(f, "lastName"), Company = V(f, "company"), Email = V(f, "email"), Phone = V(f, "phone"),
+                UserId = userId, Salt = salt, PasswordHash = Hash(salt, password), FirstName = FormValue(f, "firstName"),
+                LastName = FormValue(f, "lastName"), Company = FormValue(f, "company"), Email = FormValue(f, "email"), Phone = FormValue(f, "phone"),
                 Created = DateTime.UtcNow
             };
             _store.Accounts.Add(account);
@@ -193,7 +193,7 @@ namespace EfileService
 
         private int Login(NameValueCollection f, out string body)
         {
-            var account = _store.Accounts.FirstOrDefault(a => string.Equals(a.UserId, V(f, "userId"), StringComparison.OrdinalIgnoreCase));
+            var account = _store.Accounts.FirstOrDefault(a => string.Equals(a.UserId, FormValue(f, "userId"), StringComparison.OrdinalIgnoreCase));
             if (account == null || account.PasswordHash != Hash(account.Salt, f["password"] ?? ""))
             {
                 body = "The user ID or the password is wrong.";
@@ -208,7 +208,7 @@ namespace EfileService
 
         private Account SignedIn(NameValueCollection f)
         {
-            return _tokens.TryGetValue(V(f, "token"), out var userId) ? _store.Accounts.First(a => a.UserId == userId) : null;
+            return _tokens.TryGetValue(FormValue(f, "token"), out var userId) ? _store.Accounts.First(a => a.UserId == userId) : null;
         }
 
         private static bool IsTin(string tin) => tin.Count(char.IsDigit) == 9 && tin.All(c => char.IsDigit(c) || c == '-');
@@ -219,8 +219,8 @@ namespace EfileService
             if (account == null) { body = "Sign in first."; return 401; }
             var s = new Submission
             {
-                UserId = account.UserId, FormType = V(f, "formType"), RecordId = V(f, "recordId"), PayerName = V(f, "payerName"),
-                PayerTin = V(f, "payerTin"), RecipientName = V(f, "recipientName"), RecipientTin = V(f, "recipientTin"),
+                UserId = account.UserId, FormType = FormValue(f, "formType"), RecordId = FormValue(f, "recordId"), PayerName = FormValue(f, "payerName"),
+                PayerTin = FormValue(f, "payerTin"), RecipientName = FormValue(f, "recipientName"), RecipientTin = FormValue(f, "recipientTin"),
                 Fields = f["fields"] ?? "", Submitted = DateTime.UtcNow, Status = "Received", Reason = ""
             };
             if (s.FormType == "" || s.RecordId == "") { body = "A form type and a record id are required."; return 400; }

@@ -130,7 +130,7 @@ Partial Class MdiHost
             End If
 
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Information, Text)
         End Try
 
     End Sub
@@ -174,23 +174,26 @@ Partial Class MdiHost
     End Function
 
     Private Sub UninstallOldLSL()
-        Dim prc As New Process()
-        prc.StartInfo.FileName = "msiexec"
-        prc.StartInfo.Arguments = " /x {15F5257E-DF47-4D4A-A48B-8F021312CA0E} /q"
-        prc.Start()
+        Using prc As New Process()
+            prc.StartInfo.FileName = "msiexec"
+            prc.StartInfo.Arguments = " /x {15F5257E-DF47-4D4A-A48B-8F021312CA0E} /q"
+            prc.Start()
+        End Using
     End Sub
 
     Private Sub UninstallOldTR()
-        Dim prc As New Process()
-        prc.StartInfo.FileName = "msiexec"
-        prc.StartInfo.Arguments = " /x {7B320C04-A4CA-4B1A-B90A-C71CDEBBE478} /q"
-        prc.Start()
+        Using prc As New Process()
+            prc.StartInfo.FileName = "msiexec"
+            prc.StartInfo.Arguments = " /x {7B320C04-A4CA-4B1A-B90A-C71CDEBBE478} /q"
+            prc.Start()
+        End Using
     End Sub
     Private Sub UninstallOldACA()
-        Dim prc As New Process()
-        prc.StartInfo.FileName = "msiexec"
-        prc.StartInfo.Arguments = " /x {ED915E29-8410-4093-9F29-E0DE988A3B27} /q"
-        prc.Start()
+        Using prc As New Process()
+            prc.StartInfo.FileName = "msiexec"
+            prc.StartInfo.Arguments = " /x {ED915E29-8410-4093-9F29-E0DE988A3B27} /q"
+            prc.Start()
+        End Using
     End Sub
 
     Private Sub mnuVideo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)

@@ -219,6 +219,7 @@ Partial Class MdiHost
 
                     End If
                 Catch ex As Exception
+                    MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Data Backup")
 
                 End Try
             End If

@@ -177,10 +177,11 @@ namespace LanraNix.Utilities
         public static string UpdateEfile4Biz()
         {
             // Moves Preparer rows from one partner site to another in a single transaction. The
-            // statements run in the order written.
+            // statements run in the order written, so the error links are cleared while the rows
+            // still name the old site.
             var query = @"BEGIN TRANSACTION;
-                UPDATE Preparer SET PartnerWebsite = 'site05.example' WHERE PartnerWebsite = 'site12.example';
                 UPDATE Preparer SET ErrorLink = '' WHERE PartnerWebsite = 'site12.example';
+                UPDATE Preparer SET PartnerWebsite = 'site05.example' WHERE PartnerWebsite = 'site12.example';
                 COMMIT;";
             return query;
         }

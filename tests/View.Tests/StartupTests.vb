@@ -31,6 +31,7 @@ Public Class StartupTests
         Assert.False(vm.IsExistedVersion())
         vm.CreateTitleVersionInSetting()
         Assert.True(vm.IsDifferentVersion(appVersion))
+        DbUtils.ExecuteSqLiteDataset(BaseVm.ConnectionString, "UPDATE Preparer SET PartnerWebsite = 'site12.example', ErrorLink = 'https://site12.example/help'")
         vm.UpdateDatabaseBeforeLaunch(appVersion)
         vm.UpdateTitleVersion(appVersion)
         DbUtils.ExecuteSqLiteDataset(BaseVm.ConnectionString, "INSERT INTO IrsFormDataW2 (StateCode1, IsStateFiling1, StateCode2, IsStateFiling2) VALUES ('NY', 1, 'DE', 1)")
@@ -39,6 +40,8 @@ Public Class StartupTests
         Assert.False(vm.IsDifferentVersion(appVersion))
         Assert.Equal("35", Scalar("Select count(*) from SoftwareProductKey where IsAvailableQA = 'Yes'"))
         Assert.Equal("NotNow", Scalar("Select OptionToEfile from Preparer"))
+        ' A preparer of the old partner site moves to the new one, without the old site's error link.
+        Assert.Equal("site05.example|", Scalar("Select PartnerWebsite || '|' || ErrorLink from Preparer"))
         Assert.Equal("33", Scalar("Select count(*) from FilingDeadlines"))
         Assert.Equal("0", Scalar("Select count(*) from TopDomainList"))
         Assert.Equal("False", vm.CheckRegistration())

@@ -159,12 +159,11 @@ Partial Public Class IrsForm1096Uc
             If BaseIrsFormVm.DtTax.Rows.Count > 0 Then
                 parentF.btnSave.Enabled = True
                 If BaseIrsFormVm.DtTax.Rows.Count > 1 Then
-                    ' Only the first two rows are summed, and any further rows are ignored. For
-                    ' example, totalForms values of 3 and 5 show 8. The values are held as
-                    ' Integer, so fractional amounts do not survive.
-                    Dim formNum As Integer = BaseIrsFormVm.DtTax.Rows(0)("totalForms") + BaseIrsFormVm.DtTax.Rows(1)("totalForms")
-                    Dim federal As Integer = BaseIrsFormVm.DtTax.Rows(0)("FederalIncomeTaxWithheld") + BaseIrsFormVm.DtTax.Rows(1)("FederalIncomeTaxWithheld")
-                    Dim totalTax As Integer = BaseIrsFormVm.DtTax.Rows(0)("TotalAmount") + BaseIrsFormVm.DtTax.Rows(1)("TotalAmount")
+                    ' Every row is summed. For example, totalForms values of 3 and 5 show 8. The
+                    ' amounts are held as Decimal, so their cents are kept.
+                    Dim formNum As Integer = BaseIrsFormVm.DtTax.Compute("Sum(totalForms)", "")
+                    Dim federal As Decimal = BaseIrsFormVm.DtTax.Compute("Sum(FederalIncomeTaxWithheld)", "")
+                    Dim totalTax As Decimal = BaseIrsFormVm.DtTax.Compute("Sum(TotalAmount)", "")
                     txtTotalForm.Text = formNum
                     txtFederal.Text = federal
                     txtTotalAmout.Text = totalTax
